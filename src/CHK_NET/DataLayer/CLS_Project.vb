@@ -241,7 +241,7 @@ Namespace CHK_NET.DataLayer
                 ' This check runs again after the write, so the logo steps below run only if the
                 ' file now exists.
                 If IO.File.Exists(LORVAVEX.PROCNASA.GLOBAL.DEFAULT_LOGO_FILE) Then
-                    Dim CLS_CONFIG99 = New CLS_CONFIG99 With {
+                    Dim CLS_CONFIG99 = New Welravia.DataLayer.CLS_CONFIG99 With {
                 .ConnectionString = ConnectionString
                     }
                     Dim Logo = CLS_CONFIG99.GetLogoFileData

@@ -127,9 +127,9 @@ Namespace Welravia.DataLayer
                         ' SMTP and proxy passwords are taken here as stored; GetConfigDbMinetra
                         ' decrypts them instead.
                         .SmtpPass = Row(SmtpPassColumn).ToString.Trim
-                        ' True only when the stored value equals "SI"; null reads as False.
+                        ' True only when the stored bit is set; null reads as False.
                         ' IsProxy, IsTraining and SendStatistics follow the same rule.
-                        .SmtpSSL = (Not IsDBNull(Row(SmtpSSLColumn)) AndAlso (Row(SmtpSSLColumn) = "SI"))
+                        .SmtpSSL = (Not IsDBNull(Row(SmtpSSLColumn)) AndAlso (Row(SmtpSSLColumn) = True))
                         .AdministratorEmail = Row(AdministratorEmailColumn).ToString.Trim
                         ' On only when the stored value is 1; Insert and Update write 1 or 0 to
                         ' match.
@@ -143,7 +143,7 @@ Namespace Welravia.DataLayer
                         If (Row(LogoFileNameColumn).ToString.Trim <> String.Empty) Then
                             .LogoFileName = Row(LogoFileNameColumn).ToString.Trim
                         End If
-                        .IsProxy = (Not IsDBNull(Row(IsProxyColumn)) AndAlso (Row(IsProxyColumn) = "SI"))
+                        .IsProxy = (Not IsDBNull(Row(IsProxyColumn)) AndAlso (Row(IsProxyColumn) = True))
                         .ProxyServer = Row(ProxyServerColumn).ToString.Trim
                         ' A null proxy port maps to 80.
                         .ProxyPort = IIf(Not IsDBNull(Row(ProxyPortColumn)), Row(ProxyPortColumn), 80)
@@ -170,7 +170,7 @@ Namespace Welravia.DataLayer
                             .Theme = "default"
                         End If
 
-                        .IsTraining = (Not IsDBNull(Row(IsTrainingColumn)) AndAlso (Row(IsTrainingColumn) = "SI"))
+                        .IsTraining = (Not IsDBNull(Row(IsTrainingColumn)) AndAlso (Row(IsTrainingColumn) = True))
                         ' LastProductionProjectId is assigned only for a non-null value.
                         If (Not IsDBNull(Row(LastProductionProjectIdColumn))) Then
                             .LastProductionProjectId = CInt(Row(LastProductionProjectIdColumn))
@@ -183,7 +183,7 @@ Namespace Welravia.DataLayer
                         If (Row.Table.Columns.Contains(BitacoraStorageColumn) AndAlso Not IsDBNull(Row(BitacoraStorageColumn))) Then .BitacoraStorage = CInt(Row(BitacoraStorageColumn))
 
                         If (Row.Table.Columns.Contains(SendStatisticsColumn)) Then
-                            .SendStatistics = (Not IsDBNull(Row(SendStatisticsColumn)) AndAlso (Row(SendStatisticsColumn) = "SI"))
+                            .SendStatistics = (Not IsDBNull(Row(SendStatisticsColumn)) AndAlso (Row(SendStatisticsColumn) = True))
                         End If
                         If (Row.Table.Columns.Contains(SendingMethodColumn) AndAlso Not IsDBNull(Row(SendingMethodColumn))) Then
                             .SendingMethod = Row(SendingMethodColumn)
@@ -231,11 +231,11 @@ Namespace Welravia.DataLayer
                         If (Not String.IsNullOrWhiteSpace(Row(SmtpPassColumn).ToString)) Then
                             .SmtpPass = CLS_Encryption.AES256_Decrypt(Row(SmtpPassColumn).ToString.Trim)
                         End If
-                        .SmtpSSL = (Not IsDBNull(Row(SmtpSSLColumn)) AndAlso (Row(SmtpSSLColumn) = "SI"))
+                        .SmtpSSL = (Not IsDBNull(Row(SmtpSSLColumn)) AndAlso (Row(SmtpSSLColumn) = True))
 
                         .AdministratorEmail = Row(AdministratorEmailColumn).ToString.Trim
 
-                        .IsProxy = (Not IsDBNull(Row(IsProxyColumn)) AndAlso (Row(IsProxyColumn) = "SI"))
+                        .IsProxy = (Not IsDBNull(Row(IsProxyColumn)) AndAlso (Row(IsProxyColumn) = True))
                         .ProxyServer = Row(ProxyServerColumn).ToString.Trim
                         .ProxyPort = IIf(Not IsDBNull(Row(ProxyPortColumn)), Row(ProxyPortColumn), 80)
                         .ProxyDomain = Row(ProxyDomainColumn).ToString.Trim

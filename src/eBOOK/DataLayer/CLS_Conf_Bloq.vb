@@ -68,7 +68,7 @@ Public Class CLS_Conf_Bloq
                                 PROP & sqlEscape(.Name) & PROP & VIRGULILLA & sqlEscape(.sobrenombre) & PROP & VIRGULILLA & sqlEscape(.Description) & PROP & VIRGULA & _
                                 CStr(.TemplateId) & VIRGULA & _
                                 CStr(.InitialFolio) & VIRGULA & CStr(.ActualFolio) & VIRGULA & _
-                                PROP & IIf(.Status = CLS_BookInfo.eStatus.Active, FLGOK, FLGCANCEL) & (PROP & VIRGULILLA) & sqlEscape(.LastUser) & (VIRGULILLA & PROP) & _
+                                PROP & IIf(.Status = CLS_BookInfo.eStatus.Active, FLGOK, FLGCANCEL) & (PROP & VIRGULILLA) & sqlEscape(.LastUser) & (PROP & VIRGULILLA) & _
                                 sqlEscape(.Report1) & (PROP & VIRGULA) & _
                                 .Position & (VIRGULA & PROP) & _
                                 IIf(.isMonthlyBook, FLGMONTHLYBOOK, FLGDAILYBOOK) & (PROP & VIRGULILLA) & _

@@ -200,7 +200,7 @@ Namespace eBOOK.DataLayer
         Public Function GetFileAttach(ByVal Id As Integer, ByVal IncludeFile As Boolean) As CLS_FileAttachInfo
             Dim FileAttachInfo As CLS_FileAttachInfo = Nothing
             Try
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT {0} {1} FROM FileAttach WHERE Id = {2}", _
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT {0} {1} FROM FileAttach T1 WHERE Id = {2}", _
                     FileAttach_DefaultFields, _
                     IIf(IncludeFile, ", T1.FileData", String.Empty), _
                     Id), ConnectionString)

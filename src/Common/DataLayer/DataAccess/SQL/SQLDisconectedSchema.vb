@@ -395,7 +395,7 @@ Public Class SQLDisconectedSchema
     Public Shared Function TableExists(ByVal Tablename As String, ByVal ConnectionString As String) As Boolean
         Try
             Dim Query As New StringBuilder
-            Query.AppendFormat("SELECT COUNT(*) FROM OBJECTS WHERE OBJECT_ID = OBJECT_ID('{0}')", Replace(Tablename, "'", "''"))
+            Query.AppendFormat("SELECT COUNT(*) FROM sys.OBJECTS WHERE OBJECT_ID = OBJECT_ID('{0}')", Replace(Tablename, "'", "''"))
 
             If CInt(ExecuteScalar(Query.ToString, ConnectionString)) > 0 Then
                 Return True

@@ -105,8 +105,8 @@ Public Class SQLFunctions
             SQLDisconectedSchema.ExecuteNonQuery(
                 "RESTORE DATABASE " & QuoteIdentifier(nombreBase) &
                                  " FROM DISK= '" & Replace(archivoBAK, "'", "''") & "'" &
-                                 " WITH MOVE '" & Replace(sLogicalNameData, "'", "''") & "' TO '" & Replace(directRestauro, "'", "''") & Replace(nombreBase, "'", "''") & "'," &
-                                 " MOVE '" & Replace(sLogicalNameLog, "'", "''") & "' TO '" & Replace(directRestauro, "'", "''") & Replace(nombreBase, "'", "''") & "'", Connectionstring)
+                                 " WITH MOVE '" & Replace(sLogicalNameData, "'", "''") & "' TO '" & Replace(directRestauro, "'", "''") & Replace(nombreBase, "'", "''") & ".mdf'," &
+                                 " MOVE '" & Replace(sLogicalNameLog, "'", "''") & "' TO '" & Replace(directRestauro, "'", "''") & Replace(nombreBase, "'", "''") & "_log.ldf'", Connectionstring)
 
             Return True
 

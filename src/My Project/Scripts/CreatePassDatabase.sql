@@ -1,0 +1,1 @@
+-- CreatePassDatabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.

@@ -1,0 +1,1 @@
+-- Rel_sp_save_relational_create: no objects yet; each area adds the ones its jobs use. One batch, no GO.

@@ -1,0 +1,16 @@
+Namespace eBOOK.DataLayer
+
+    ''' <summary>
+    ''' Resolves books against the database of ConnectionString instead of the system one.
+    ''' </summary>
+    Public Class CLS_MAESTRA
+
+        Public Property ConnectionString As String
+
+        Public Function GetHeaderTableName(ByVal Book As Object) As String
+            Return Functions.GetHeaderTableName(Book, ConnectionString)
+        End Function
+
+    End Class
+
+End Namespace
