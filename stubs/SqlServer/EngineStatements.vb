@@ -376,80 +376,51 @@ Namespace SqlServerStandIn
             Return rows.Count
         End Function
 
-        ''' <summary>For UPDATE/DELETE with FROM: the target's al in the FROM clause (or Nothing when it isn't there).</summary>
-        Private Shared Function AliasIn(from As FromClause, name As String, targetRef As TableReference) As String
-            Dim n = TryCast(targetRef, NamedTableReference)
-            Dim written = If(n?.SchemaObject.BaseIdentifier.Value, name)
-            For Each t In from.TableReferences
-                Dim found = FindAlias(t, written)
+        ''' <summary>For UPDATE/DELETE with FROM: the table reference the target names (by alias, or by name when not aliased), or Nothing.</summary>
+        Private Shared Function FindInFrom(refs As IEnumerable(Of TableReference), written As String) As TableReference
+            For Each t In refs
+                Dim found As TableReference = Nothing
+                Select Case True
+                    Case TypeOf t Is JoinTableReference
+                        Dim j = CType(t, JoinTableReference)
+                        found = FindInFrom({j.FirstTableReference, j.SecondTableReference}, written)
+                    Case TypeOf t Is JoinParenthesisTableReference : found = FindInFrom({CType(t, JoinParenthesisTableReference).Join}, written)
+                    Case TypeOf t Is NamedTableReference
+                        Dim n = CType(t, NamedTableReference)
+                        If written.Equals(If(n.Alias?.Value, n.SchemaObject.BaseIdentifier.Value), StringComparison.OrdinalIgnoreCase) Then found = t
+                    Case TypeOf t Is VariableTableReference
+                        If written.Equals(CType(t, VariableTableReference).Alias?.Value, StringComparison.OrdinalIgnoreCase) Then found = t
+                End Select
                 If found IsNot Nothing Then Return found
             Next
             Return Nothing
         End Function
 
-        Private Shared Function FindAlias(t As TableReference, written As String) As String
-            Select Case True
-                Case TypeOf t Is NamedTableReference
-                    Dim n = CType(t, NamedTableReference)
-                    If written.Equals(n.Alias?.Value, StringComparison.OrdinalIgnoreCase) OrElse
-                       (n.Alias Is Nothing AndAlso written.Equals(n.SchemaObject.BaseIdentifier.Value, StringComparison.OrdinalIgnoreCase)) Then Return written
-                Case TypeOf t Is QualifiedJoin
-                    Dim j = CType(t, QualifiedJoin)
-                    Return If(FindAlias(j.FirstTableReference, written), FindAlias(j.SecondTableReference, written))
-                Case TypeOf t Is UnqualifiedJoin
-                    Dim j = CType(t, UnqualifiedJoin)
-                    Return If(FindAlias(j.FirstTableReference, written), FindAlias(j.SecondTableReference, written))
-                Case TypeOf t Is JoinParenthesisTableReference : Return FindAlias(CType(t, JoinParenthesisTableReference).Join, written)
-                Case TypeOf t Is VariableTableReference
-                    If written.Equals(CType(t, VariableTableReference).Alias?.Value, StringComparison.OrdinalIgnoreCase) Then Return written
-            End Select
-            Return Nothing
+        ''' <summary>How an UPDATE/DELETE target is written (a name, or an alias from its FROM clause).</summary>
+        Private Shared Function Written(targetRef As TableReference, name As String) As String
+            Return If(TryCast(targetRef, NamedTableReference)?.SchemaObject.BaseIdentifier.Value, name)
         End Function
 
-        ''' <summary>The real table behind an UPDATE/DELETE target that may be an al from its FROM clause.</summary>
+        ''' <summary>The real table behind an UPDATE/DELETE target that may be an alias from its FROM clause.</summary>
         Private Function ResolveTarget(targetRef As TableReference, from As FromClause, ByRef db As String) As String
             Dim n = TryCast(targetRef, NamedTableReference)
             If from IsNot Nothing AndAlso n IsNot Nothing AndAlso n.SchemaObject.SchemaIdentifier Is Nothing Then
-                Dim real = FindByAlias(from.TableReferences, n.SchemaObject.BaseIdentifier.Value)
+                Dim real = FindInFrom(from.TableReferences, n.SchemaObject.BaseIdentifier.Value)
                 If real IsNot Nothing Then Return Target(real, db)
             End If
             Return Target(targetRef, db)
         End Function
 
-        Private Shared Function FindByAlias(refs As IEnumerable(Of TableReference), al As String) As TableReference
-            For Each t In refs
-                If TypeOf t Is JoinTableReference Then
-                    Dim j = CType(t, JoinTableReference)
-                    Dim r = FindByAlias({j.FirstTableReference, j.SecondTableReference}, al)
-                    If r IsNot Nothing Then Return r
-                ElseIf TypeOf t Is JoinParenthesisTableReference Then
-                    Dim r = FindByAlias({CType(t, JoinParenthesisTableReference).Join}, al)
-                    If r IsNot Nothing Then Return r
-                ElseIf TypeOf t Is NamedTableReference AndAlso al.Equals(CType(t, NamedTableReference).Alias?.Value, StringComparison.OrdinalIgnoreCase) Then
-                    Return t
-                ElseIf TypeOf t Is VariableTableReference AndAlso al.Equals(CType(t, VariableTableReference).Alias?.Value, StringComparison.OrdinalIgnoreCase) Then
-                    Return t
-                End If
-            Next
-            Return Nothing
-        End Function
-
         ''' <summary>SELECT of the target rows' rowids (plus extra expressions), from the statement's FROM/WHERE/TOP.</summary>
         Private Function RowSelect(tr As Translator, targetRef As TableReference, name As String, db As String, from As FromClause, where As WhereClause, top As TopRowFilter, extra As IEnumerable(Of String)) As String
-            Dim fromSql As String, rowid As String
+            Dim fromSql As String
             If from Is Nothing Then
                 fromSql = tr.TableRef(targetRef)
-                rowid = Q(If(TryCast(targetRef, NamedTableReference)?.SchemaObject.BaseIdentifier.Value, name)) & ".rowid"
             Else
                 fromSql = String.Join(", ", from.TableReferences.Select(AddressOf tr.TableRef))
-                Dim a = AliasIn(from, name, targetRef)
-                If a Is Nothing Then
-                    fromSql &= ", " & tr.TableRef(targetRef)
-                    a = If(TryCast(targetRef, NamedTableReference)?.SchemaObject.BaseIdentifier.Value, name)
-                End If
-                rowid = Q(a) & ".rowid"
+                If FindInFrom(from.TableReferences, Written(targetRef, name)) Is Nothing Then fromSql &= ", " & tr.TableRef(targetRef)
             End If
-            Dim sql = "SELECT " & rowid & " AS __rid" & String.Concat(extra.Select(Function(x, i) ", " & x & " AS __v" & i)) & " FROM " & fromSql
+            Dim sql = "SELECT " & Q(Written(targetRef, name)) & ".rowid AS __rid" & String.Concat(extra.Select(Function(x, i) ", " & x & " AS __v" & i)) & " FROM " & fromSql
             If where IsNot Nothing Then
                 If where.SearchCondition Is Nothing Then Throw Translator.Unsupported("WHERE CURRENT OF")
                 sql &= " WHERE " & tr.Bool(where.SearchCondition)
@@ -503,8 +474,8 @@ Namespace SqlServerStandIn
             Dim name = Target(m.Target, db)
             Dim cols = Columns(name, db)
             Dim tr As New Translator(Me)
-            Dim al = Q(If(m.TableAlias?.Value, If(TryCast(m.Target, NamedTableReference)?.Alias?.Value, name)))
-            Dim targetSql = tr.TableRef(m.Target) & If(m.TableAlias IsNot Nothing, " AS " & al, "")
+            Dim aliasName = Q(If(m.TableAlias?.Value, If(TryCast(m.Target, NamedTableReference)?.Alias?.Value, name)))
+            Dim targetSql = tr.TableRef(m.Target) & If(m.TableAlias IsNot Nothing, " AS " & aliasName, "")
             Dim sourceSql = tr.TableRef(m.TableReference)
             Dim cond = tr.Bool(m.SearchCondition)
             Dim table = Qualified(db, name)
@@ -513,15 +484,15 @@ Namespace SqlServerStandIn
                 For Each a In m.ActionClauses.Where(Function(x) x.Condition = kind)
                     Dim extra = If(a.SearchCondition Is Nothing, "", " AND " & tr.Bool(a.SearchCondition))
                     Dim matchedRows = If(kind = MergeCondition.NotMatchedBySource,
-                        "SELECT " & al & ".rowid AS __rid{0} FROM " & targetSql & " WHERE NOT EXISTS (SELECT 1 FROM " & sourceSql & " WHERE " & cond & ")" & extra,
-                        "SELECT " & al & ".rowid AS __rid{0} FROM " & targetSql & " INNER JOIN " & sourceSql & " ON " & cond & extra)
+                        "SELECT " & aliasName & ".rowid AS __rid{0} FROM " & targetSql & " WHERE NOT EXISTS (SELECT 1 FROM " & sourceSql & " WHERE " & cond & ")" & extra,
+                        "SELECT " & aliasName & ".rowid AS __rid{0} FROM " & targetSql & " INNER JOIN " & sourceSql & " ON " & cond & extra)
                     Select Case True
                         Case TypeOf a.Action Is DeleteMergeAction
                             total += Run("DELETE FROM " & table & " WHERE rowid IN (" & matchedRows.Replace("{0}", "") & ")", tr.Params)
                         Case TypeOf a.Action Is UpdateMergeAction
                             Dim sets = CType(a.Action, UpdateMergeAction).SetClauses.Cast(Of AssignmentSetClause)().ToList()
                             Dim colNames = sets.Select(Function(s) s.Column.MultiPartIdentifier.Identifiers.Last().Value).ToList()
-                            Dim vals = sets.Select(Function(s, i) Store(AssignSql(s.AssignmentKind, al & "." & Q(colNames(i)), "(" & tr.Expr(s.NewValue) & ")"),
+                            Dim vals = sets.Select(Function(s, i) Store(AssignSql(s.AssignmentKind, aliasName & "." & Q(colNames(i)), "(" & tr.Expr(s.NewValue) & ")"),
                                                                       cols.FirstOrDefault(Function(c) c.Name.Equals(colNames(i), StringComparison.OrdinalIgnoreCase))?.SqlType)).ToList()
                             Dim sel = matchedRows.Replace("{0}", String.Concat(vals.Select(Function(v, i) ", " & v & " AS __v" & i)))
                             total += Run("UPDATE " & table & " SET " & String.Join(", ", colNames.Select(Function(c, i) Q(c) & " = __s.__v" & i)) &
@@ -777,7 +748,6 @@ Namespace SqlServerStandIn
 
         Private Class Snapshot
             Public Triggers As List(Of TriggerStatementBody)
-            Public Table As String
             Public MaxRowid As Long
         End Class
 
@@ -790,22 +760,22 @@ Namespace SqlServerStandIn
                 Where(Function(t) t.TriggerActions.Any(Function(a) a.TriggerActionType = kind)).ToList()
             If trig.Count = 0 Then Return Nothing
             If trig.Any(Function(t) t.TriggerType = TriggerType.InsteadOf) Then Throw Translator.Unsupported("INSTEAD OF trigger")
-            Dim snap As New Snapshot With {.Triggers = trig, .Table = name, .MaxRowid = CLng(If(TypeOf Scalar("SELECT max(rowid) FROM " & Qualified("main", name)) Is Long, Scalar("SELECT max(rowid) FROM " & Qualified("main", name)), 0L))}
-            Run("DROP TABLE IF EXISTS temp.deleted; DROP TABLE IF EXISTS temp.__affected")
-            If rowsSql Is Nothing Then
-                Run("CREATE TEMP TABLE deleted AS SELECT * FROM " & Qualified("main", name) & " WHERE 0")
-            Else
-                Run("CREATE TEMP TABLE __affected AS SELECT __rid FROM (" & rowsSql & ")", params)
-                Run("CREATE TEMP TABLE deleted AS SELECT * FROM " & Qualified("main", name) & " WHERE rowid IN (SELECT __rid FROM temp.__affected)")
-            End If
+            Dim snap As New Snapshot With {.Triggers = trig, .MaxRowid = CLng(Scalar("SELECT coalesce(max(rowid), 0) FROM " & Qualified("main", name)))}
+            Run("DROP TABLE IF EXISTS temp.__affected")
+            If rowsSql IsNot Nothing Then Run("CREATE TEMP TABLE __affected AS SELECT __rid FROM (" & rowsSql & ")", params)
+            CopyRows("deleted", name, If(rowsSql Is Nothing, "0", "rowid IN (SELECT __rid FROM temp.__affected)"))
             Return snap
         End Function
 
+        ''' <summary>A temp table (inserted, deleted) with the table's declared columns, holding the rows the condition picks.</summary>
+        Private Sub CopyRows(temp As String, name As String, where As String)
+            Dim defs = Columns(name, "main").Select(Function(c) Q(c.Name) & " " & c.SqlType.Replace("(max)", "(-1)"))
+            Run($"DROP TABLE IF EXISTS temp.{temp}; CREATE TEMP TABLE {temp} ({String.Join(", ", defs)}); INSERT INTO temp.{temp} SELECT * FROM {Qualified("main", name)} WHERE {where}")
+        End Sub
+
         Private Sub FireTriggers(name As String, action As String, snap As Snapshot, params As Dictionary(Of String, Object))
             If snap Is Nothing Then Return
-            Run("DROP TABLE IF EXISTS temp.inserted")
-            Dim where = If(action = "insert", "rowid > " & snap.MaxRowid, If(action = "update", "rowid IN (SELECT __rid FROM temp.__affected)", "0"))
-            Run("CREATE TEMP TABLE inserted AS SELECT * FROM " & Qualified("main", name) & " WHERE " & where)
+            CopyRows("inserted", name, If(action = "insert", "rowid > " & snap.MaxRowid, If(action = "update", "rowid IN (SELECT __rid FROM temp.__affected)", "0")))
             Dim savedVars = Vars, savedCount = RowCount, savedNoCount = NoCount
             Try
                 For Each t In snap.Triggers

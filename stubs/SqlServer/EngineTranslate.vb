@@ -54,8 +54,8 @@ Namespace SqlServerStandIn
             Dim low = name.ToLowerInvariant()
             If low = "sys.databases" OrElse low = "sysdatabases" Then S.RefreshDatabasesView()
             Dim db = DbOf(n)
-            If db = "main" AndAlso (name.Contains(".") AndAlso (low.StartsWith("sys.") OrElse low.StartsWith("information_schema.")) OrElse
-                {"sysobjects", "syscolumns", "sysdatabases", "inserted", "deleted"}.Contains(low)) Then Return Session.Q(name)
+            Dim catalog = low.StartsWith("sys.") OrElse low.StartsWith("information_schema.") OrElse {"sysobjects", "syscolumns", "sysdatabases", "inserted", "deleted"}.Contains(low)
+            If db = "main" AndAlso catalog Then Return Session.Q(name)
             Return Session.Qualified(db, name)
         End Function
 
@@ -161,11 +161,11 @@ Namespace SqlServerStandIn
                 Case TypeOf t Is NamedTableReference
                     Dim n = CType(t, NamedTableReference)
                     Dim name = ObjName(n.SchemaObject)
-                    Dim al = If(n.Alias?.Value, n.SchemaObject.BaseIdentifier.Value)
-                    If Ctes.Contains(name) Then Return Session.Q(name) & If(n.Alias Is Nothing, "", " AS " & Session.Q(al))
+                    Dim aliasName = If(n.Alias?.Value, n.SchemaObject.BaseIdentifier.Value)
+                    If Ctes.Contains(name) Then Return Session.Q(name) & If(n.Alias Is Nothing, "", " AS " & Session.Q(aliasName))
                     Dim sql = TableSql(n.SchemaObject)
-                    Scope(al) = S.ColumnTypes(name, DbOf(n.SchemaObject))
-                    Return sql & If(n.Alias IsNot Nothing OrElse name <> al, " AS " & Session.Q(al), "")
+                    Scope(aliasName) = S.ColumnTypes(name, DbOf(n.SchemaObject))
+                    Return sql & If(n.Alias IsNot Nothing OrElse name <> aliasName, " AS " & Session.Q(aliasName), "")
                 Case TypeOf t Is QualifiedJoin
                     Dim j = CType(t, QualifiedJoin)
                     Dim kind = {"INNER", "LEFT", "RIGHT", "FULL"}(CInt(j.QualifiedJoinType))
@@ -199,7 +199,7 @@ Namespace SqlServerStandIn
         End Function
 
         ''' <summary>Puts a derived table's (or CTE's) columns and their types in scope, where its select list tells them.</summary>
-        Private Sub ScopeOf(al As String, q As QueryExpression, names As IList(Of Identifier))
+        Private Sub ScopeOf(aliasName As String, q As QueryExpression, names As IList(Of Identifier))
             Dim types = ResultTypes(q)
             If types Is Nothing Then Return
             Dim cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
@@ -208,13 +208,13 @@ Namespace SqlServerStandIn
                 Dim n = If(i < names.Count, names(i).Value, ElementName(CType(elements(i), SelectScalarExpression)))
                 If types(i) IsNot Nothing Then cols(n) = types(i)
             Next
-            Scope(al) = cols
+            Scope(aliasName) = cols
         End Sub
 
-        Private Function Derived(sql As String, cols As IList(Of Identifier), al As String) As String
-            If cols.Count = 0 Then Return "(" & sql & ") AS " & Session.Q(al)
+        Private Function Derived(sql As String, cols As IList(Of Identifier), aliasName As String) As String
+            If cols.Count = 0 Then Return "(" & sql & ") AS " & Session.Q(aliasName)
             Dim names = String.Join(", ", cols.Select(Function(c) Session.Q(c.Value)))
-            Return "(WITH ""__d""(" & names & ") AS (" & sql & ") SELECT * FROM ""__d"") AS " & Session.Q(al)
+            Return "(WITH ""__d""(" & names & ") AS (" & sql & ") SELECT * FROM ""__d"") AS " & Session.Q(aliasName)
         End Function
 
         ' ---- scalar expressions ----
@@ -323,7 +323,11 @@ Namespace SqlServerStandIn
         End Function
 
         Friend Function ConvertSql(value As ScalarExpression, dt As DataTypeReference, style As ScalarExpression) As String
-            Return Tsql(If(IsDate(TypeOfExpr(value)), "cvd", "cv"), {Expr(value), Session.Lit(TypeName(dt, True)), If(style Is Nothing, "0", Expr(style))})
+            Dim args = {Expr(value), Session.Lit(TypeName(dt, True)), If(style Is Nothing, "0", Expr(style))}
+            Dim source = TypeOfExpr(value)
+            ' Dates and decimals are kept as text and floats: read them as their type first (for styles and scale).
+            If IsDate(source) OrElse {"decimal", "numeric", "money", "smallmoney"}.Contains(BaseType(source)) Then Return Tsql("cvs", args.Concat({Session.Lit(source)}))
+            Return Tsql("cv", args)
         End Function
 
         ''' <summary>A declared type as text: "nvarchar(50)", "decimal(18,2)", "varchar(max)".</summary>
@@ -388,10 +392,14 @@ Namespace SqlServerStandIn
                      "QUOTENAME", "EOMONTH", "DATEFROMPARTS", "FLOOR", "CEILING", "POWER", "SQRT", "SQUARE", "SIGN", "CONCAT", "NEWID"
                     Return Tsql(name.ToLowerInvariant(), args)
                 Case "ROUND" : Return Tsql("round", args.Take(2))
-                Case "DB_NAME" : Return If(args.Count = 0, Param(S.Db), "(SELECT name FROM ""sys.databases"" WHERE database_id = " & args(0) & ")")
-                Case "DB_ID" : Return "(SELECT database_id FROM ""sys.databases"" WHERE name = " & If(args.Count = 0, Param(S.Db), args(0)) & ")"
-                Case "OBJECT_ID"
+                Case "DB_NAME"
+                    If args.Count = 0 Then Return Param(S.Db)
                     S.RefreshDatabasesView()
+                    Return "(SELECT name FROM ""sys.databases"" WHERE database_id = " & args(0) & ")"
+                Case "DB_ID"
+                    S.RefreshDatabasesView()
+                    Return "(SELECT database_id FROM ""sys.databases"" WHERE name = " & If(args.Count = 0, Param(S.Db), args(0)) & ")"
+                Case "OBJECT_ID"
                     Dim typeCond = If(args.Count > 1, " AND o.type = upper(" & args(1) & ")", "")
                     Return "CASE WHEN tsql('objname', " & args(0) & ") LIKE '#%' THEN (SELECT -rootpage FROM temp.sqlite_master WHERE name = tsql('objname', " & args(0) & ")) " &
                         "ELSE (SELECT o.id FROM main.__objects o WHERE o.name = tsql('objname', " & args(0) & ")" & typeCond & ") END"

@@ -98,7 +98,7 @@ Namespace SqlServerStandIn
                         Return Convert.ToDecimal(v) <> 0
                     Case "decimal", "numeric", "money", "smallmoney"
                         Dim d = If(TypeOf v Is String, Decimal.Parse(CStr(v).Trim(), NumberStyles.Float, Inv), Convert.ToDecimal(v))
-                        Return Math.Round(d, Scale(t), MidpointRounding.AwayFromZero)
+                        Return Decimal.Parse(Math.Round(d, Scale(t), MidpointRounding.AwayFromZero).ToString("F" & Scale(t), Inv), Inv)
                     Case "float" : Return If(TypeOf v Is String, Double.Parse(CStr(v), Inv), Convert.ToDouble(v))
                     Case "real" : Return If(TypeOf v Is String, Single.Parse(CStr(v), Inv), Convert.ToSingle(v))
                     Case "datetime", "date", "smalldatetime", "datetime2", "datetimeoffset"
@@ -272,10 +272,13 @@ Namespace SqlServerStandIn
                 Case "typeid", "maxlen", "precision", "scale", "basetype", "charlen" : Return TypeInfo(name, If(CStr(a(0)) = "INTEGER", "int", Canonical(CStr(a(0)))))
                 Case "concat" : Return String.Concat(a.Select(Function(x) If(x Is DBNull.Value, "", ToText(x))))
             End Select
-            If a.Any(Function(x) x Is DBNull.Value) AndAlso name <> "cv" AndAlso name <> "cvd" AndAlso name <> "isnumeric" AndAlso name <> "isdate" AndAlso name <> "charindex" Then Return DBNull.Value
+            If a.Any(Function(x) x Is DBNull.Value) AndAlso name <> "cv" AndAlso name <> "cvs" AndAlso name <> "isnumeric" AndAlso name <> "isdate" AndAlso name <> "charindex" Then Return DBNull.Value
             Select Case name
                 Case "cv" : Return Conv(a(0), CStr(a(1)), If(a.Length > 2, CInt(a(2)), 0), a.Length > 3)
-                Case "cvd" : Return Conv(If(a(0) Is DBNull.Value, a(0), AsDate(a(0))), CStr(a(1)), CInt(a(2)))
+                Case "cvs"
+                    Dim source = CStr(a(3))
+                    If BaseType(source).EndsWith("money") AndAlso IsString(CStr(a(1))) AndAlso CInt(a(2)) = 0 Then source = "decimal(19,2)"
+                    Return Conv(ToClr(a(0), source), CStr(a(1)), CInt(a(2)))
                 Case "add"
                     If TypeOf a(0) Is String OrElse TypeOf a(1) Is String Then
                         If TypeOf a(0) Is String AndAlso TypeOf a(1) Is String Then Return CStr(a(0)) & CStr(a(1))

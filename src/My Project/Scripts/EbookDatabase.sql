@@ -1,5 +1,6 @@
--- eBook (system) database: book registries and the tables their jobs use. One batch, no GO.
+-- eBook (system) database: book registries and the tables their jobs use. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateEbookDatabase and UpgradeEbookDatabase). One batch, no GO.
 
+IF OBJECT_ID('CONF_CTL_BLOQUE', 'U') IS NULL
 CREATE TABLE CONF_CTL_BLOQUE (
     BLOQID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     BLOQDS VARCHAR(100) NULL,
@@ -45,6 +46,7 @@ CREATE TABLE CONF_CTL_BLOQUE (
     DETAIL_TABLE_NAME VARCHAR(128) NULL
 );
 
+IF OBJECT_ID('eBOOK_DataDictionaryBooks', 'U') IS NULL
 CREATE TABLE eBOOK_DataDictionaryBooks (
     DdbId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     DdbName VARCHAR(100) NOT NULL,
@@ -52,33 +54,39 @@ CREATE TABLE eBOOK_DataDictionaryBooks (
     DdbDetailTableName VARCHAR(128) NULL
 );
 
+IF OBJECT_ID('CONF_CTL_DOCSTOFILL_BODY', 'U') IS NULL
 CREATE TABLE CONF_CTL_DOCSTOFILL_BODY (
     DOCCTRLID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     bookId INT NULL,
     DocStatus INT NULL
 );
 
+IF OBJECT_ID('CONF_CTL_DOCSTOFILL_VIEWS', 'U') IS NULL
 CREATE TABLE CONF_CTL_DOCSTOFILL_VIEWS (
     bookId INT NULL,
     isDeleted INT NOT NULL DEFAULT 0
 );
 
+IF OBJECT_ID('CONF_CTL_DOCSTOFILL_VIEWS_COLS_MAP', 'U') IS NULL
 CREATE TABLE CONF_CTL_DOCSTOFILL_VIEWS_COLS_MAP (
     bookId INT NULL,
     isDeleted INT NOT NULL DEFAULT 0
 );
 
+IF OBJECT_ID('INFO_RADICADO_MADRE', 'U') IS NULL
 CREATE TABLE INFO_RADICADO_MADRE (
     Radicado INT NULL,
     STATUS VARCHAR(2) NULL
 );
 
+IF OBJECT_ID('INFO_NEXOS', 'U') IS NULL
 CREATE TABLE INFO_NEXOS (
     IDDOCELEC INT NULL,
     IDNEXO INT NULL
 );
 
 -- Internal book iSemaphoreConfig (CLS_SemaphoreConfigDAL).
+IF OBJECT_ID('iSemaphoreConfig', 'U') IS NULL
 CREATE TABLE iSemaphoreConfig (
     id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     scode VARCHAR(50) NULL,
@@ -100,5 +108,6 @@ CREATE TABLE iSemaphoreConfig (
     HEADER_ERROR INT NOT NULL DEFAULT 0
 );
 
+IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
