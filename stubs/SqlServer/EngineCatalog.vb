@@ -5,7 +5,6 @@ Namespace SqlServerStandIn
     Friend Class ColumnInfo
         Public Name As String
         Public SqlType As String
-        Public NotNull As Boolean
         Public Identity As Boolean
     End Class
 
@@ -64,9 +63,9 @@ Namespace SqlServerStandIn
             Dim rows = Query("PRAGMA " & Q(db) & ".table_info(" & Q(name) & ")")
             If rows.Count = 0 AndAlso db = "main" Then rows = Query("PRAGMA temp.table_info(" & Q(name) & ")")
             Return rows.Select(Function(r) New ColumnInfo With {
-                .Name = CStr(r(1)), .NotNull = CLng(r(3)) <> 0 OrElse CLng(r(5)) <> 0,
+                .Name = CStr(r(1)),
                 .Identity = CStr(r(2)) = "INTEGER" AndAlso CLng(r(5)) <> 0,
-                .SqlType = If(CStr(r(2)) = "INTEGER", "int", Canonical(CStr(r(2))))}).ToList()
+                .SqlType = Canonical(CStr(r(2)))}).ToList()
         End Function
 
         Friend Function ColumnTypes(name As String, db As String) As Dictionary(Of String, String)
@@ -367,6 +366,9 @@ Namespace SqlServerStandIn
                 Case RestoreStatementKind.Database
                     Dim name = DbName(r.DatabaseName)
                     If name.Equals(Db, StringComparison.OrdinalIgnoreCase) Then Throw New SqlServerError(3101, "Exclusive access could not be obtained because the database is in use.")
+                    Dim targets = r.Options.OfType(Of MoveRestoreOption)().Select(Function(m) ToText(Eval(m.OSFileName))).ToList()
+                    Dim claimed = targets.GroupBy(Function(t) t, StringComparer.OrdinalIgnoreCase).FirstOrDefault(Function(g) g.Count() > 1)
+                    If claimed IsNot Nothing Then Throw New SqlServerError(3176, $"File '{claimed.Key}' is claimed by more than one file of the backup set. The WITH MOVE clause can be used to relocate one or more files.")
                     Dim existing = Eng.FindDatabase(name)
                     If existing IsNot Nothing Then
                         Detach(existing)

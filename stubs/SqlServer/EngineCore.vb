@@ -53,7 +53,7 @@ Namespace SqlServerStandIn
             Dim c As New SqliteConnection("Data Source=" & file & ";Version=3;Pooling=False")
             c.Open()
             Using cmd = c.CreateCommand()
-                cmd.CommandText = "PRAGMA busy_timeout=60000"
+                cmd.CommandText = "PRAGMA busy_timeout=20000" ' under SqlClient's 30 s command timeout: a lock wait ends as error 1222
                 cmd.ExecuteNonQuery()
             End Using
             Return c
@@ -168,7 +168,7 @@ Namespace SqlServerStandIn
 
         Public Function ExecuteProcedure(name As String, parameters As IList(Of SqlParam), sink As IResultSink) As Integer Implements ISqlSession.ExecuteProcedure
             Enter(sink)
-            Dim args = parameters.Select(Function(p) New ProcArg With {.Name = p.Name, .Value = If(p.Value, DBNull.Value), .IsOutput = p.IsOutput, .SqlType = p.SqlType}).ToList()
+            Dim args = parameters.Select(Function(p) New ProcArg With {.Name = p.Name, .Value = If(p.Value, DBNull.Value), .IsOutput = p.IsOutput}).ToList()
             Dim rc As Integer
             Try
                 rc = CallProcedure(name, args)
@@ -203,7 +203,13 @@ Namespace SqlServerStandIn
                     Catch ex As SqlServerError
                     End Try
                 Next
-                Run("BEGIN; UPDATE main.__objects SET id = id WHERE 0")
+                Run("BEGIN")
+                Try
+                    Run("UPDATE main.__objects SET id = id WHERE 0") ' takes this database's write lock now
+                Catch ex As SqlServerError
+                    Run("ROLLBACK")
+                    Throw
+                End Try
             End If
             TranCount += 1
         End Sub
@@ -236,6 +242,7 @@ Namespace SqlServerStandIn
         Private Function Command(sql As String, params As Dictionary(Of String, Object)) As SqliteCommand
             Dim cmd = Conn.CreateCommand()
             cmd.CommandText = sql
+            cmd.CommandTimeout = 0 ' SQLite's busy_timeout alone decides how long a lock is waited for
             If params IsNot Nothing Then
                 For Each kv In params
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, ToDb(kv.Value)))
@@ -269,7 +276,7 @@ Namespace SqlServerStandIn
                         If schema IsNot Nothing AndAlso schema.Rows(i)("BaseTableName") IsNot DBNull.Value AndAlso CStr(schema.Rows(i)("BaseTableName")) <> "" Then
                             Dim info = schema.Rows(i)
                             c.BaseTable = CStr(info("BaseTableName")) : c.BaseColumn = CStr(info("BaseColumnName"))
-                            c.IsKey = CBool(info("IsKey")) : c.IsIdentity = CBool(info("IsAutoIncrement")) : c.Nullable = CBool(info("AllowDBNull"))
+                            c.IsKey = CBool(info("IsKey")) : c.IsIdentity = CBool(info("IsAutoIncrement"))
                         End If
                         cols?.Add(c)
                     Next
@@ -334,6 +341,7 @@ Namespace SqlServerStandIn
             End If
             If m.Contains("already exists") Then Return New SqlServerError(2714, $"There is already an object named '{m.Split(" "c)(1).Trim(""""c, "`"c)}' in the database.")
             If m.Contains("values were supplied") OrElse m.Contains("values for") Then Return New SqlServerError(213, "Column name or number of supplied values does not match table definition.")
+            If m.Contains("database is locked") Then Return New SqlServerError(1222, "Lock request time out period exceeded.")
             If m.Contains("syntax error") Then Return New SqlServerError(102, "Incorrect syntax: " & m, 15)
             Return New SqlServerError(40000, "stand-in: " & m)
         End Function

@@ -56,7 +56,6 @@ Namespace SqlServerStandIn
                 Case "@@SPID" : Return 51
                 Case "@@VERSION" : Return "Stand-in for Microsoft SQL Server (T-SQL on SQLite) - not the real product"
                 Case "@@SERVERNAME", "@@SERVICENAME" : Return "STANDIN"
-                Case "@@FETCH_STATUS" : Return -1
             End Select
             Throw Translator.Unsupported(name)
         End Function
@@ -746,6 +745,9 @@ Namespace SqlServerStandIn
 
         ' ---- triggers (AFTER, with inserted/deleted as temp tables) ----
 
+        ''' <summary>Set while a trigger runs: triggers don't fire from inside one (no nested or recursive triggers).</summary>
+        Private inTrigger As Boolean
+
         Private Class Snapshot
             Public Triggers As List(Of TriggerStatementBody)
             Public MaxRowid As Long
@@ -753,7 +755,7 @@ Namespace SqlServerStandIn
 
         ''' <summary>Before a DML statement on a table with triggers: keeps what the trigger will need (deleted rows, last rowid).</summary>
         Private Function TriggerSnapshot(name As String, db As String, action As String, Optional rowsSql As String = Nothing, Optional params As Dictionary(Of String, Object) = Nothing) As Snapshot
-            If db <> "main" Then Return Nothing
+            If db <> "main" OrElse inTrigger Then Return Nothing
             Dim defs = Query("SELECT definition FROM main.__objects WHERE type = 'TR' AND parent = @t", New Dictionary(Of String, Object) From {{"@t", name}})
             Dim kind = If(action = "insert", TriggerActionType.Insert, If(action = "update", TriggerActionType.Update, TriggerActionType.Delete))
             Dim trig = defs.Select(Function(r) CType(Parse(CStr(r(0))).Batches(0).Statements(0), TriggerStatementBody)).
@@ -777,6 +779,7 @@ Namespace SqlServerStandIn
             If snap Is Nothing Then Return
             CopyRows("inserted", name, If(action = "insert", "rowid > " & snap.MaxRowid, If(action = "update", "rowid IN (SELECT __rid FROM temp.__affected)", "0")))
             Dim savedVars = Vars, savedCount = RowCount, savedNoCount = NoCount
+            inTrigger = True
             Try
                 For Each t In snap.Triggers
                     Vars = New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
@@ -786,6 +789,7 @@ Namespace SqlServerStandIn
                 Vars = savedVars
                 RowCount = savedCount
                 NoCount = savedNoCount
+                inTrigger = False
                 Run("DROP TABLE IF EXISTS temp.inserted; DROP TABLE IF EXISTS temp.deleted; DROP TABLE IF EXISTS temp.__affected")
             End Try
         End Sub

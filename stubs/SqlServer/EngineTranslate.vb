@@ -52,10 +52,12 @@ Namespace SqlServerStandIn
         Friend Function TableSql(n As SchemaObjectName) As String
             Dim name = ObjName(n)
             Dim low = name.ToLowerInvariant()
-            If low = "sys.databases" OrElse low = "sysdatabases" Then S.RefreshDatabasesView()
+            Dim server = low = "sys.databases" OrElse low = "sysdatabases"
+            If server Then S.RefreshDatabasesView()
             Dim db = DbOf(n)
             Dim catalog = low.StartsWith("sys.") OrElse low.StartsWith("information_schema.") OrElse {"sysobjects", "syscolumns", "sysdatabases", "inserted", "deleted"}.Contains(low)
-            If db = "main" AndAlso catalog Then Return Session.Q(name)
+            If catalog AndAlso (db = "main" OrElse server) Then Return Session.Q(name)
+            If catalog Then Throw Unsupported("the catalog of another database")
             Return Session.Qualified(db, name)
         End Function
 
@@ -95,7 +97,7 @@ Namespace SqlServerStandIn
             If q.OrderByClause IsNot Nothing Then sql &= OrderSql(q.OrderByClause)
             Dim spec = TryCast(q, QuerySpecification)
             If spec?.TopRowFilter IsNot Nothing Then
-                If spec.TopRowFilter.Percent Then Throw Unsupported("TOP PERCENT")
+                If spec.TopRowFilter.Percent OrElse spec.TopRowFilter.WithTies Then Throw Unsupported("TOP PERCENT / WITH TIES")
                 sql &= " LIMIT " & Expr(spec.TopRowFilter.Expression)
             End If
             If q.OffsetClause IsNot Nothing Then sql &= " LIMIT " & Expr(q.OffsetClause.FetchExpression) & " OFFSET " & Expr(q.OffsetClause.OffsetExpression)
@@ -447,6 +449,10 @@ Namespace SqlServerStandIn
                     Return Expr(n.Expression) & If(n.IsNot, " IS NOT NULL", " IS NULL")
                 Case TypeOf b Is LikePredicate
                     Dim l = CType(b, LikePredicate)
+                    Dim pattern = TryCast(l.SecondExpression, StringLiteral)
+                    If pattern Is Nothing OrElse pattern.Value.Contains("[") Then ' T-SQL's [a-z] classes: SQLite's LIKE has none
+                        Return If(l.NotDefined, "NOT ", "") & Tsql("like", {Expr(l.FirstExpression), Expr(l.SecondExpression), If(l.EscapeExpression Is Nothing, "NULL", Expr(l.EscapeExpression))})
+                    End If
                     Return Expr(l.FirstExpression) & If(l.NotDefined, " NOT LIKE ", " LIKE ") & Expr(l.SecondExpression) &
                         If(l.EscapeExpression Is Nothing, "", " ESCAPE " & Expr(l.EscapeExpression))
                 Case TypeOf b Is InPredicate

@@ -232,7 +232,7 @@ Namespace SqlServerStandIn
                 Case "month", "mm", "m" : Return (b.Year - a.Year) * 12 + b.Month - a.Month
                 Case "day", "dd", "d", "dayofyear", "dy", "y" : Return CLng((b.Date - a.Date).TotalDays)
                 Case "week", "wk", "ww" : Return CLng((b.Date.AddDays(-CInt(b.DayOfWeek)) - a.Date.AddDays(-CInt(a.DayOfWeek))).TotalDays) \ 7
-                Case "hour", "hh" : Return CLng(Math.Floor((b.Ticks \ TimeSpan.TicksPerHour) - (a.Ticks \ TimeSpan.TicksPerHour)))
+                Case "hour", "hh" : Return b.Ticks \ TimeSpan.TicksPerHour - a.Ticks \ TimeSpan.TicksPerHour
                 Case "minute", "mi", "n" : Return b.Ticks \ TimeSpan.TicksPerMinute - a.Ticks \ TimeSpan.TicksPerMinute
                 Case "second", "ss", "s" : Return b.Ticks \ TimeSpan.TicksPerSecond - a.Ticks \ TimeSpan.TicksPerSecond
                 Case "millisecond", "ms" : Return b.Ticks \ TimeSpan.TicksPerMillisecond - a.Ticks \ TimeSpan.TicksPerMillisecond
@@ -270,9 +270,13 @@ Namespace SqlServerStandIn
                     Dim schema = If(parts.Length > 1, parts(parts.Length - 2), "")
                     Return If(schema = "" OrElse schema.Equals("dbo", StringComparison.OrdinalIgnoreCase) OrElse parts.Last().StartsWith("#"), parts.Last(), schema & "." & parts.Last())
                 Case "typeid", "maxlen", "precision", "scale", "basetype", "charlen" : Return TypeInfo(name, If(CStr(a(0)) = "INTEGER", "int", Canonical(CStr(a(0)))))
+                Case "like"
+                    If a(0) Is DBNull.Value OrElse a(1) Is DBNull.Value Then Return DBNull.Value
+                    Return If(Text.RegularExpressions.Regex.IsMatch(ToText(a(0)), LikeRegex(ToText(a(1)), If(a(2) Is DBNull.Value, Nothing, ToText(a(2)))),
+                                                                    Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline), 1L, 0L)
                 Case "concat" : Return String.Concat(a.Select(Function(x) If(x Is DBNull.Value, "", ToText(x))))
             End Select
-            If a.Any(Function(x) x Is DBNull.Value) AndAlso name <> "cv" AndAlso name <> "cvs" AndAlso name <> "isnumeric" AndAlso name <> "isdate" AndAlso name <> "charindex" Then Return DBNull.Value
+            If a.Any(Function(x) x Is DBNull.Value) AndAlso name <> "cv" AndAlso name <> "cvs" AndAlso name <> "like" AndAlso name <> "isnumeric" AndAlso name <> "isdate" AndAlso name <> "charindex" Then Return DBNull.Value
             Select Case name
                 Case "cv" : Return Conv(a(0), CStr(a(1)), If(a.Length > 2, CInt(a(2)), 0), a.Length > 3)
                 Case "cvs"
@@ -345,6 +349,32 @@ Namespace SqlServerStandIn
                 Case "sign" : Return CLng(Math.Sign(Convert.ToDouble(a(0))))
             End Select
             Throw New SqlServerError(195, $"'{name}' is not a recognized built-in function name.")
+        End Function
+
+        ''' <summary>A LIKE pattern (%, _, [a-z], [^a]) as a regular expression.</summary>
+        Private Shared Function LikeRegex(pattern As String, escape As String) As String
+            Dim sb As New StringBuilder("^")
+            Dim i = 0
+            While i < pattern.Length
+                Dim c = pattern(i)
+                If escape IsNot Nothing AndAlso c = escape(0) AndAlso i + 1 < pattern.Length Then
+                    i += 1
+                    sb.Append(Text.RegularExpressions.Regex.Escape(pattern(i).ToString()))
+                ElseIf c = "%"c Then
+                    sb.Append(".*")
+                ElseIf c = "_"c Then
+                    sb.Append(".")
+                ElseIf c = "["c AndAlso pattern.IndexOf("]"c, i + 1) > i Then
+                    Dim close = pattern.IndexOf("]"c, i + 1)
+                    Dim body = pattern.Substring(i + 1, close - i - 1)
+                    sb.Append("[" & If(body.StartsWith("^"), "^" & body.Substring(1).Replace("\", "\\"), body.Replace("\", "\\")) & "]")
+                    i = close
+                Else
+                    sb.Append(Text.RegularExpressions.Regex.Escape(c.ToString()))
+                End If
+                i += 1
+            End While
+            Return sb.Append("$").ToString()
         End Function
 
         ''' <summary>What the catalog views tell of a declared type.</summary>
