@@ -1,10 +1,3 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL
-Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.InternalBooks
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
-Imports LORVAVEX.PROCNASA
-Imports LORVAVEX.PROCNASA.DataAccess
-
 ''' <summary>
 ''' The start of the library: points GLOBAL.CONFIG at the server named in App.config, makes the databases
 ''' with the library's own scripts where they are missing, and calls a few jobs.

@@ -1,9 +1,3 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL
-Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
-Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.InternalBooks
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
-
 ''' <summary>The book master (EB-4, EB-15 … EB-17) and an internal book saved through the book layer (IB-60).</summary>
 <Collection("server")>
 Public Class BookTests

@@ -1,11 +1,3 @@
-Imports System.Collections
-Imports System.Data.SqlClient
-Imports System.IO
-Imports LORVAVEX.MINETRA.CoreFoundation
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL
-Imports LORVAVEX.PROCNASA.DataAccess
-
 ''' <summary>ROOT-1 and the Common jobs (COM-3 … COM-7) against the SQL Server stand-in.</summary>
 <Collection("server")>
 Public Class CommonTests
@@ -91,12 +83,12 @@ Public Class CommonTests
     <Fact>
     Public Sub FunctionsFillTablesWithProgress()
         Dim Value, Maximum As Integer
-        Dim Table = Functions.GetDataTable(New List(Of String) From {"Name", "Kind"}, "Items", "Kind = 1", Cnn, Value, Maximum)
+        Dim Table = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable(New List(Of String) From {"Name", "Kind"}, "Items", "Kind = 1", Cnn, Value, Maximum)
         Assert.Equal({2, 2, 2}, {Table.Rows.Count, Value, Maximum})
         Assert.Equal(2, Table.Columns.Count)
-        Table = Functions.GetDataTable(Nothing, "Items", Nothing, Cnn, Value, Maximum)
+        Table = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable(Nothing, "Items", Nothing, Cnn, Value, Maximum)
         Assert.Equal({3, 3, 4}, {Value, Maximum, Table.Columns.Count})
-        Assert.Equal(GetType(Integer), Functions.GetDataTable("SELECT Id FROM Items", Cnn).Columns("Id").DataType)
-        Assert.Throws(Of Exception)(Function() Functions.GetDataTable("", Cnn))
+        Assert.Equal(GetType(Integer), LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Id FROM Items", Cnn).Columns("Id").DataType)
+        Assert.Throws(Of Exception)(Function() LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("", Cnn))
     End Sub
 End Class

@@ -1,6 +1,3 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL
-
 ''' <summary>CHK-3 and CHK-8: a project database made and upgraded with the library's own scripts.</summary>
 <Collection("server")>
 Public Class ProjectTests

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer
-Imports LORVAVEX.PROCNASA
-Imports LORVAVEX.PROCNASA.DataAccess
-
 ''' <summary>
 ''' Starts the SQL Server stand-in inside the test process, on a free loopback port with a fresh data
 ''' folder, makes the four databases with the library's own scripts, as the maker's programs do, and points

@@ -1,5 +1,4 @@
 ' Stand-in for the maker's framework LORVAVEX.PROCNASA (not the real one): encryption, files, event log and images.
-Imports System.Security.Cryptography
 
 Namespace LORVAVEX.PROCNASA.BusinessLayer
 

@@ -1,5 +1,4 @@
 ' Part of a stand-in for Microsoft SQL Server: runs the host as a program (mono SqlServer.exe <port> <dataFolder> <login> <password>).
-Imports System.Threading
 
 Module Program
     Sub Main(args As String())

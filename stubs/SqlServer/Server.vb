@@ -1,7 +1,4 @@
 ' Part of a stand-in for Microsoft SQL Server: the TCP host on 127.0.0.1, one thread per client connection.
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
 
 Namespace SqlServerStandIn
 

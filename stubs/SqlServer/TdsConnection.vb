@@ -1,7 +1,4 @@
 ' Part of a stand-in for Microsoft SQL Server: one client connection speaking TDS 7.4 (pre-login, login, batches, RPC, transactions).
-Imports System.IO
-Imports System.Net.Sockets
-Imports System.Text.RegularExpressions
 
 Namespace SqlServerStandIn
 

@@ -1,5 +1,4 @@
 ' Part of a stand-in for Microsoft SQL Server: TDS data types (MS-TDS 2.2.5), their TYPE_INFO and values.
-Imports System.Globalization
 
 Namespace SqlServerStandIn
 

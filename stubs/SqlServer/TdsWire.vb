@@ -1,5 +1,4 @@
 ' Part of a stand-in for Microsoft SQL Server: TDS packets (MS-TDS 2.2.3), read into messages and written in packets.
-Imports System.IO
 
 Namespace SqlServerStandIn
 

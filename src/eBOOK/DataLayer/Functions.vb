@@ -1,7 +1,3 @@
-Imports System.Data.SqlClient
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
-Imports LORVAVEX.PROCNASA.DataAccess
-
 Namespace eBOOK.DataLayer
 
     ''' <summary>
@@ -30,13 +26,13 @@ Namespace eBOOK.DataLayer
         ''' <summary>
         ''' Inserts one record (and its detail rows) into the book (a name or an id) and returns the new id.
         ''' </summary>
-        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of CLS_FieldValues), ByVal Details As List(Of List(Of CLS_FieldValues)), Optional ByVal ConnectionString As String = Nothing) As Integer
+        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), Optional ByVal ConnectionString As String = Nothing) As Integer
             ConnectionString = Connection(ConnectionString)
             Dim Table As String = HeaderTable(Book, ConnectionString)
-            Using Command As New SqlCommand
+            Using Command As New SqlClient.SqlCommand
                 Dim Sql As String = InsertScript(Table, Fields, Nothing, Command) & " DECLARE @Id INT = SCOPE_IDENTITY();"
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString) & " SELECT @Id"
-                Return CInt(SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
             End Using
         End Function
 
@@ -44,19 +40,19 @@ Namespace eBOOK.DataLayer
         ''' Updates the record whose key (the table's identity column) is Id and replaces its detail rows
         ''' when some are given. A field naming the key is not written. Returns the rows updated.
         ''' </summary>
-        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of CLS_FieldValues), ByVal Details As List(Of List(Of CLS_FieldValues)), ByVal Id As Long, Optional ByVal ConnectionString As String = Nothing) As Integer
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Id As Long, Optional ByVal ConnectionString As String = Nothing) As Integer
             ConnectionString = Connection(ConnectionString)
             Dim Table As String = HeaderTable(Book, ConnectionString)
             Dim Key As String = KeyColumn(Table, ConnectionString)
-            Using Command As New SqlCommand
+            Using Command As New SqlClient.SqlCommand
                 Dim Sets As New List(Of String)
-                For Each Field As CLS_FieldValues In Fields
+                For Each Field As Common.DataLayer.CLS_FieldValues In Fields
                     If String.Compare(Field.Field, Key, True) <> 0 Then Sets.Add(String.Format("[{0}] = {1}", Field.Field, Parameter(Command, Field)))
                 Next
                 Command.Parameters.AddWithValue("@Id", Id)
                 Dim Sql As String = String.Format("UPDATE {0} SET {1} WHERE [{2}] = @Id; DECLARE @Rows INT = @@ROWCOUNT;", Table, String.Join(", ", Sets), Key)
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString) & " SELECT @Rows"
-                Return CInt(SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
             End Using
         End Function
 
@@ -67,9 +63,9 @@ Namespace eBOOK.DataLayer
         Private Function BookTable(ByVal Book As Object, ByVal Column As String, ByVal DictionaryColumn As String, ByVal ConnectionString As String) As String
             Dim Sql As String = String.Format("SELECT TOP 1 {0} FROM CONF_CTL_BLOQUE WHERE {1} = @Book", Column, If(TypeOf Book Is String, "BLOQDS", "BLOQID"))
             If TypeOf Book Is String Then Sql = String.Format("SELECT COALESCE(({0}), (SELECT TOP 1 {1} FROM eBOOK_DataDictionaryBooks WHERE DdbName = @Book))", Sql, DictionaryColumn)
-            Using Command As New SqlCommand(Sql)
+            Using Command As New SqlClient.SqlCommand(Sql)
                 Command.Parameters.AddWithValue("@Book", Book)
-                Return Convert.ToString(SqlHelper.ExecuteScalar(Command, Connection(ConnectionString))).Trim
+                Return Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, Connection(ConnectionString))).Trim
             End Using
         End Function
 
@@ -80,9 +76,9 @@ Namespace eBOOK.DataLayer
         End Function
 
         Private Function KeyColumn(ByVal Table As String, ByVal ConnectionString As String) As String
-            Using Command As New SqlCommand("SELECT name FROM sys.columns WHERE object_id = OBJECT_ID(@Table) AND is_identity = 1")
+            Using Command As New SqlClient.SqlCommand("SELECT name FROM sys.columns WHERE object_id = OBJECT_ID(@Table) AND is_identity = 1")
                 Command.Parameters.AddWithValue("@Table", Table)
-                Dim Key As String = Convert.ToString(SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Dim Key As String = Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
                 If String.IsNullOrEmpty(Key) Then Throw New Exception(String.Format("La tabla {0} no tiene columna identidad", Table))
                 Return Key
             End Using
@@ -92,26 +88,26 @@ Namespace eBOOK.DataLayer
         ''' Detail rows carry the header id (@Id) in the column named like the header's key; the old
         ''' rows of that header are deleted first. Empty when no details are given.
         ''' </summary>
-        Private Function DetailScript(ByVal Book As Object, ByVal Table As String, ByVal Details As List(Of List(Of CLS_FieldValues)), ByVal Command As SqlCommand, ByVal ConnectionString As String) As String
+        Private Function DetailScript(ByVal Book As Object, ByVal Table As String, ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Command As SqlClient.SqlCommand, ByVal ConnectionString As String) As String
             If Details Is Nothing OrElse Details.Count = 0 Then Return String.Empty
             Dim DetailTable As String = GetDetailTableName(Book, ConnectionString)
             If String.IsNullOrEmpty(DetailTable) Then Throw New Exception(String.Format("No se encontró la tabla de detalle del libro {0}", Book))
             Dim Key As String = KeyColumn(Table, ConnectionString)
             Dim Sql As String = String.Format(" DELETE FROM {0} WHERE [{1}] = @Id;", DetailTable, Key)
-            For Each Detail As List(Of CLS_FieldValues) In Details
+            For Each Detail As List(Of Common.DataLayer.CLS_FieldValues) In Details
                 Sql &= " " & InsertScript(DetailTable, Detail, Key, Command)
             Next
             Return Sql
         End Function
 
-        Private Function InsertScript(ByVal Table As String, ByVal Fields As List(Of CLS_FieldValues), ByVal Key As String, ByVal Command As SqlCommand) As String
+        Private Function InsertScript(ByVal Table As String, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Key As String, ByVal Command As SqlClient.SqlCommand) As String
             Dim Columns As New List(Of String)
             Dim Values As New List(Of String)
             If Key IsNot Nothing Then
                 Columns.Add("[" & Key & "]")
                 Values.Add("@Id")
             End If
-            For Each Field As CLS_FieldValues In Fields
+            For Each Field As Common.DataLayer.CLS_FieldValues In Fields
                 Columns.Add("[" & Field.Field & "]")
                 Values.Add(Parameter(Command, Field))
             Next
@@ -122,7 +118,7 @@ Namespace eBOOK.DataLayer
         ''' Adds the field's value as a parameter and returns its name. Nothing, DBNull and a blank number
         ''' are sent as NULL.
         ''' </summary>
-        Private Function Parameter(ByVal Command As SqlCommand, ByVal Field As CLS_FieldValues) As String
+        Private Function Parameter(ByVal Command As SqlClient.SqlCommand, ByVal Field As Common.DataLayer.CLS_FieldValues) As String
             Dim Name As String = "@p" & Command.Parameters.Count
             Dim Value As Object = Field.Value
             If Value Is Nothing OrElse IsDBNull(Value) OrElse (Field.FieldType = FieldType.Numero AndAlso CStr(Value).Trim = String.Empty) Then
