@@ -143,7 +143,8 @@ Namespace SqlServerStandIn
                 Dim d As DateTime
                 If DateTime.TryParseExact(s, {f, f & " HH:mm:ss", f & " HH:mm"}, Inv, DateTimeStyles.None, d) Then Return d
             End If
-            If s.Length = 8 AndAlso s.All(AddressOf Char.IsDigit) Then Return DateTime.ParseExact(s, "yyyyMMdd", Inv)
+            Dim unseparated As DateTime
+            If DateTime.TryParseExact(s, {"yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff"}, Inv, DateTimeStyles.None, unseparated) Then Return unseparated
             Return DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces)
         End Function
 
