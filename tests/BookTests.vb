@@ -102,4 +102,21 @@ Public Class BookTests
         Assert.Null(Semaphores.GetEntityObject(Config.Id))
         Assert.Throws(Of Exception)(Function() Semaphores.Insert(Nothing))
     End Sub
+
+    <Fact>
+    Public Sub BookLayerFindsInternalBooksAndWritesTheirRecords()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE NotesHdr (NoteId INT IDENTITY(1,1) PRIMARY KEY, Code NVARCHAR(10), Amount DECIMAL(18,2) NULL); " &
+                                             "CREATE TABLE NotesDet (NoteId INT, Line NVARCHAR(10)); " &
+                                             "INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('Notes_Sist', 'NotesHdr', 'NotesDet')", Cnn)
+        Dim Lines = New List(Of List(Of CLS_FieldValues)) From {New List(Of CLS_FieldValues) From {New CLS_FieldValues("Line", "a", FieldType.Texto)},
+                                                                 New List(Of CLS_FieldValues) From {New CLS_FieldValues("Line", "b", FieldType.Texto)}}
+        Dim Id = Functions.InsertinBook("Notes_Sist", New List(Of CLS_FieldValues) From {New CLS_FieldValues("Code", "O'1", FieldType.Clave), New CLS_FieldValues("Amount", " ", FieldType.Numero)}, Lines)
+        Assert.Equal(CObj(DBNull.Value), SQLDisconectedSchema.ExecuteScalar("SELECT Amount FROM NotesHdr WHERE Code = 'O''1' AND NoteId = " & Id, Cnn))
+        Assert.Equal(1, Functions.UpdateinBook("Notes_Sist", New List(Of CLS_FieldValues) From {New CLS_FieldValues("NoteId", "99", FieldType.Numero), New CLS_FieldValues("Amount", "2.5", FieldType.Numero)}, Lines.Take(1).ToList(), Id))
+        Assert.Equal(CObj(2.5D), SQLDisconectedSchema.ExecuteScalar("SELECT Amount FROM NotesHdr WHERE NoteId = " & Id, Cnn))
+        Assert.Equal(CObj("a"), SQLDisconectedSchema.ExecuteScalar("SELECT MAX(Line) FROM NotesDet WHERE NoteId = " & Id & " HAVING COUNT(*) = 1", Cnn))
+        Assert.Equal("iSemaphoreConfig", Functions.GetHeaderTableName(New CLS_Conf_Bloq().GetBookId("iSemaphoreConfig")))
+        Assert.Equal("", Functions.GetHeaderTableName("NoSuchBook"))
+        Assert.Throws(Of Exception)(Function() Functions.InsertinBook("NoSuchBook", New List(Of CLS_FieldValues), Nothing))
+    End Sub
 End Class
