@@ -151,6 +151,10 @@ Namespace SqlServerStandIn
             If Not temp Then Register(name, "U")
         End Sub
 
+        Private Shared ReadOnly DropKinds As New Dictionary(Of Type, String()) From {
+            {GetType(DropTableStatement), {"TABLE", "'U'"}}, {GetType(DropViewStatement), {"VIEW", "'V'"}}, {GetType(DropProcedureStatement), {"PROCEDURE", "'P'"}},
+            {GetType(DropFunctionStatement), {"FUNCTION", "'FN','IF','TF'"}}, {GetType(DropTriggerStatement), {"TRIGGER", "'TR'"}}}
+
         Private Sub DropObjects(names As IEnumerable(Of SchemaObjectName), ifExists As Boolean, kind As String, types As String)
             For Each n In names
                 Dim name = Translator.ObjName(n)
@@ -214,21 +218,9 @@ Namespace SqlServerStandIn
                     Run($"ALTER TABLE {name} RENAME COLUMN {Q(col)} TO {Q(col & "__old")}; ALTER TABLE {name} ADD COLUMN {Q(col)} {t.Replace("(max)", "(-1)")}{If(IsString(t), " COLLATE NOCASE", "")};" &
                         $"UPDATE {name} SET {Q(col)} = tsql('cv', {Q(col & "__old")}, {Lit(t)}); ALTER TABLE {name} DROP COLUMN {Q(col & "__old")}")
                 Case TypeOf st Is AlterTableStatement, TypeOf st Is AlterIndexStatement
-                Case TypeOf st Is DropTableStatement
-                    Dim d = CType(st, DropTableStatement)
-                    DropObjects(d.Objects, d.IsIfExists, "TABLE", "'U'")
-                Case TypeOf st Is DropViewStatement
-                    Dim d = CType(st, DropViewStatement)
-                    DropObjects(d.Objects, d.IsIfExists, "VIEW", "'V'")
-                Case TypeOf st Is DropProcedureStatement
-                    Dim d = CType(st, DropProcedureStatement)
-                    DropObjects(d.Objects, d.IsIfExists, "PROCEDURE", "'P'")
-                Case TypeOf st Is DropFunctionStatement
-                    Dim d = CType(st, DropFunctionStatement)
-                    DropObjects(d.Objects, d.IsIfExists, "FUNCTION", "'FN','IF','TF'")
-                Case TypeOf st Is DropTriggerStatement
-                    Dim d = CType(st, DropTriggerStatement)
-                    DropObjects(d.Objects, d.IsIfExists, "TRIGGER", "'TR'")
+                Case DropKinds.ContainsKey(st.GetType())
+                    Dim d = CType(st, DropObjectsStatement), kind = DropKinds(st.GetType())
+                    DropObjects(d.Objects, d.IsIfExists, kind(0), kind(1))
                 Case TypeOf st Is ViewStatementBody
                     Dim v = CType(st, ViewStatementBody)
                     Dim name = Translator.ObjName(v.SchemaObjectName)
