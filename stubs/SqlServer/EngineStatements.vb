@@ -16,6 +16,8 @@ Namespace SqlServerStandIn
             Dim errors As IList(Of ParseError) = Nothing
             Dim script = CType(New TSql150Parser(True).Parse(New StringReader(sql), errors), TSqlScript)
             If errors.Count > 0 Then Throw New SqlServerError(102, errors(0).Message, 15)
+            ' GO is a client's batch separator, not T-SQL: SQL Server refuses it inside a batch.
+            If script.Batches.Count > 1 Then Throw New SqlServerError(102, "Incorrect syntax near 'GO'.", 15)
             SyncLock parsed
                 If parsed.Count > 500 Then parsed.Clear()
                 parsed(sql) = script
