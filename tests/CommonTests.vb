@@ -67,6 +67,9 @@ Public Class CommonTests
         Assert.Equal(0, Schema.Rows.Count)
         Assert.Equal({"Id", "Name", "Price", "Kind"}, Schema.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal("Items", Schema.TableName)
+        Dim Transaction As New CLS_SqlCommandWithTransaction(Cnn)
+        Assert.Equal(4, SQLFunctions.GetSchemaColumnTable("Items", Transaction).Columns.Count)
+        Transaction.RollBackTransaction()
     End Sub
 
     <Fact>
