@@ -51,7 +51,7 @@ Namespace eBOOK.DataLayer
                 Next
                 Command.Parameters.AddWithValue("@Id", Id)
                 Dim Sql As String = String.Format("UPDATE {0} SET {1} WHERE [{2}] = @Id; DECLARE @Rows INT = @@ROWCOUNT;", Table, String.Join(", ", Sets), Key)
-                Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString) & " SELECT @Rows"
+                Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString, Key) & " SELECT @Rows"
                 Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
             End Using
         End Function
@@ -88,11 +88,11 @@ Namespace eBOOK.DataLayer
         ''' Detail rows carry the header id (@Id) in the column named like the header's key; the old
         ''' rows of that header are deleted first. Empty when no details are given.
         ''' </summary>
-        Private Function DetailScript(ByVal Book As Object, ByVal Table As String, ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Command As SqlClient.SqlCommand, ByVal ConnectionString As String) As String
+        Private Function DetailScript(ByVal Book As Object, ByVal Table As String, ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Command As SqlClient.SqlCommand, ByVal ConnectionString As String, Optional ByVal Key As String = Nothing) As String
             If Details Is Nothing OrElse Details.Count = 0 Then Return String.Empty
             Dim DetailTable As String = GetDetailTableName(Book, ConnectionString)
             If String.IsNullOrEmpty(DetailTable) Then Throw New Exception(String.Format("No se encontró la tabla de detalle del libro {0}", Book))
-            Dim Key As String = KeyColumn(Table, ConnectionString)
+            If Key Is Nothing Then Key = KeyColumn(Table, ConnectionString)
             Dim Sql As String = String.Format(" DELETE FROM {0} WHERE [{1}] = @Id;", DetailTable, Key)
             For Each Detail As List(Of Common.DataLayer.CLS_FieldValues) In Details
                 Sql &= " " & InsertScript(DetailTable, Detail, Key, Command)
