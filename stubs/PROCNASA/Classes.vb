@@ -9,9 +9,12 @@ Namespace LORVAVEX.PROCNASA.Classes
         Public Property Iniciales As String
         Public Property GroupsInfo As New List(Of CLS_GROUP)
 
-        ' The users and groups tables of the Minetra database have no known schema yet.
+        ' Runs the query on the Minetra database and fills the user from its first row (ADM_USUARIOS: ID, CLOGIN, CNOMBRE, CINICIALES), or returns Nothing.
         Public Shared Function GetUsuarioDbMinetra_(ByVal Query As String) As CLS_USUARIO
-            Throw New NotImplementedException("CLS_USUARIO.GetUsuarioDbMinetra_: the Minetra users table has no schema in this stand-in yet")
+            Dim Table = DataAccess.SqlHelper.ExecuteDatatable(Query, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+            If Table.Rows.Count = 0 Then Return Nothing
+            Dim Row = Table.Rows(0)
+            Return New CLS_USUARIO With {.ID = CInt(Row("ID")), .Login = Row("CLOGIN").ToString, .Nombre = Row("CNOMBRE").ToString, .Iniciales = Row("CINICIALES").ToString}
         End Function
 
         Public Shared Function GetUsuaurioByIniciales_(ByVal Iniciales As String) As CLS_USUARIO
@@ -24,8 +27,11 @@ Namespace LORVAVEX.PROCNASA.Classes
 
         Public Property Clave As String
 
+        ' Runs the query on the Minetra database and fills the group from its first row (ADM_GRUPOS: Codigo), or returns Nothing.
         Public Shared Function GetGroupDbMinetra(ByVal Query As String) As CLS_GROUP
-            Throw New NotImplementedException("CLS_GROUP.GetGroupDbMinetra: the Minetra groups table has no schema in this stand-in yet")
+            Dim Table = DataAccess.SqlHelper.ExecuteDatatable(Query, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+            If Table.Rows.Count = 0 Then Return Nothing
+            Return New CLS_GROUP With {.Clave = Table.Rows(0)("Codigo").ToString}
         End Function
 
     End Class

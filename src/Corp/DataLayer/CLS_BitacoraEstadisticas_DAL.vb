@@ -20,9 +20,9 @@ Namespace Corp.DataLayer
 									 ByVal formName As String, ByVal element As CLS_OptionTypeInfo.eMinetraElement, ByVal ProjectId As Integer, ByVal Version As String, ByVal License As String) As Integer
 			Try
 				If [GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.TRUE Then
-					Dim sqlquery = New StringBuilder("INSERT INTO BITA (UserId, Log_Date, LogType, LogMessage, StationName, Satelite_Product, Form_Name, Initials, Element, ProjectId, Version, User_Name, Enviado)")
+					Dim sqlquery = New StringBuilder("INSERT INTO BITA (UserId, Log_Date, LogType, LogMessage, StationName, Satelite_Product, Form_Name, Initials, Element, ProjectId, Version, User_Name, Enviado, License)")
 					sqlquery.AppendLine()
-					sqlquery.AppendFormat("VALUES ({0},'{1}',{2},'{3}','{4}','{5}','{6}','{7}',{8},{9}, '{10}', '{11}',0)",
+					sqlquery.AppendFormat("VALUES ({0},'{1}',{2},'{3}','{4}','{5}','{6}','{7}',{8},{9}, '{10}', '{11}',0,'{12}')",
 										  User.ID, Now.ToShortTimeString, CInt(LogType), Funciones.sqlEscape(LogMessage),
 										  Funciones.sqlEscape(StationName), Replace(SateliteProductName, "'", "''"), Replace(formName, "'", "''"), Replace(User.Iniciales, "'", "''"), Integer.Parse(CInt(element)), ProjectId, Replace(Version, "'", "''"), Replace(User.Nombre, "'", "''"), License)
 					sqlquery.AppendLine()
@@ -45,9 +45,9 @@ Namespace Corp.DataLayer
 							Dim enviado As Integer = row("Enviado")
 							sqlquery.AppendFormat("SELECT {0} AS Id, {1} AS Sent ", id, If(enviado = 0, 0, 1))
 						Next
-						sqlquery.Insert(0, $"INSERT INTO BITA_ENV (Id, Enviado){Environment.NewLine}{Environment.NewLine}")
+						sqlquery.Insert(0, $"DELETE FROM BITA_ENV INSERT INTO BITA_ENV (Id, Enviado){Environment.NewLine}{Environment.NewLine}")
 						sqlquery.AppendLine($"MERGE INTO BITA AS TARGET{Environment.NewLine}USING BITA_ENV AS SOURCE ON TARGET.Id = SOURCE.Id")
-						sqlquery.AppendLine("WHEN MATCHED THEN UPDATE SET TARGET.SendAttempts = TARGET.SendAttempts + 1, TARGET.Enviado = SOURCE.Sent;")
+						sqlquery.AppendLine("WHEN MATCHED THEN UPDATE SET TARGET.SendAttempts = TARGET.SendAttempts + 1, TARGET.Enviado = SOURCE.Enviado;")
 						DataAccess.SqlHelper.ExecuteNonQuery(sqlquery.ToString, Me.ConnectionString)
 					End If
 				End If

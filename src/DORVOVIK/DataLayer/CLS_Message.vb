@@ -127,9 +127,8 @@ Public Class CLS_Message
                         .Id = dr(My.Resources.Message.fieldId)
                     End If
 
-                    ' The stored text is passed through msgPartialFormat, so Message may differ
-                    ' from the raw column value.
-                    .Message = String.Format(My.Resources.Message.msgPartialFormat, dr(My.Resources.Message.fieldMessage))
+                    ' The three stored parts of the text are joined through msgPartialFormat.
+                    .Message = String.Format(My.Resources.Message.msgPartialFormat, dr(My.Resources.Message.fieldMessage), dr(My.Resources.Message.fieldMensaje2), dr(My.Resources.Message.fieldLocation))
                     ' An empty type throws. A value matching neither msgNormal nor msgFlag falls
                     ' through and yields the enum's default value.
                     .MessageType = LoadEntityEnum(dr(My.Resources.Message.fieldMessageType).ToString)
@@ -144,10 +143,8 @@ Public Class CLS_Message
                     .SenderName = dr(My.Resources.Message.fieldSenderName).ToString
                     ' An empty or unrecognised status yields the default eStatus value.
                     .Status = LoadEntityStatusEnum(dr(My.Resources.Message.fieldStatus).ToString)
-                    ' Asunto joins two columns, and Ubicacion below joins fieldsubject and
-                    ' fieldLocation.
-                    .Asunto = dr(My.Resources.Message.fieldMensaje1) + dr(My.Resources.Message.fieldMensaje2).ToString
-                    .Ubicacion = dr(My.Resources.Message.fieldsubject) + dr(My.Resources.Message.fieldLocation).ToString
+                    .Asunto = dr(My.Resources.Message.fieldMensaje1).ToString
+                    .Ubicacion = dr(My.Resources.Message.fieldsubject).ToString
 
                     .ScheduleCode = dr(My.Resources.Message.fieldScheduleCode).ToString
 
@@ -215,13 +212,13 @@ Public Class CLS_Message
                     conditions &= String.Format(My.Resources.General.FilterChar, My.Resources.Message.fieldMessage, sqlEscape(e.Message))
                 End If
                 If e.MessageType <> .MessageType Then
-                    conditions &= String.Format(My.Resources.General.FilterNumberFormat, My.Resources.Message.fieldMessageType, e.MessageType)
+                    conditions &= String.Format(My.Resources.General.FilterChar, My.Resources.Message.fieldMessageType, e.MessageType)
                 End If
                 If e.SenderId <> .SenderId Then
                     conditions &= String.Format(My.Resources.General.FilterNumberFormat, My.Resources.Message.fieldSenderId, e.SenderId)
                 End If
                 If e.Status <> .Status Then
-                    conditions &= String.Format(My.Resources.General.FilterNumberFormat, My.Resources.Message.fieldStatus, e.Status)
+                    conditions &= String.Format(My.Resources.General.FilterChar, My.Resources.Message.fieldStatus, e.Status)
                 End If
                 If String.Compare(e.ScheduleCode, .ScheduleCode, True) <> 0 Then
                     conditions &= String.Format(My.Resources.General.FilterChar, My.Resources.Message.fieldScheduleCode, sqlEscape(e.ScheduleCode))
@@ -429,8 +426,8 @@ Public Class CLS_Message
                     Dim _strScript As New StringBuilder(My.Resources.Message.UpdateData)
                     _strScript.AppendLine()
                     _strScript.AppendLine(String.Format(My.Resources.Message.FieldFormatChar, My.Resources.Message.fieldStatus, LoadEntityEnum(.Status)))
-                    ' Uses the same three 80-character slices as GetInsertScript. Here they go to
-                    ' fieldMessage, fieldMensaje2 and fieldLocation.
+                    ' Uses the same three 80-character slices as GetInsertScript: fieldMessage,
+                    ' fieldMensaje2 and fieldLocation.
                     _strScript.AppendLine(String.Format(My.Resources.Message.FieldFormatChar, My.Resources.Message.fieldMessage, sqlEscape(Mid(.Message, 1, 80))))
                     _strScript.AppendLine(String.Format(My.Resources.Message.FieldFormatChar, My.Resources.Message.fieldMensaje2, sqlEscape(Mid(.Message, 81, 80))))
                     _strScript.AppendLine(String.Format(My.Resources.Message.FieldFormatChar, My.Resources.Message.fieldLocation, sqlEscape(Mid(.Message, 161, 80))))
@@ -489,7 +486,7 @@ Public Class CLS_Message
     Private Function LoadEntityEnum(value As CLS_MessageInfo.eStatus) As String
         Try
             Dim s As String = String.Empty
-            With CLS_MessageInfo.eStatus
+            With value
                 Select Case value
                     Case .NoLeido
                         s = My.Resources.Message.isNew
@@ -512,7 +509,7 @@ Public Class CLS_Message
     Private Function LoadEntityEnum(value As CLS_MessageInfo.eMessageType) As String
         Try
             Dim s As String = String.Empty
-            With CLS_MessageInfo.eMessageType
+            With value
                 Select Case value
                     Case .msgNormal
                         s = My.Resources.Message.msgNormal

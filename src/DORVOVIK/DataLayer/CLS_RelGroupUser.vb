@@ -102,10 +102,9 @@ Namespace DORVOVIK.DataLayer
                     Dim ScriptBuilder As New StringBuilder()
                     ScriptBuilder.Append(String.Format("INSERT INTO DORVOVIK.dbo.REL_GROUP_USER ({0}, {1}, {2}, ", "CREATE_DATE", "CREATE_USER", "GROUP_ID"))
                     ScriptBuilder.Append(String.Format("{0}, {1}) VALUES (", "STATUS", "USER_ID"))
-                    ' The date keeps only the day, with the time dropped. The "/" in the format is
-                    ' the current culture's date separator. Under a slash culture, 5 March 2024
-                    ' becomes '05/03/2024'.
-                    ScriptBuilder.Append(String.Format("'{0}', {1}, {2}, ", Format(RelGroupUser.CreateDate, "dd/MM/yyyy"), RelGroupUser.CreateUser, RelGroupUser.GroupId))
+                    ' The date keeps only the day, with the time dropped: 5 March 2024 becomes
+                    ' '20240305', which SQL Server reads whatever its date format.
+                    ScriptBuilder.Append(String.Format("'{0}', {1}, {2}, ", Format(RelGroupUser.CreateDate, "yyyyMMdd"), RelGroupUser.CreateUser, RelGroupUser.GroupId))
                     ScriptBuilder.Append(String.Format("'{0}', '{1}')", CInt(RelGroupUser.Status), RelGroupUser.UserId))
                     Return ScriptBuilder.ToString()
                 Else
@@ -126,7 +125,7 @@ Namespace DORVOVIK.DataLayer
         Public Function GetUpdateScript(RelGroupUser As CLS_RelGroupUserInfo) As String
             Try
                 Dim ScriptBuilder As New StringBuilder()
-                ScriptBuilder.Append(String.Format("UPDATE DORVOVIK.dbo.REL_GROUP_USER SET {0} = '{1}', ", "CREATE_DATE", Format(RelGroupUser.CreateDate, "dd/MM/yyyy")))
+                ScriptBuilder.Append(String.Format("UPDATE DORVOVIK.dbo.REL_GROUP_USER SET {0} = '{1}', ", "CREATE_DATE", Format(RelGroupUser.CreateDate, "yyyyMMdd")))
                 ScriptBuilder.Append(String.Format("{0} = {1}, ", "CREATE_USER", RelGroupUser.CreateUser))
                 ScriptBuilder.Append(String.Format("{0} = {1}, ", "GROUP_ID", RelGroupUser.GroupId))
                 ScriptBuilder.Append(String.Format("{0} = {1}, ", "STATUS", CInt(RelGroupUser.Status)))
@@ -182,8 +181,8 @@ Namespace DORVOVIK.DataLayer
                 If RelGroupUser IsNot Nothing Then
                     Dim ScriptBuilder As New StringBuilder()
                     ScriptBuilder.Append(String.Format("INSERT INTO DORVOVIK.dbo.REL_GROUP_USER ({0}, {1}, {2}, ", "CREATE_DATE", "CREATE_USER", "GROUP_ID"))
-                    ScriptBuilder.Append(String.Format("{0}, {1}) VALUES (", "STATUS", "USER_ID"))
-                    ScriptBuilder.Append(String.Format("'{0}', {1}, {2}, ", Format(RelGroupUser.CreateDate, "dd/MM/yyyy"), RelGroupUser.CreateUser, RelGroupUser.GroupId))
+                    ScriptBuilder.Append(String.Format("{0}, {1}, LICENSE) VALUES (", "STATUS", "USER_ID"))
+                    ScriptBuilder.Append(String.Format("'{0}', {1}, {2}, ", Format(RelGroupUser.CreateDate, "yyyyMMdd"), RelGroupUser.CreateUser, RelGroupUser.GroupId))
                     ' Single quotes in License are doubled so the value stays inside its literal.
                     ' For example, a'b becomes 'a''b'.
                     ScriptBuilder.Append(String.Format("'{0}', '{1}', '{2}')", CInt(RelGroupUser.Status), RelGroupUser.UserId, Replace(License, "'", "''")))

@@ -102,7 +102,7 @@ Namespace DORVOVIK.DataLayer
                 sql.Append(" ")
                 sql.AppendFormat("WHERE {0} = {1} ", "id_user", User.Id)
                 sql.Append(" AND ")
-                sql.Append(String.Format("(initials = '{0}' OR licencia = '{1}') ", sqlEscape(User.Initials), sqlEscape(If(CONFIG_CORP.LicenseSerial, String.Empty))))
+                sql.Append(String.Format("(iniciales = '{0}' OR licencia = '{1}') ", sqlEscape(User.Initials), sqlEscape(If(CONFIG_CORP.LicenseSerial, String.Empty))))
                 Return sql.ToString
             Catch ex As Exception
                 Dim message As String = String.Format("Ocurrió el siguiente error al tratar de construir comando de UPDATE: ({0}).", ex.Message)
@@ -296,7 +296,7 @@ Namespace DORVOVIK.DataLayer
                         If Not IsDBNull(Row("id_position")) Then
                             .PositionId = CInt(Row("id_position"))
                         End If
-                        If Not IsDBNull(Row("use_mail")) AndAlso Row("id_position") = 1 Then
+                        If Not IsDBNull(Row("use_mail")) AndAlso Row("use_mail") = 1 Then
                             .UseMail = True
                         End If
                     End With

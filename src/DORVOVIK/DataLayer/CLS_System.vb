@@ -41,7 +41,7 @@ Public Class CLS_System
     Public Function GetEntityObject(ByVal Id As Integer) As CLS_SystemInfo
         Dim EntityObj As CLS_SystemInfo = Nothing
         Try
-            Dim Dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from Tbl_Systems Where {0} = {1}", "Id_System", Id), PROCNASA.GLOBAL.CONFIG.PassConnectionString)
+            Dim Dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from Tbl_Systems Where {0} = {1}", "Id_System", Id), LORVAVEX.PROCNASA.GLOBAL.CONFIG.PassConnectionString)
             If Not Dt Is Nothing AndAlso Dt.Rows.Count > 0 Then
                 EntityObj = GetEntityObject(Dt.Rows(0))
             End If
@@ -58,7 +58,7 @@ Public Class CLS_System
         Try
             ' Single quotes are doubled so the code stays inside the SQL literal, e.g. ab'c
             ' becomes 'ab''c'.
-            Dim Dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from Tbl_Systems Where {0} = '{1}'", "cod_system", Replace(Code, "'", "''")), PROCNASA.GLOBAL.CONFIG.PassConnectionString)
+            Dim Dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from Tbl_Systems Where {0} = '{1}'", "cod_system", Replace(Code, "'", "''")), LORVAVEX.PROCNASA.GLOBAL.CONFIG.PassConnectionString)
             If Not Dt Is Nothing AndAlso Dt.Rows.Count > 0 Then
                 EntityObj = GetEntityObject(Dt.Rows(0))
             End If
@@ -122,8 +122,8 @@ Public Class CLS_System
     Public Function Insert(ByVal SystemInfo As CLS_SystemInfo) As Integer
         Try
             If Not SystemInfo Is Nothing Then
-                Dim InsertScript As String = String.Format("{0};Select @{1}", GetInsertScript(SystemInfo), "Id_System")
-                Return CInt(SQLDisconectedSchema.ExecuteScalar(InsertScript, PROCNASA.GLOBAL.CONFIG.PassConnectionString))
+                Dim InsertScript As String = String.Format("{0};Select @{1}", GetInsertScript(SystemInfo), "@IDENTITY")
+                Return CInt(SQLDisconectedSchema.ExecuteScalar(InsertScript, LORVAVEX.PROCNASA.GLOBAL.CONFIG.PassConnectionString))
             Else
                 Throw New Exception("Null entity reference on CLS_System")
             End If
@@ -142,8 +142,8 @@ Public Class CLS_System
     ''' </summary>
     Public Function Update(ByVal SystemInfo As CLS_SystemInfo) As Integer
         Try
-            Dim UpdateScript As String = String.Format("{0};Select @{1}", GetUpdateScript(SystemInfo), "NumberOfChanges")
-            Return CInt(SQLDisconectedSchema.ExecuteScalar(UpdateScript, PROCNASA.GLOBAL.CONFIG.PassConnectionString))
+            Dim UpdateScript As String = String.Format("{0};Select @{1}", GetUpdateScript(SystemInfo), "@ROWCOUNT")
+            Return CInt(SQLDisconectedSchema.ExecuteScalar(UpdateScript, LORVAVEX.PROCNASA.GLOBAL.CONFIG.PassConnectionString))
         Catch ex As Exception
             Dim ErrorMessage As String = String.Format("Error on executing update script for CLS_System. ErrorMessage: {0}", ex.Message)
             Console.WriteLine(ErrorMessage)

@@ -166,7 +166,7 @@ Namespace DORVOVIK.DataLayer
             Try
 
                 If User IsNot Nothing Then
-                    Return DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}; select currval('usuarios_id_usuarios_seq');", GetInsertScript(User)), _ConnectionString)
+                    Return DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}; SELECT SCOPE_IDENTITY();", GetInsertScript(User)), _ConnectionString)
                 Else
                     Throw New Exception("No se ha especificado un objeto de la clase usuario.")
                 End If

@@ -1,0 +1,12 @@
+Namespace CORP.EntityObjects
+    ''' <summary>A user's permission on a corporate project.</summary>
+    Public Class CLS_ProjectPermission_Info
+        Public Property Id As Integer
+        Public Property Iniciales As String
+        Public Property License As String
+        Public Property Nivel As Integer
+        Public Property Permit As Boolean
+        Public Property ProjectKey As String
+        Public Property Replicated As Boolean
+    End Class
+End Namespace
