@@ -2,7 +2,7 @@ Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.MINETRA.CoreFoundation.CRM.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL
-Imports LORVAVEX.PROCNASA.GLOBAL.CONFIG
+Imports LORVAVEX.PROCNASA.GLOBAL
 
 Namespace CRM.DataLayer
 

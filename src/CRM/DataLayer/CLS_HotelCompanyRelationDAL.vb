@@ -58,9 +58,9 @@ Namespace CRM.DataLayer
                         If Not IsDBNull(Row(HotelIdField)) Then
                             .HotelId = Row(HotelIdField) 'Numero identificador del hotel
                         End If
-                        ' The column named by Functions.GetFrozenFieldName supplies Id.
-                        If Not IsDBNull(Row(Functions.GetFrozenFieldName)) Then
-                            .Id = Row(Functions.GetFrozenFieldName)
+                        ' The column named by eBOOK.DataLayer.Functions.GetFrozenFieldName supplies Id.
+                        If Not IsDBNull(Row(eBOOK.DataLayer.Functions.GetFrozenFieldName)) Then
+                            .Id = Row(eBOOK.DataLayer.Functions.GetFrozenFieldName)
                         End If
                     End With
                 End If
@@ -87,7 +87,7 @@ Namespace CRM.DataLayer
                         FieldList.Add(New CLS_FieldValues(CompanyIdField, .CompanyId, ModEnums.FieldType.Numero))
                         FieldList.Add(New CLS_FieldValues(HotelIdField, .HotelId, ModEnums.FieldType.Numero))
                     End With
-                    Return Functions.InsertinBook(BookName, FieldList)
+                    Return eBOOK.DataLayer.Functions.InsertinBook(BookName, FieldList)
                 Else
                     Throw New Exception("CLS_HotelCompanyRelationDAL.Insert -> El objeto donde se guardara la información es nulo.")
                 End If
@@ -106,12 +106,12 @@ Namespace CRM.DataLayer
                     With Relation
                         ' Id goes into the field list and is also passed separately to
                         ' UpdateinBook to pick the row.
-                        FieldList.Add(New CLS_FieldValues(Functions.GetFrozenFieldName, .Id, ModEnums.FieldType.Numero))
+                        FieldList.Add(New CLS_FieldValues(eBOOK.DataLayer.Functions.GetFrozenFieldName, .Id, ModEnums.FieldType.Numero))
                         FieldList.Add(New CLS_FieldValues(CompanyCodeField, .CompanyCode, ModEnums.FieldType.Clave))
                         FieldList.Add(New CLS_FieldValues(CompanyIdField, .CompanyId, ModEnums.FieldType.Numero))
                         FieldList.Add(New CLS_FieldValues(HotelIdField, .HotelId, ModEnums.FieldType.Numero))
                     End With
-                    Return Functions.UpdateinBook(BookName, FieldList, , Relation.Id)
+                    Return eBOOK.DataLayer.Functions.UpdateinBook(BookName, FieldList, , Relation.Id)
                 Else
                     Throw New Exception("CLS_HotelCompanyRelationDAL.Insert -> El objeto donde se guardara la información es nulo.")
                 End If
@@ -163,7 +163,7 @@ Namespace CRM.DataLayer
 
                         If .Id <> SearchObj.Id Then
                             If Not String.IsNullOrEmpty(WhereStr.ToString.Trim) Then WhereStr.Append(ConstSiguienteElemento)
-                            WhereStr.Append(String.Format(ConstCampoIgual, Functions.GetFrozenFieldName, .Id))
+                            WhereStr.Append(String.Format(ConstCampoIgual, eBOOK.DataLayer.Functions.GetFrozenFieldName, .Id))
                         End If
 
                     End With
@@ -172,7 +172,7 @@ Namespace CRM.DataLayer
                     If Not String.IsNullOrEmpty(WhereStr.ToString) Then WhereStr.Append(ConstSiguienteElemento)
                     WhereStr.Append(CondDefault)
                     'Ejecucion de la consulta
-                    Dim dt As Data.DataTable = DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format(ConstSqlSelect, Functions.GetHeaderTableName(BookName), WhereStr.ToString), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                    Dim dt As Data.DataTable = DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format(ConstSqlSelect, eBOOK.DataLayer.Functions.GetHeaderTableName(BookName), WhereStr.ToString), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                     ' A null table and an empty table both leave RetList as Nothing.
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         RetList = New List(Of CLS_HotelCompanyRelationInfo)

@@ -71,8 +71,8 @@ Namespace CRM.DataLayer
                     With Hotel
                         .Code = Row(CodeField).ToString.Trim 'Código del hotel
                         .Description = Row(DescriptionField).ToString.Trim 'Descripción del hotel
-                        If Not IsDBNull(Row(Functions.GetFrozenFieldName)) Then
-                            .Id = Row(Functions.GetFrozenFieldName)  'Id del hotel
+                        If Not IsDBNull(Row(eBOOK.DataLayer.Functions.GetFrozenFieldName)) Then
+                            .Id = Row(eBOOK.DataLayer.Functions.GetFrozenFieldName)  'Id del hotel
                         End If
                         .Name = Row(NameField).ToString.Trim 'Nombre del Hotel
                         ' A null port leaves the default Port of the new record.
@@ -114,7 +114,7 @@ Namespace CRM.DataLayer
                         FieldList.Add(New CLS_FieldValues(StatsTypeField, .StatType, ModEnums.FieldType.Texto))
                         FieldList.Add(New CLS_FieldValues(EmailHotelAdminField, .EmailHotelAdministrator, ModEnums.FieldType.Texto))
                     End With
-                    Return Functions.InsertinBook(BookName, FieldList)
+                    Return eBOOK.DataLayer.Functions.InsertinBook(BookName, FieldList)
                 Else
                     Throw New Exception("CLS_HotelDAL.Insert -> El objeto donde se guardara la información es nulo.")
                 End If
@@ -133,7 +133,7 @@ Namespace CRM.DataLayer
                     With HotelConfig
                         ' Id is included in the field list and is also passed as the row key to
                         ' UpdateinBook.
-                        FieldList.Add(New CLS_FieldValues(Functions.GetFrozenFieldName, .Id, ModEnums.FieldType.Numero))
+                        FieldList.Add(New CLS_FieldValues(eBOOK.DataLayer.Functions.GetFrozenFieldName, .Id, ModEnums.FieldType.Numero))
                         FieldList.Add(New CLS_FieldValues(CodeField, .Code, ModEnums.FieldType.Clave))
                         FieldList.Add(New CLS_FieldValues(NameField, .Name, ModEnums.FieldType.Texto))
                         FieldList.Add(New CLS_FieldValues(DescriptionField, .Description, ModEnums.FieldType.Texto))
@@ -142,7 +142,7 @@ Namespace CRM.DataLayer
                         FieldList.Add(New CLS_FieldValues(StatsTypeField, .StatType, ModEnums.FieldType.Texto))
                         FieldList.Add(New CLS_FieldValues(EmailHotelAdminField, .EmailHotelAdministrator, ModEnums.FieldType.Texto))
                     End With
-                    Return Functions.UpdateinBook(BookName, FieldList, , HotelConfig.Id)
+                    Return eBOOK.DataLayer.Functions.UpdateinBook(BookName, FieldList, , HotelConfig.Id)
                 Else
                     Throw New Exception("CLS_HotelDAL.Insert -> El objeto donde se guardara la información es nulo.")
                 End If
@@ -183,7 +183,7 @@ Namespace CRM.DataLayer
 
                         If .Id <> SearchObj.Id Then
                             If Not String.IsNullOrEmpty(WhereStr.ToString.Trim) Then WhereStr.Append(ConstSiguienteElemento)
-                            WhereStr.Append(String.Format(ConstCampoIgual, Functions.GetFrozenFieldName, .Id))
+                            WhereStr.Append(String.Format(ConstCampoIgual, eBOOK.DataLayer.Functions.GetFrozenFieldName, .Id))
                         End If
                         If .Name <> SearchObj.Name Then
                             If Not String.IsNullOrEmpty(WhereStr.ToString.Trim) Then WhereStr.Append(ConstSiguienteElemento)
@@ -218,7 +218,7 @@ Namespace CRM.DataLayer
                     If Not String.IsNullOrEmpty(WhereStr.ToString) Then WhereStr.Append(ConstSiguienteElemento)
                     WhereStr.Append(CondDefault)
                     'Ejecucion de la consulta
-                    SQLStr = String.Format(ConstSqlSelect, Functions.GetHeaderTableName(BookName), WhereStr.ToString)
+                    SQLStr = String.Format(ConstSqlSelect, eBOOK.DataLayer.Functions.GetHeaderTableName(BookName), WhereStr.ToString)
                     Dim dt As Data.DataTable = DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(SQLStr, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                     ' A null table and an empty table both leave RetList as Nothing.
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -245,7 +245,7 @@ Namespace CRM.DataLayer
         Public Shared Function GetSimpleHelpTable() As System.Data.DataTable
             Dim dt As System.Data.DataTable = Nothing
             Try
-                Dim HeaderName As String = Functions.GetHeaderTableName(DataLayer.CLS_HotelDAL.BookName)
+                Dim HeaderName As String = eBOOK.DataLayer.Functions.GetHeaderTableName(DataLayer.CLS_HotelDAL.BookName)
 
                 ' An empty header name means the book could not be resolved, so the query is not
                 ' run and an exception is thrown instead.

@@ -19,6 +19,13 @@ Namespace eBOOK.DataLayer
             Return BookTable(Book, "HEADER_TABLE_NAME", "DdbTableName", ConnectionString)
         End Function
 
+        ''' <summary>
+        ''' The column that keeps a book record's id.
+        ''' </summary>
+        Public Function GetFrozenFieldName() As String
+            Return ReservedNames(0)
+        End Function
+
         Public Function GetDetailTableName(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As String
             Return BookTable(Book, "DETAIL_TABLE_NAME", "DdbDetailTableName", ConnectionString)
         End Function
@@ -26,7 +33,7 @@ Namespace eBOOK.DataLayer
         ''' <summary>
         ''' Inserts one record (and its detail rows) into the book (a name or an id) and returns the new id.
         ''' </summary>
-        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), Optional ByVal ConnectionString As String = Nothing) As Integer
+        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal ConnectionString As String = Nothing) As Integer
             ConnectionString = Connection(ConnectionString)
             Dim Table As String = HeaderTable(Book, ConnectionString)
             Using Command As New SqlClient.SqlCommand
@@ -40,7 +47,7 @@ Namespace eBOOK.DataLayer
         ''' Updates the record whose key (the table's identity column) is Id and replaces its detail rows
         ''' when some are given. A field naming the key is not written. Returns the rows updated.
         ''' </summary>
-        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Id As Long, Optional ByVal ConnectionString As String = Nothing) As Integer
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal Id As Long = 0, Optional ByVal ConnectionString As String = Nothing) As Integer
             ConnectionString = Connection(ConnectionString)
             Dim Table As String = HeaderTable(Book, ConnectionString)
             Dim Key As String = KeyColumn(Table, ConnectionString)
