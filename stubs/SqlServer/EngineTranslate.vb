@@ -86,7 +86,9 @@ Namespace SqlServerStandIn
         Friend Function QuerySql(q As QueryExpression) As String
             Dim sql As String
             Select Case True
-                Case TypeOf q Is QuerySpecification : sql = SpecSql(CType(q, QuerySpecification))
+                Case TypeOf q Is QuerySpecification
+                    sql = SpecSql(CType(q, QuerySpecification))
+                    CheckGrouping(CType(q, QuerySpecification))
                 Case TypeOf q Is QueryParenthesisExpression : sql = QuerySql(CType(q, QueryParenthesisExpression).QueryExpression)
                 Case TypeOf q Is BinaryQueryExpression
                     Dim b = CType(q, BinaryQueryExpression)
@@ -129,6 +131,32 @@ Namespace SqlServerStandIn
             If q.HavingClause IsNot Nothing Then sb.Append(" HAVING " & Bool(q.HavingClause.SearchCondition))
             Return sb.ToString()
         End Function
+
+        ''' <summary>In a grouped or aggregate query, a column of the select list, HAVING or ORDER BY must be grouped or inside an aggregate (8120, 8121, 8127).</summary>
+        Private Sub CheckGrouping(q As QuerySpecification)
+            Dim groups = If(q.GroupByClause?.GroupingSpecifications.OfType(Of ExpressionGroupingSpecification)().Select(Function(g) g.Expression).ToList(), New List(Of ScalarExpression))
+            Dim parts As New List(Of Tuple(Of TSqlFragment, Integer))
+            For Each e In q.SelectElements.OfType(Of SelectScalarExpression)()
+                parts.Add(Tuple.Create(Of TSqlFragment, Integer)(e.Expression, 8120))
+            Next
+            If q.HavingClause IsNot Nothing Then parts.Add(Tuple.Create(Of TSqlFragment, Integer)(q.HavingClause.SearchCondition, 8121))
+            If q.OrderByClause IsNot Nothing Then parts.Add(Tuple.Create(Of TSqlFragment, Integer)(q.OrderByClause, 8127))
+            Dim found = parts.Select(Function(p) New GroupingVisitor(p.Item1, groups)).ToList()
+            If q.GroupByClause Is Nothing AndAlso Not found.Any(Function(v) v.Aggregated) Then Return
+            Dim aliases = q.SelectElements.OfType(Of SelectScalarExpression)().Select(AddressOf ElementName).ToList()
+            For i = 0 To parts.Count - 1
+                For Each c In found(i).Bare
+                    Dim n = Ids(c.MultiPartIdentifier)
+                    If parts(i).Item2 = 8127 AndAlso n.Count = 1 AndAlso aliases.Contains(n(0), StringComparer.OrdinalIgnoreCase) Then Continue For
+                    Dim name = If(n.Count > 1, n(n.Count - 2), Scope.Where(Function(t) t.Value.ContainsKey(n.Last())).Select(Function(t) t.Key).FirstOrDefault()) & "." & n.Last()
+                    Select Case parts(i).Item2
+                        Case 8120 : Throw New SqlServerError(8120, $"Column '{name}' is invalid in the select list because it is not contained in either an aggregate function or the GROUP BY clause.")
+                        Case 8121 : Throw New SqlServerError(8121, $"Column '{name}' is invalid in the HAVING clause because it is not contained in either an aggregate function or the GROUP BY clause.")
+                        Case Else : Throw New SqlServerError(8127, $"Column ""{name}"" is invalid in the ORDER BY clause because it is not contained in either an aggregate function or the GROUP BY clause.")
+                    End Select
+                Next
+            Next
+        End Sub
 
         Private Function GroupSql(g As GroupingSpecification) As String
             If TypeOf g Is ExpressionGroupingSpecification Then Return Expr(CType(g, ExpressionGroupingSpecification).Expression)
@@ -631,6 +659,55 @@ Namespace SqlServerStandIn
                 q = If(TryCast(q, BinaryQueryExpression)?.FirstQueryExpression, TryCast(q, QueryParenthesisExpression)?.QueryExpression)
             Loop
             Return TryCast(q, QuerySpecification)
+        End Function
+    End Class
+
+    ''' <summary>The columns of one part of a query that no aggregate, subquery or GROUP BY expression covers.</summary>
+    Friend Class GroupingVisitor
+        Inherits TSqlFragmentVisitor
+        Private Shared ReadOnly Aggregates As String() = {"COUNT", "COUNT_BIG", "SUM", "AVG", "MIN", "MAX", "STRING_AGG"}
+        Private ReadOnly Groups As List(Of ScalarExpression)
+        Private ReadOnly Covered As New List(Of TSqlFragment)
+        Private ReadOnly Columns As New List(Of ColumnReferenceExpression)
+        Friend Aggregated As Boolean
+
+        Public Sub New(part As TSqlFragment, groups As List(Of ScalarExpression))
+            Me.Groups = groups
+            part.Accept(Me)
+            Aggregated = Covered.OfType(Of FunctionCall)().Any(Function(f) Not Covered.Any(Function(c) TypeOf c Is ScalarSubquery AndAlso Inside(f, c)))
+        End Sub
+
+        Private Shared Function Text(f As TSqlFragment) As String
+            Return String.Concat(Enumerable.Range(f.FirstTokenIndex, f.LastTokenIndex - f.FirstTokenIndex + 1).Select(Function(i) f.ScriptTokenStream(i)).
+                Where(Function(t) t.TokenType <> TSqlTokenType.WhiteSpace).Select(Function(t) t.Text.ToUpperInvariant()))
+        End Function
+
+        Private Shared Function Inside(f As TSqlFragment, outer As TSqlFragment) As Boolean
+            Return f.FirstTokenIndex >= outer.FirstTokenIndex AndAlso f.LastTokenIndex <= outer.LastTokenIndex
+        End Function
+
+        Public Overrides Sub Visit(node As ScalarExpression)
+            Dim f = TryCast(node, FunctionCall)
+            If TypeOf node Is ScalarSubquery OrElse f IsNot Nothing AndAlso f.OverClause Is Nothing AndAlso f.CallTarget Is Nothing AndAlso Aggregates.Contains(f.FunctionName.Value.ToUpperInvariant()) Then
+                Covered.Add(node)
+            ElseIf TypeOf node IsNot ColumnReferenceExpression AndAlso Groups.Any(Function(g) Text(g) = Text(node)) Then
+                Covered.Add(node)
+            End If
+        End Sub
+
+        Public Overrides Sub Visit(node As ColumnReferenceExpression)
+            If node.ColumnType = ColumnType.Regular AndAlso node.MultiPartIdentifier IsNot Nothing Then Columns.Add(node)
+        End Sub
+
+        ''' <summary>A column matches a grouped column by name, and by table where both name one.</summary>
+        Friend Function Bare() As IEnumerable(Of ColumnReferenceExpression)
+            Return Columns.Where(Function(c) Not Covered.Any(Function(o) Inside(c, o)) AndAlso Not Groups.OfType(Of ColumnReferenceExpression)().Any(
+                Function(g) g.MultiPartIdentifier IsNot Nothing AndAlso Same(g.MultiPartIdentifier.Identifiers, c.MultiPartIdentifier.Identifiers)))
+        End Function
+
+        Private Shared Function Same(a As IList(Of Identifier), b As IList(Of Identifier)) As Boolean
+            If Not a.Last().Value.Equals(b.Last().Value, StringComparison.OrdinalIgnoreCase) Then Return False
+            Return a.Count = 1 OrElse b.Count = 1 OrElse a(a.Count - 2).Value.Equals(b(b.Count - 2).Value, StringComparison.OrdinalIgnoreCase)
         End Function
     End Class
 
