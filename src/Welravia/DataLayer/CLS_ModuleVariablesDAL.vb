@@ -71,7 +71,7 @@ Public Class CLS_ModuleVariablesDAL
     ''' <remarks></remarks>
     Public Function Insert(ByVal ModuleVariablesInfo As CLS_ModuleVariablesInfo) As Integer
         Try
-            Insert = CInt(ExecuteScalarWith("Select dbo.XIMODVARIABLES_INSERT(@p0, @p1, @p2, @p3, @p4, @p5)", _
+            Insert = CInt(ExecuteScalarWith("Exec XIMODVARIABLES_INSERT @p0, @p1, @p2, @p3, @p4, @p5", _
                                    CONFIG.WelraviaConnectionString, _
                                    ModuleVariablesInfo.ModuleName, _
                                    ModuleVariablesInfo.VariableName, _
@@ -94,7 +94,7 @@ Public Class CLS_ModuleVariablesDAL
     ''' <remarks></remarks>
     Public Function Update(ByVal ModuleVariablesInfo As CLS_ModuleVariablesInfo) As Integer
         Try
-            Update = CInt(ExecuteScalarWith("Select dbo.XIMODVARIABLES_UPDATE(@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)", _
+            Update = CInt(ExecuteScalarWith("Exec XIMODVARIABLES_UPDATE @p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7", _
                                         CONFIG.WelraviaConnectionString, _
                                         ModuleVariablesInfo.ModuleName, _
                                         ModuleVariablesInfo.VariableName, _
@@ -302,7 +302,9 @@ Public Class CLS_ModuleVariablesDAL
                     For Each row As DataRow In Dt.Rows
 
                         ReDim Preserve findBy(findBy.Length)
-                        findBy(findBy.Length - 1) = New CLS_ModuleVariablesInfo
+                        Dim Item As New CLS_ModuleVariablesInfo With {.ModuleName = row("ReportName").ToString(), .VariableName = row("ItemName").ToString()}
+                        loadModuleVariablesInfo(Item)
+                        findBy.SetValue(Item, findBy.Length - 1)
 
                     Next
 
