@@ -1,1 +1,149 @@
 -- CreateWelraviaDatabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.
+
+-- Welravia (issue 10): the configuration record, audit log, option types, menu files, ribbon, module and session variables, task lists.
+IF OBJECT_ID('CONFIG99', 'U') IS NULL
+CREATE TABLE CONFIG99 (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ClientName NVARCHAR(150) NULL,
+    ClientAddress NVARCHAR(150) NULL,
+    RazonSocial NVARCHAR(150) NULL,
+    ImageName NVARCHAR(150) NULL,
+    Image VARBINARY(MAX) NULL,
+    SmtpServer NVARCHAR(100) NULL,
+    SmtpPort INT NULL,
+    SmtpLogin NVARCHAR(50) NULL,
+    SmtpPass NVARCHAR(50) NULL,
+    AdministratorEmail NVARCHAR(300) NULL,
+    BackupNotification INT NULL,
+    BackupNotificationDays INT NULL,
+    BackupDirectory NVARCHAR(100) NULL,
+    BackupFrecuency INT NULL,
+    SmtpSSL BIT NULL,
+    LogoFileName NVARCHAR(500) NULL,
+    LogoFileData VARBINARY(MAX) NULL,
+    IsProxy BIT NULL,
+    ProxyServer NVARCHAR(100) NULL,
+    ProxyPort INT NULL,
+    ProxyDomain NVARCHAR(100) NULL,
+    ProxyLogin NVARCHAR(50) NULL,
+    ProxyPass NVARCHAR(50) NULL,
+    IsTraining BIT NULL,
+    LastProductionProjectId INT NULL,
+    OptionTypeId INT NULL,
+    UserName NVARCHAR(50) NULL,
+    CultureFormat NVARCHAR(50) NULL,
+    Theme NVARCHAR(100) NULL,
+    BitacoraDays INT NULL,
+    BitacoraStorage INT NULL,
+    SendStatistics BIT NULL,
+    SendingMethod NVARCHAR(50) NULL,
+    ApiKey NVARCHAR(200) NULL,
+    Sender NVARCHAR(100) NULL
+);
+IF OBJECT_ID('bitacora', 'U') IS NULL
+CREATE TABLE bitacora (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    UserId INT NULL,
+    CreationDate DATETIME NULL,
+    LogType INT NULL,
+    LogMessage NVARCHAR(MAX) NULL,
+    Station NVARCHAR(100) NULL,
+    ModuBita NVARCHAR(100) NULL,
+    FormBita NVARCHAR(100) NULL,
+    UsriniBita NVARCHAR(10) NULL,
+    UsrNameBita NVARCHAR(100) NULL,
+    ElmtBita INT NULL,
+    Version NVARCHAR(50) NULL,
+    SCC BIT NOT NULL DEFAULT 0,
+    Enviado BIT NOT NULL DEFAULT 0,
+    SendAttempts INT NOT NULL DEFAULT 0
+);
+IF OBJECT_ID('CatBita', 'U') IS NULL
+CREATE TABLE CatBita (LogType INT NOT NULL PRIMARY KEY, Description NVARCHAR(100) NULL);
+IF OBJECT_ID('usuarios', 'U') IS NULL
+CREATE TABLE usuarios (ID INT NOT NULL PRIMARY KEY, Nombre NVARCHAR(100) NULL, Puesto NVARCHAR(100) NULL, UserName NVARCHAR(50) NULL);
+IF NOT EXISTS (SELECT 1 FROM sys.schemas WHERE name = 'PROC')
+EXEC('CREATE SCHEMA [PROC]');
+IF OBJECT_ID('[PROC].OPTIONTYPE', 'U') IS NULL
+CREATE TABLE [PROC].OPTIONTYPE (OPTIONTYPEID INT IDENTITY(1,1) NOT NULL PRIMARY KEY, OPTIONTYPE NVARCHAR(100) NULL, PATH NVARCHAR(500) NULL, ICON NVARCHAR(500) NULL);
+IF OBJECT_ID('[PROC].BD_OPTIONTYPE', 'P') IS NULL
+EXEC('CREATE PROCEDURE [PROC].BD_OPTIONTYPE @FILTER VARCHAR(10) = NULL, @ID INT = NULL, @OP NVARCHAR(100) = NULL AS
+SELECT OPTIONTYPEID AS ID, OPTIONTYPE, PATH, ICON FROM [PROC].OPTIONTYPE
+WHERE @FILTER IS NULL OR (@FILTER = ''ID'' AND OPTIONTYPEID = @ID) OR (@FILTER = ''OP'' AND OPTIONTYPE = @OP)');
+IF OBJECT_ID('PRODUCTINFO', 'U') IS NULL
+CREATE TABLE PRODUCTINFO (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, WelraviaVersion NVARCHAR(50) NULL);
+IF OBJECT_ID('F_CFG_MENU', 'U') IS NULL
+CREATE TABLE F_CFG_MENU (Id INT NOT NULL PRIMARY KEY, Descripcion NVARCHAR(100) NULL);
+IF OBJECT_ID('f_cfg_menu_prog', 'U') IS NULL
+CREATE TABLE f_cfg_menu_prog (menu_id INT NOT NULL, program_code NVARCHAR(50) NULL, Opcion NVARCHAR(100) NULL);
+IF OBJECT_ID('F_CFG_RIBBON_ITEM', 'U') IS NULL
+CREATE TABLE F_CFG_RIBBON_ITEM (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, ParentId INT NULL, Descripcion NVARCHAR(100) NULL, MenuOptionId INT NULL, Orden INT NULL, ItemType INT NULL, ProgramCode NVARCHAR(50) NULL);
+IF OBJECT_ID('T_FILE01', 'U') IS NULL
+CREATE TABLE T_FILE01 (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    MenuId INT NULL,
+    Clave NVARCHAR(50) NULL,
+    ItemType INT NULL,
+    FileFullPath NVARCHAR(500) NULL,
+    ShortDescription NVARCHAR(100) NULL,
+    LongDescription NVARCHAR(500) NULL,
+    Parameters NVARCHAR(500) NULL,
+    CreationDate DATETIME NULL,
+    ModificationDate DATETIME NULL,
+    CreationUser NVARCHAR(50) NULL,
+    ModificationUser NVARCHAR(50) NULL,
+    FileDate DATETIME NULL,
+    FileSize BIGINT NULL,
+    UrlDocumentation NVARCHAR(500) NULL,
+    ProgramCode NVARCHAR(50) NULL,
+    IncludeIcon BIT NULL,
+    IncludeData BIT NULL,
+    Status INT NULL,
+    Icon VARBINARY(MAX) NULL,
+    FileData VARBINARY(MAX) NULL,
+    Modulo NVARCHAR(100) NULL,
+    FileName NVARCHAR(255) NULL
+);
+IF OBJECT_ID('T_FILE02', 'U') IS NULL
+CREATE TABLE T_FILE02 (FILE01_ID INT NOT NULL, INITIALS NVARCHAR(10) NULL, PositionCode NVARCHAR(50) NULL, GroupCode NVARCHAR(50) NULL);
+IF OBJECT_ID('XIModuleVariables', 'U') IS NULL
+CREATE TABLE XIModuleVariables (ReportName NVARCHAR(100) NOT NULL, ItemName NVARCHAR(100) NOT NULL, LongName NVARCHAR(255) NULL, Type NVARCHAR(50) NULL, CreateDate DATETIME NULL, Mode NVARCHAR(50) NULL, PRIMARY KEY (ReportName, ItemName));
+IF OBJECT_ID('viwXIMODVARIABLES', 'V') IS NULL
+EXEC('CREATE VIEW viwXIMODVARIABLES AS SELECT ReportName, ItemName, LongName, Type AS XIType, CreateDate, Mode FROM XIModuleVariables');
+IF OBJECT_ID('XIMODVARIABLES_INSERT', 'P') IS NULL
+EXEC('CREATE PROCEDURE XIMODVARIABLES_INSERT @ReportName NVARCHAR(100), @ItemName NVARCHAR(100), @LongName NVARCHAR(255), @Type NVARCHAR(50), @CreateDate DATETIME, @Mode NVARCHAR(50) AS
+INSERT INTO XIModuleVariables (ReportName, ItemName, LongName, Type, CreateDate, Mode) VALUES (@ReportName, @ItemName, @LongName, @Type, @CreateDate, @Mode);
+SELECT @@ROWCOUNT');
+IF OBJECT_ID('XIMODVARIABLES_UPDATE', 'P') IS NULL
+EXEC('CREATE PROCEDURE XIMODVARIABLES_UPDATE @ReportName NVARCHAR(100), @ItemName NVARCHAR(100), @LongName NVARCHAR(255), @Type NVARCHAR(50), @CreateDate DATETIME, @Mode NVARCHAR(50), @OldReportName NVARCHAR(100), @OldItemName NVARCHAR(100) AS
+UPDATE XIModuleVariables SET ReportName = @ReportName, ItemName = @ItemName, LongName = @LongName, Type = @Type, CreateDate = @CreateDate, Mode = @Mode WHERE ReportName = @OldReportName AND ItemName = @OldItemName;
+SELECT @@ROWCOUNT');
+IF OBJECT_ID('XIMODVARIABLES_DELETE', 'P') IS NULL
+EXEC('CREATE PROCEDURE XIMODVARIABLES_DELETE @ReportName NVARCHAR(100), @ItemName NVARCHAR(100) AS
+DELETE FROM XIModuleVariables WHERE ReportName = @ReportName AND ItemName = @ItemName;
+SELECT @@ROWCOUNT');
+IF OBJECT_ID('SESS_VARS_CAT', 'U') IS NULL
+CREATE TABLE SESS_VARS_CAT (Module_Name NVARCHAR(100) NOT NULL, Var_Name NVARCHAR(100) NOT NULL, Var_Desc NVARCHAR(255) NULL, Var_Type NVARCHAR(50) NULL, Create_Date DATETIME NULL, Var_Mode NVARCHAR(50) NULL, PRIMARY KEY (Module_Name, Var_Name));
+IF OBJECT_ID('CNF_TaskList_Det', 'U') IS NULL
+CREATE TABLE CNF_TaskList_Det (
+    TaskList_Id INT NOT NULL,
+    Item_Id INT NULL,
+    Item_Description NVARCHAR(255) NULL,
+    Item_Type_Id INT NULL,
+    Item_Param NVARCHAR(MAX) NULL,
+    Item_Order INT NOT NULL,
+    Next_Item_Succ INT NULL,
+    Next_Item_Fail INT NULL,
+    Enabled_Status INT NULL,
+    Execution_Status INT NULL,
+    Last_Execution DATETIME NULL,
+    InputVariables NVARCHAR(MAX) NULL,
+    OutputVariables NVARCHAR(MAX) NULL,
+    PRIMARY KEY (TaskList_Id, Item_Order)
+);
+IF OBJECT_ID('VWE_TASKLIST_DET', 'V') IS NULL
+EXEC('CREATE VIEW VWE_TASKLIST_DET AS SELECT * FROM CNF_TaskList_Det');
+IF NOT EXISTS (SELECT 1 FROM sys.schemas WHERE name = 'TRAMITES_TRD')
+EXEC('CREATE SCHEMA TRAMITES_TRD');
+IF OBJECT_ID('TRAMITES_TRD.TL_TASKLIST_LOG', 'U') IS NULL
+CREATE TABLE TRAMITES_TRD.TL_TASKLIST_LOG (TaskList_id INT NOT NULL, TaskList_Name NVARCHAR(100) NULL, Item_Id INT NULL, Item_Desc NVARCHAR(255) NULL, Item_Order INT NULL, Event_Type INT NULL, Event_Date DATETIME NULL, Event_Desc NVARCHAR(MAX) NULL, Event_Result INT NULL, Event_User NVARCHAR(10) NULL);

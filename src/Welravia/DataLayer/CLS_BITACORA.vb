@@ -29,11 +29,11 @@ Namespace Welravia.DataLayer
             Try
 
                 If SqlHelper.VerifyDatabaseConnection(LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString) Then
-                    Dim query = New StringBuilder("INSERT INTO Bitacora(UserId, CreationDate, LogType, LogMessage, Station, ModuBita )")
+                    Dim query = New StringBuilder("INSERT INTO Bitacora(UserId, CreationDate, LogType, LogMessage, Station )")
                     query.AppendLine()
                     ' Only the text values go through sqlEscape. UserId and the LogType enum are
                     ' numeric and are written into the statement directly.
-                    query.AppendLine(String.Format("VALUES ( {0}, '{1}' ,{2}, '{3}', '{4}' )", UserId, Date.Now.ToShortTimeString(), CInt(LogType), sqlEscape(LogMessage), sqlEscape(StationName)))
+                    query.AppendLine(String.Format("VALUES ( {0}, '{1}' ,{2}, '{3}', '{4}' )", UserId, Date.Now.ToString("s"), CInt(LogType), sqlEscape(LogMessage), sqlEscape(StationName)))
                     ' Running SCOPE_IDENTITY in the same batch returns the identity created by
                     ' this insert. If it comes back null, CInt throws, the catch absorbs it, and
                     ' the result is 0.
@@ -52,12 +52,12 @@ Namespace Welravia.DataLayer
                 ' Nothing is written when LoadFromDbMinetra is set, and the result is 0.
                 If LORVAVEX.PROCNASA.[GLOBAL].LoadFromDbMinetra Then Return 0
                 If SqlHelper.VerifyDatabaseConnection(LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString) Then
-                    Dim query = New StringBuilder("INSERT INTO Bitacora(UserId, CreationDate, LogType, LogMessage, Station, ProductName, FormName, UsrIniBita, ElmtBita, Version, UsrNameBita )")
+                    Dim query = New StringBuilder("INSERT INTO Bitacora(UserId, CreationDate, LogType, LogMessage, Station, ModuBita, FormBita, UsrIniBita, ElmtBita, Version, UsrNameBita )")
                     query.AppendLine()
                     ' Null optional strings become empty strings before escaping. The element enum
                     ' is stored as its integer value.
                     query.AppendFormat("VALUES ( {0}, '{1}' ,{2}, '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}', '{10}')",
-                                       User.ID, Date.Now.ToShortTimeString(), CInt(LogType), sqlEscape(LogMessage),
+                                       User.ID, Date.Now.ToString("s"), CInt(LogType), sqlEscape(LogMessage),
                                        sqlEscape(StationName), sqlEscape(If(SateliteProductName, String.Empty)), sqlEscape(If(formName, String.Empty)), sqlEscape(If(User.Iniciales, String.Empty)),
                                        Integer.Parse(CStr(CInt(element))), sqlEscape(If(Version, String.Empty)), sqlEscape(If(User.Nombre, String.Empty)))
 
@@ -285,7 +285,6 @@ Namespace Welravia.DataLayer
                     Next
                     query.Insert(0, String.Format("BEGIN TRANSACTION;{0}{1}", Environment.NewLine, Environment.NewLine))
                     query.AppendLine(String.Format("COMMIT TRANSACTION{0}", Environment.NewLine))
-                    query.AppendLine("END;")
                     SqlHelper.ExecuteNonQuery(query.ToString(), ConnectionString)
                 End If
             Catch ex As Exception
@@ -302,8 +301,8 @@ Namespace Welravia.DataLayer
             Try
                 Dim query = New StringBuilder("BEGIN TRANSACTION;")
                 query.AppendLine()
-                query.AppendLine("UPDATE bitacora set SendAttempts = 0 WHERE bitacora.* IN (")
-                query.AppendLine("Select top 3000 * from bitacora where Enviado <> 1")
+                query.AppendLine("UPDATE bitacora set SendAttempts = 0 WHERE Id IN (")
+                query.AppendLine("Select top 3000 Id from bitacora where Enviado <> 1")
                 query.AppendLine(String.Empty)
                 query.AppendLine("and GETDATE() > DATEADD(mi,5,[CreationDate])")
                 query.AppendLine("and SendAttempts >= 5")
@@ -333,7 +332,7 @@ Namespace Welravia.DataLayer
             Try
                 Dim query = New StringBuilder("BEGIN TRANSACTION;")
                 query.AppendLine()
-                query.AppendLine("UPDATE bitacora set SendAttempts = 0 WHERE bitacora.* IN (Select top 3000 * from bitacora where Enviado <> 1 and GETDATE() > DATEADD(mi,5,[CreationDate]) and SendAttempts >= 5 Order by CreationDate desc)")
+                query.AppendLine("UPDATE bitacora set SendAttempts = 0 WHERE Id IN (Select top 3000 Id from bitacora where Enviado <> 1 and GETDATE() > DATEADD(mi,5,[CreationDate]) and SendAttempts >= 5 Order by CreationDate desc)")
                 query.AppendLine("IF @@ERROR <> 0")
                 query.AppendLine("ROLLBACK TRANSACTION")
                 query.AppendLine("ELSE")

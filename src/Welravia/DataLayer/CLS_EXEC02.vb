@@ -44,7 +44,7 @@ Public Class CLS_EXEC02
         Try
             If Not (ExeConfig Is Nothing) Then
                 With ExeConfig
-                    Dim f As String = "    INSERT INTO PROC.OPTIONTYPE" + _
+                    Dim f As String = "    INSERT INTO [PROC].OPTIONTYPE" + _
                    " ([OPTIONTYPE]" + _
                    ",[PATH]" + _
                    ",[ICON])" + _
@@ -74,7 +74,7 @@ Public Class CLS_EXEC02
             If Not (ExeConfig Is Nothing) Then
                 With ExeConfig
                     Dim f As String = String.Format( _
-                           "    UPDATE PROC.OPTIONTYPE" & _
+                           "    UPDATE [PROC].OPTIONTYPE" & _
                            "    SET OPTIONTYPE = '{0}'" & _
                            "   ,  PATH = '{1}'" & _
                            "   ,  ICON = '{2}'" & _
@@ -102,7 +102,7 @@ Public Class CLS_EXEC02
         Try
             If Not (ExeConfig Is Nothing) Then
                 With ExeConfig
-                    Dim f As String = String.Format("   DELETE PROC.OPTIONTYPE WHERE OPTIONTYPEID = {0}", .Id)
+                    Dim f As String = String.Format("   DELETE [PROC].OPTIONTYPE WHERE OPTIONTYPEID = {0}", .Id)
                     Return SQL.SQLDisconectedSchema.ExecuteScalar(f, fs)
                 End With
             Else
@@ -199,7 +199,7 @@ Public Class CLS_EXEC02
     ''' registro con el valor suministrado en OptionType
     ''' </summary>
     Public Function GetId(ByVal OptionType As String) As Integer
-        Dim sql As String = "  SELECT OPTIONTYPEID FROM PROC.OPTIONTYPE WHERE OPTIONTYPE = '{0}' "
+        Dim sql As String = "  SELECT OPTIONTYPEID FROM [PROC].OPTIONTYPE WHERE OPTIONTYPE = '{0}' "
         Dim f As String = String.Format(sql, PROCNASA.Funciones.sqlEscape(OptionType))
         Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(f, ConnectionString)
     End Function
@@ -209,7 +209,7 @@ Public Class CLS_EXEC02
     ''' </summary>
     Public Function GetOptionTypeTable() As DataTable
 
-        Dim O As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("PROC.BD_OPTIONTYPE", fs)
+        Dim O As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("[PROC].BD_OPTIONTYPE", fs)
         Return O
     End Function
     ''' <summary>
@@ -248,7 +248,7 @@ Public Class CLS_EXEC02
                     Sql = New StringBuilder(String.Format(" WHERE {0} ", Sql.ToString))
                 End If
 
-                Dim f As String = String.Format(" EXEC PROC.BD_OPTIONTYPE {0}", Sql)
+                Dim f As String = String.Format(" SELECT * FROM (SELECT OPTIONTYPEID ID, OPTIONTYPE, PATH, ICON FROM [PROC].OPTIONTYPE) o {0}", Sql)
                 Dim Dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(f, fs)
                 If Not (Dt Is Nothing) AndAlso Dt.Rows.Count > 0 Then
                     Dim R As New List(Of CLS_OptionTypeInfo)

@@ -22,7 +22,7 @@ Public Class CLS_FILE01
     Public Function Insert(MenuOption As CLS_MenuOptionInfo) As Integer
         If MenuOption Is Nothing Then Throw New Exception("Objeto no inicializado")
         With MenuOption
-            Dim MenuOptionId As Integer = SQL.SQLDisconectedSchema.ExecuteScalar(GetInsertString(MenuOption), Me.ConnectionString)
+            Dim MenuOptionId As Integer = SQL.SQLDisconectedSchema.ExecuteScalar(GetInsertString(MenuOption) & " SELECT SCOPE_IDENTITY()", Me.ConnectionString)
             Me.SaveFileAndIconData(MenuOptionId, .Icon, .FileData)
             Return MenuOptionId
         End With
@@ -51,7 +51,7 @@ Public Class CLS_FILE01
         Try
             If MenuOption Is Nothing Then Throw New Exception("Objeto no inicializado")
             With MenuOption
-                Dim RetVal As Integer = SqlHelper.ExecuteScalar(String.Format("UPDATE T_FILE01 SET MenuId = {0},ItemType={1}, FileFullPath='{2}',ShortDescription ='{3}', LongDescription = '{4}',Parameters='{5}',CreationDate='{6}',ModificationDate='{7}',CreationUser='{8}',ModificationUser='{9}',FileDate='{10}',FileSize={11}, UrlDocumentation='{12}',ProgramCode='{13}', Clave='{14}' WHERE Id={15}", .MenuId, .ItemType, sqlEscape(.FileFullPath), sqlEscape(.ShortDescription), sqlEscape(.LongDescription), sqlEscape(.Parameters), Format(.CreationDate, "dd-MMM-yyyy"), Format(.ModificationDate, "dd-MMM-yyyy"), sqlEscape(.CreationUser), sqlEscape(.ModificationUser), Format(.FileDate, "dd-MMM-yyyy"), .FileSize, sqlEscape(.UrlDocumentation), sqlEscape(.ProgramCode), sqlEscape(.Clave), .Id), ConnectionString)
+                Dim RetVal As Integer = SqlHelper.ExecuteNonQuery(String.Format("UPDATE T_FILE01 SET MenuId = {0},ItemType={1}, FileFullPath='{2}',ShortDescription ='{3}', LongDescription = '{4}',Parameters='{5}',CreationDate='{6}',ModificationDate='{7}',CreationUser='{8}',ModificationUser='{9}',FileDate='{10}',FileSize={11}, UrlDocumentation='{12}',ProgramCode='{13}', Clave='{14}' WHERE Id={15}", .MenuId, .ItemType, sqlEscape(.FileFullPath), sqlEscape(.ShortDescription), sqlEscape(.LongDescription), sqlEscape(.Parameters), Format(.CreationDate, "dd-MMM-yyyy"), Format(.ModificationDate, "dd-MMM-yyyy"), sqlEscape(.CreationUser), sqlEscape(.ModificationUser), Format(.FileDate, "dd-MMM-yyyy"), .FileSize, sqlEscape(.UrlDocumentation), sqlEscape(.ProgramCode), sqlEscape(.Clave), .Id), ConnectionString)
                 If RetVal > 0 Then
                     If (.Icon IsNot Nothing AndAlso .Icon.Length > 0) OrElse (.FileData IsNot Nothing AndAlso .FileData.Length > 0) Then
                         Dim Data As New DataAccess.CLS_DATA([GLOBAL].CONFIG.WelraviaConnectionString)
@@ -85,7 +85,7 @@ Public Class CLS_FILE01
             FileData = MenuOption.FileData
             MenuOption.FileData = Nothing
         End If
-        Dim r As Integer = SQL.SQLDisconectedSchema.ExecuteScalar(Me.GetInsertString(MenuOption), Me.ConnectionString)
+        Dim r As Integer = SQL.SQLDisconectedSchema.ExecuteScalar(Me.GetInsertString(MenuOption) & " SELECT SCOPE_IDENTITY()", Me.ConnectionString)
         If (r > 0) Then
             If (Icon IsNot Nothing AndAlso Icon.Length > 0) OrElse (FileData IsNot Nothing AndAlso FileData.Length > 0) Then
                 Dim Data As New DataAccess.CLS_DATA([GLOBAL].CONFIG.WelraviaConnectionString)
@@ -120,7 +120,7 @@ Public Class CLS_FILE01
     Public Function GetEntityObject(Id As Integer, IncludeFile As Boolean) As CLS_MenuOptionInfo
         Dim BaseObject As CLS_MenuOptionInfo = Nothing
         Try
-            Dim dtBase As DataTable = SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT{0} * FROM T_FILE01 WHERE Id={1}", IIf(IncludeFile, ",FileData", String.Empty), Id), Me.ConnectionString)
+            Dim dtBase As DataTable = SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT * FROM T_FILE01 WHERE Id={1}", IIf(IncludeFile, ",FileData", String.Empty), Id), Me.ConnectionString)
             If dtBase IsNot Nothing AndAlso dtBase.Rows.Count > 0 Then
                 BaseObject = GetEntityObject(dtBase.Rows(0), IncludeFile)
             Else
@@ -242,7 +242,7 @@ Public Class CLS_FILE01
             strscript.AppendLine(String.Format("WHERE GroupCode='{0}'", Replace(GroupCode, "'", "''")))
         Else
             Dim GroupCodes As DataTable = GetGroupUser(Initials)
-            Dim cadena As String = "WHERE GroupCode=ANY ( "
+            Dim cadena As String = "WHERE GroupCode IN ( "
             For Each dr As DataRow In GroupCodes.Rows
                 cadena &= String.Format("'{0}',", Replace(dr("group6").ToString(), "'", "''"))
             Next

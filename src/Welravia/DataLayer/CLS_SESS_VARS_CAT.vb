@@ -53,8 +53,8 @@ Public Class CLS_SESS_VARS_CAT
 
         Dim resultado As Integer
         Try
-            resultado = CInt(sqlHelper.executeScalar("insert into SESS_VARS_CAT (Module_Name, Var_Name, Var_Desc, Var_Type, Create_Date, Var_Mode) Values(" + sqlEscape(Module_Name) + "," + sqlEscape(Var_Name) + "," _
-                                                + sqlEscape(Var_Desc) + "," + sqlEscape(Var_Type) + "," + Create_Date + "," + sqlEscape(Var_Mode) + ")", WelraviaConnectionString))
+            resultado = CInt(sqlHelper.executeScalar("insert into SESS_VARS_CAT (Module_Name, Var_Name, Var_Desc, Var_Type, Create_Date, Var_Mode) Values('" + sqlEscape(Module_Name) + "','" + sqlEscape(Var_Name) + "','" _
+                                                + sqlEscape(Var_Desc) + "','" + sqlEscape(Var_Type) + "','" + Create_Date + "','" + sqlEscape(Var_Mode) + "')", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
@@ -74,9 +74,9 @@ Public Class CLS_SESS_VARS_CAT
 
         Dim resultado As Integer
         Try
-            resultado = CInt(sqlHelper.executeScalar("update SESS_VARS_CAT set Module_Name=" + sqlEscape(Module_Name) + ",Var_Name=" + sqlEscape(Var_Name) _
-                                                       + ",Var_Desc=" + sqlEscape(Var_Desc) + ", Var_Type=" + sqlEscape(Var_Type) + ", Create_Date=" + Create_Date + ", Var_Mode=" + sqlEscape(Var_Mode) _
-                                                       + " Where Module_Name=" + sqlEscape(Module_Name) + " and Var_Name=" + sqlEscape(Var_Name), WelraviaConnectionString))
+            resultado = CInt(sqlHelper.executeScalar("update SESS_VARS_CAT set Module_Name='" + sqlEscape(Module_Name) + "',Var_Name='" + sqlEscape(Var_Name) _
+                                                       + "',Var_Desc='" + sqlEscape(Var_Desc) + "', Var_Type='" + sqlEscape(Var_Type) + "', Create_Date='" + Create_Date + "', Var_Mode='" + sqlEscape(Var_Mode) _
+                                                       + "' Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
@@ -95,7 +95,7 @@ Public Class CLS_SESS_VARS_CAT
 
         Dim resultado As Integer
         Try
-            resultado = CInt(sqlHelper.executeScalar("Delete from SESS_VARS_CAT Where Module_Name=" + sqlEscape(Module_Name) + " and Var_Name=" + sqlEscape(Var_Name), WelraviaConnectionString))
+            resultado = CInt(sqlHelper.executeScalar("Delete from SESS_VARS_CAT Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
@@ -112,7 +112,7 @@ Public Class CLS_SESS_VARS_CAT
 
         Try
 
-            Dim dt As DataTable = sqlHelper.executeDatatable("Select * from SESS_VARS_CAT Where Module_Name=" + sqlEscape(moduleName) + " and Var_Name=" + sqlEscape(varName) + " Order by Module_Name", WelraviaConnectionString)
+            Dim dt As DataTable = sqlHelper.executeDatatable("Select * from SESS_VARS_CAT Where Module_Name='" + sqlEscape(moduleName) + "' and Var_Name='" + sqlEscape(varName) + "' Order by Module_Name", WelraviaConnectionString)
 
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
 

@@ -27,7 +27,7 @@ Namespace Welravia.DataLayer
                     With TaskItemInfo
                         Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(("INSERT INTO CNF_TaskList_Det " +
                         "(TaskList_Id,Item_Id,Item_Description,Item_Type_Id,Item_Param,Item_Order,Next_Item_Succ,Next_Item_Fail,Enabled_Status,Execution_Status,InputVariables,OutputVariables) " +
-                        "VALUES(" & .TaskListId & "," & .ItemId & "," & PROCNASA.Funciones.sqlEscape(.ItemDescription) & "," & .ItemTypeId & "," & PROCNASA.Funciones.sqlEscape(.ItemParam) & "," & .ItemOrder & "," & .NextItemSucc & "," & .NextItemFail & "," & .EnabledStatus & "," & .ExecutionStatus & "," + PROCNASA.Funciones.sqlEscape(.InputVariables) + "," + PROCNASA.Funciones.sqlEscape(.OutputVariables) + ")"), Me.ConnectionString))
+                        "VALUES(" & .TaskListId & "," & .ItemId & ",'" & PROCNASA.Funciones.sqlEscape(.ItemDescription) & "'," & .ItemTypeId & ",'" & PROCNASA.Funciones.sqlEscape(.ItemParam) & "'," & .ItemOrder & "," & .NextItemSucc & "," & .NextItemFail & "," & .EnabledStatus & "," & .ExecutionStatus & ",'" + PROCNASA.Funciones.sqlEscape(.InputVariables) + "','" + PROCNASA.Funciones.sqlEscape(.OutputVariables) + "')"), Me.ConnectionString))
                     End With
                 Else
                     Throw New Exception("El parametro TaskItemInfo es nulo")
@@ -43,7 +43,7 @@ Namespace Welravia.DataLayer
             Try
                 If Not TaskItem Is Nothing Then
                     With TaskItem
-                        Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE CNF_TaskList_Det SET TaskList_Id = {0},Item_Id = {1},Item_Description = {2},Item_Type_Id = {3},Item_Param = {4},Item_Order = {5},Next_Item_Succ = {6},Next_Item_Fail = {7},Enabled_Status = {8},Execution_Status = {9},InputVariables = {10},OutputVariables = {11}",
+                        Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE CNF_TaskList_Det SET TaskList_Id = {0},Item_Id = {1},Item_Description = '{2}',Item_Type_Id = {3},Item_Param = '{4}',Item_Order = {5},Next_Item_Succ = {6},Next_Item_Fail = {7},Enabled_Status = {8},Execution_Status = {9},InputVariables = '{10}',OutputVariables = '{11}' WHERE TaskList_Id = {0} AND Item_Order = {5}",
                                         .TaskListId, .ItemId, PROCNASA.Funciones.sqlEscape(.ItemDescription), .ItemTypeId, PROCNASA.Funciones.sqlEscape(.ItemParam), .ItemOrder, .NextItemSucc, .NextItemFail, .EnabledStatus, .ExecutionStatus, PROCNASA.Funciones.sqlEscape(.InputVariables), PROCNASA.Funciones.sqlEscape(.OutputVariables)), Me.ConnectionString))
                     End With
                 Else
