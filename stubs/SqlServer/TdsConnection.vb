@@ -269,11 +269,12 @@ Namespace SqlServerStandIn
             Dim types = columns.Select(Function(c) TdsType.FromSqlType(c.SqlType)).ToArray()
             _w.U8(&H81) : _w.Num(types.Length, 2)
             For i = 0 To types.Length - 1
-                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8), 2) ' user type; flags: nullable, updatable unknown
+                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8) Or If(columns(i).IsIdentity, &H10, 0), 2) ' user type; flags: nullable, updatable unknown, identity
                 types(i).WriteInfo(_w)
                 Dim name = If(columns(i).Name, "")
                 _w.BVarChar(name.Substring(0, Math.Min(name.Length, 128)))
             Next
+            BrowseInfo(columns)
             Dim n = 0L
             For Each row In If(rows, Enumerable.Empty(Of Object()))
                 _w.U8(&HD1)
@@ -281,6 +282,29 @@ Namespace SqlServerStandIn
                 n += 1
             Next
             _pending = True : _pendingFromRows = True : _pendingSelect = True : _pendingCount = n
+        End Sub
+
+        ''' <summary>Browse mode (SET NO_BROWSETABLE ON): TABNAME names the base tables, COLINFO ties each column to its table, key and base name.</summary>
+        Private Sub BrowseInfo(columns As IList(Of ResultColumn))
+            Dim tables = columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct().ToList()
+            If tables.Count = 0 Then Return
+            Dim tabname As New List(Of Byte)
+            For Each t In tables
+                Dim parts = t.Split("."c)
+                tabname.Add(CByte(parts.Length))
+                For Each part In parts
+                    tabname.AddRange(BitConverter.GetBytes(CUShort(part.Length))) : tabname.AddRange(Encoding.Unicode.GetBytes(part))
+                Next
+            Next
+            _w.U8(&HA4) : _w.Num(tabname.Count, 2) : _w.Bytes(tabname.ToArray())
+            Dim colinfo As New List(Of Byte)
+            For i = 0 To columns.Count - 1
+                Dim c = columns(i)
+                Dim renamed = c.BaseTable IsNot Nothing AndAlso c.BaseColumn <> c.Name
+                colinfo.AddRange({CByte(i + 1), CByte(tables.IndexOf(c.BaseTable) + 1), CByte(If(c.BaseTable Is Nothing, 4, 0) Or If(c.IsKey, 8, 0) Or If(renamed, &H20, 0))})
+                If renamed Then colinfo.Add(CByte(c.BaseColumn.Length)) : colinfo.AddRange(Encoding.Unicode.GetBytes(c.BaseColumn))
+            Next
+            _w.U8(&HA5) : _w.Num(colinfo.Count, 2) : _w.Bytes(colinfo.ToArray())
         End Sub
 
         Public Sub StatementDone(rowCount As Long?) Implements IResultSink.StatementDone
