@@ -143,4 +143,178 @@ Public Class WelraviaTests
         Assert.False(Log.UpdateSCCBitacora(-1, Wel))
         Assert.Equal(1, Log.GetSCCBitacora(Wel).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub MenuOptionFilesKeepTheirIconAndData()
+        SqlHelper.ExecuteNonQuery("DELETE FROM T_FILE01", Wel)
+        Dim Files As New CLS_FILE01()
+        Dim Id = Files.Insert(New CLS_MenuOptionInfo With {.MenuId = 5, .Clave = "K1", .ItemType = 1, .FileFullPath = "c:\a.exe", .ShortDescription = "O'Brien", .CreationDate = Today,
+                              .ModificationDate = Today, .FileDate = Today, .FileSize = 10, .ProgramCode = "10", .Icon = {1, 2}, .FileData = {3, 4}})
+        Dim Saved = Files.GetEntityObject(Id, True)
+        Assert.Equal({"K1", "O'Brien", "c:\a.exe"}, {Saved.Clave, Saved.ShortDescription, Saved.FileFullPath})
+        Assert.Equal({New Byte() {1, 2}, New Byte() {3, 4}}, {Saved.Icon, Saved.FileData})
+        Assert.Equal(Today, Saved.CreationDate)
+        Saved.ShortDescription = "Invoices"
+        Saved.Icon = {5}
+        Saved.FileData = Nothing
+        Assert.Equal(1, Files.Update(Saved))
+        Saved = Files.GetEntityObject(Id, False)
+        Assert.Equal("Invoices", Saved.ShortDescription)
+        Assert.Null(Saved.Icon)
+        Assert.Equal(New Byte() {5}, Files.GetEntityObject(Id, True).Icon)
+        Assert.True(Files.SaveFileAndIconData(Id, Nothing, {6}))
+        Assert.False(Files.SaveFileAndIconData(0, Nothing, {6}))
+        Dim Other = Files.CreateMenuOption(New CLS_MenuOptionInfo With {.MenuId = 5, .Clave = "K2", .CreationDate = Today, .ModificationDate = Today, .FileDate = Today, .FileData = {7}})
+        Assert.Equal(New Byte() {7}, Files.FindBy(New CLS_MenuOptionInfo With {.Clave = "K2"}, True).Single().FileData)
+        Assert.Equal(2, Files.FindBy(New CLS_MenuOptionInfo With {.MenuId = 5}, False).Count)
+        Assert.Equal(2, Files.GetOptionTable().Rows.Count)
+        Assert.Equal(New Byte() {6}, CType(Files.GetOptionTable(True).Rows(0)("FileData"), Byte()))
+        Files.Delete(New CLS_MenuOptionInfo With {.Id = Other})
+        Assert.Equal(0, Files.GetEntityObject(Other, False).Id)
+        Assert.Throws(Of Exception)(Function() Files.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub OptionsVisibleToAUserByInitialsAndGroups()
+        SqlHelper.ExecuteNonQuery("DELETE FROM T_FILE01; DELETE FROM T_FILE02", Wel)
+        SqlHelper.ExecuteNonQuery("DELETE FROM t_permiso07; INSERT INTO t_permiso07 (INICPW, group6) VALUES ('AR', 'G1'), ('AR', 'G2')", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString)
+        SqlHelper.ExecuteNonQuery("INSERT INTO T_FILE01 (Clave, Modulo, FileName) VALUES ('A', 'Sales', 'a.exe'), ('B', 'Stock', 'b.exe'), ('C', 'Stock', 'c.exe')", Wel)
+        SqlHelper.ExecuteNonQuery("INSERT INTO T_FILE02 (FILE01_ID, INITIALS, PositionCode, GroupCode) SELECT Id, 'AR', 'P1', CASE Clave WHEN 'A' THEN 'G1' WHEN 'B' THEN 'G2' ELSE 'G9' END FROM T_FILE01", Wel)
+        Dim Files As New CLS_FILE01()
+        Assert.Equal(2, Files.GetGroupUser("AR").Rows.Count)
+        Dim Visible = Files.GetOptionTableForUSer("AR", "P%", Nothing)
+        Assert.Equal({"A", "B"}, Visible.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Clave"))))
+    End Sub
+
+    <Fact>
+    Public Sub ModuleVariablesThroughTheirProcedures()
+        SqlHelper.ExecuteNonQuery("DELETE FROM XIModuleVariables", Wel)
+        Dim Variables As New CLS_ModuleVariablesDAL() With {.ConnectionString = Wel}
+        Assert.Equal(1, Variables.Insert(New CLS_ModuleVariablesInfo With {.ModuleName = "Sales", .VariableName = "Rate", .Description = "Tax's rate", .Type = "N", .CreateDate = "2026-01-02", .Mode = "R"}))
+        Assert.Equal(-1, Variables.Insert(New CLS_ModuleVariablesInfo With {.ModuleName = "Sales", .VariableName = "Rate"}))
+        Dim Loaded As New CLS_ModuleVariablesInfo With {.ModuleName = "Sales", .VariableName = "Rate"}
+        Dim Loader As New CLS_ModuleVariablesDAL(Loaded)
+        Assert.Equal({"Tax's rate", "N", "R"}, {Loaded.Description, Loaded.Type, Loaded.Mode})
+        Loaded.Description = "VAT"
+        Assert.Equal(1, Variables.Update(Loaded))
+        Assert.Equal("VAT", Variables.findBy(New CLS_ModuleVariablesInfo With {.Type = "N"}).Single().Description)
+        Assert.Equal(1, Variables.GetSimpleHelpTable().Rows.Count)
+        Assert.Equal(0, Variables.GetSimpleHelpTable("X").Rows.Count)
+        Assert.Equal(1, Variables.Delete(Loaded))
+        Assert.Null(Variables.findBy(New CLS_ModuleVariablesInfo With {.Type = "N"}))
+    End Sub
+
+    <Fact>
+    Public Sub RibbonOptionLists()
+        SqlHelper.ExecuteNonQuery("DELETE FROM F_CFG_MENU; DELETE FROM f_cfg_menu_prog; INSERT INTO F_CFG_MENU (Id, Descripcion) VALUES (1, 'Sales'), (2, 'Stock'), (3000, 'Hidden'); INSERT INTO f_cfg_menu_prog (menu_id, program_code, Opcion) VALUES (1, '10', 'Opt''1')", Wel)
+        Dim Ribbon As New CLS_RibbonConfiguration()
+        Assert.Equal(2, Ribbon.GetSimpleTable().Rows.Count)
+        Assert.Equal(2, Ribbon.GetOptionMenu().Rows.Count)
+        Assert.Equal(CObj(2), Ribbon.GetUnassignedOptionMenu().Rows.Cast(Of DataRow).Single()("Id"))
+        Assert.Equal(1, Ribbon.GetOptionMenu("Opt'1", "10"))
+    End Sub
+
+    Private Function NewPage(Ribbon As CLS_RibbonConfiguration) As Integer()
+        SqlHelper.ExecuteNonQuery("DELETE FROM F_CFG_RIBBON_ITEM", Wel)
+        Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.Descripcion = "Home", .Order = 1, .ItemType = 1, .ProgramCode = "10"})
+        Dim Page = CInt(Ribbon.RibbonGetElementId("10", 1, "Home", 0))
+        Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = Page, .Descripcion = "Tools", .Order = 1, .ItemType = 2, .ProgramCode = "10"})
+        Dim Group = CInt(Ribbon.RibbonGetElementId("10", 2, "Tools", Page))
+        Ribbon.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = Group, .Descripcion = "Print", .MenuOptionId = 1, .Order = 1, .ItemType = 3, .ProgramCode = "10"})
+        Return {Page, Group, CInt(Ribbon.RibbonGetElementId("10", 3, "Print", Group))}
+    End Function
+
+    <Fact>
+    Public Sub RibbonPagesGroupsAndItems()
+        Dim Ribbon As New CLS_RibbonConfiguration()
+        Dim Ids = NewPage(Ribbon)
+        Dim Page As DataTable = Ribbon.GetPageConfiguration("Home", "10")
+        Assert.Equal(CObj("Tools"), Page.Rows.Cast(Of DataRow).Single()(2))
+        Assert.Null(Ribbon.GetPageConfiguration(" "))
+        Assert.Equal(CObj("Print"), Ribbon.RibbonGetFieldValue(Ids(2), "Descripcion"))
+        Assert.Equal(1, Ribbon.RibbonUpdateOrder(Ids(2), 5))
+        Dim Item = Ribbon.RibbonGetElementById(Ids(2))
+        Assert.Equal({5, 1, Ids(1)}, {Item.Order, Item.MenuOptionId, Item.ParentId})
+        Item.Descripcion = "Print it"
+        Assert.Equal(Ids(2), Ribbon.UpdateChild(Item))
+        Dim Group = Ribbon.RibbonGetElementById(Ids(1))
+        Group.Descripcion = "Tools'"
+        Assert.Equal(Ids(1), Ribbon.UpdateParent(Group))
+        Assert.Equal({"Print it", "Tools'"}, {Ribbon.RibbonGetElementById(Ids(2)).Descripcion, Ribbon.RibbonGetElementById(Ids(1)).Descripcion})
+        Assert.Equal("10", Ribbon.FindProgramCodeItem(Ids(2)))
+        Assert.Equal("False", Ribbon.FindProgramCodeItem(0))
+        Assert.Null(Ribbon.RibbonGetElementById(-1))
+        Assert.False(Ribbon.PageAlreadyExists("Home"))
+        SqlHelper.ExecuteNonQuery("UPDATE F_CFG_RIBBON_ITEM SET ParentId = NULL WHERE ItemType = 1", Wel)
+        Assert.True(Ribbon.PageAlreadyExists("Home"))
+    End Sub
+
+    <Fact>
+    Public Sub RibbonIsPruned()
+        Dim Ribbon As New CLS_RibbonConfiguration()
+        Dim Ids = NewPage(Ribbon)
+        Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(0), .Descripcion = "Empty", .Order = 2, .ItemType = 2, .ProgramCode = "10"})
+        Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(0), .Descripcion = "Other", .Order = 3, .ItemType = 2, .ProgramCode = "20"})
+        Ribbon.RibbonFixGroupProgramCode(Ids(0), "10")
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Other'"))
+        Ribbon.RibbonRemoveEmptyGroups(Ids(0))
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Empty'"))
+        Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Tools'"))
+        Ribbon.RibbonRemoveItems(Ids(1).ToString(), New List(Of Integer) From {Ids(2)})
+        Assert.Equal(CObj(3), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
+        Ribbon.RibbonRemoveItems(Ids(1).ToString(), New List(Of Integer) From {-1})
+        Assert.Equal(CObj(2), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
+        Ribbon.RibbonRemoveItems(New List(Of Integer) From {Ids(1)})
+        Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
+    End Sub
+
+    <Fact>
+    Public Sub SessionVariableCatalogue()
+        SqlHelper.ExecuteNonQuery("DELETE FROM SESS_VARS_CAT", Wel)
+        Dim Variable As New CLS_SESS_VARS_CAT() With {.Module_Name = "Sales", .Var_Name = "User's", .Var_Desc = "who", .Var_Type = "S", .Var_Mode = "R"}
+        Assert.NotEqual(-1, Variable.Insert())
+        Dim Loaded As New CLS_SESS_VARS_CAT("Sales", "User's")
+        Assert.Equal({"who", "S", "R"}, {Loaded.Var_Desc, Loaded.Var_Type, Loaded.Var_Mode})
+        Assert.Equal(Today, Loaded.Create_Date)
+        Loaded.Var_Desc = "user"
+        Assert.NotEqual(-1, Loaded.Update())
+        Assert.Equal("user", CLS_SESS_VARS_CAT.findBy(New CLS_SESS_VARS_CAT() With {.Var_Type = "S"}).Single().Var_Desc)
+        Assert.Null(CLS_SESS_VARS_CAT.findBy(New CLS_SESS_VARS_CAT() With {.Var_Type = "X"}))
+        Assert.NotEqual(-1, Loaded.Delete())
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM SESS_VARS_CAT"))
+    End Sub
+
+    <Fact>
+    Public Sub TaskListItems()
+        SqlHelper.ExecuteNonQuery("DELETE FROM CNF_TaskList_Det", Wel)
+        Dim Items As New CLS_TASKLIST_DET()
+        For Order = 1 To 2
+            Items.Insert(New CLS_TaskItemInfo With {.TaskListId = 1, .ItemId = 10 + Order, .ItemDescription = "Load O'Hara " & Order, .ItemTypeId = 2, .ItemParam = "p",
+                         .ItemOrder = Order, .NextItemSucc = Order + 1, .EnabledStatus = 1, .InputVariables = "in", .OutputVariables = "out"})
+        Next
+        Dim Item = Items.GetTaskListItem(1, 1)
+        Assert.Equal({"Load O'Hara 1", "p", "in", "out"}, {Item.ItemDescription, Item.ItemParam, Item.InputVariables, Item.OutputVariables})
+        Item.ItemDescription = "Import"
+        Items.Update(Item)
+        Assert.Equal({"Import", "Load O'Hara 2"}, {Items.GetTaskListItem(1, 1).ItemDescription, Items.GetTaskListItem(1, 2).ItemDescription})
+        Assert.Equal(12, Items.FindBy(New CLS_TaskItemInfo With {.ItemDescription = "O'Hara"}).Single().ItemId)
+        Items.Delete(1, 2)
+        Assert.Null(Items.GetTaskListItem(1, 2))
+        Assert.True(Items.ClearItems(1))
+        Assert.Null(Items.FindBy(New CLS_TaskItemInfo With {.TaskListId = 1}))
+    End Sub
+
+    <Fact>
+    Public Sub TaskListExecutionLog()
+        SqlHelper.ExecuteNonQuery("DELETE FROM TRAMITES_TRD.TL_TASKLIST_LOG", Wel)
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Iniciales = "AR"}
+        Dim At = New Date(2026, 3, 4, 5, 6, 7)
+        Dim Log As New CLS_TASKLIST_LOG() With {.TaskList_id = 7, .TaskList_Name = "Night's", .Item_Id = 1, .Item_Desc = "Load", .Item_Order = 1, .Event_Type = 2, .Event_Date = At, .Event_Desc = "ok", .Event_Result = 1}
+        Assert.NotEqual(-1, Log.Insert())
+        Dim Loaded As New CLS_TASKLIST_LOG(7, At)
+        Assert.Equal({"Night's", "Load", "ok", "AR"}, {Loaded.TaskList_Name, Loaded.Item_Desc, Loaded.Event_Desc, Loaded.Event_User})
+        Assert.Equal(At, Loaded.Event_Date)
+        Assert.Equal(At, CLS_TASKLIST_LOG.findBy(New CLS_TASKLIST_LOG() With {.TaskList_id = 7}).Single().Event_Date)
+        Assert.Null(CLS_TASKLIST_LOG.findBy(New CLS_TASKLIST_LOG() With {.TaskList_id = 8}))
+    End Sub
 End Class

@@ -37,11 +37,11 @@ Namespace Welravia.DataLayer
             Dim Query As New System.Text.StringBuilder
             ' Only {0} and {1} are used here and the extra arguments are ignored. The next line
             ' uses {2} and {3}, so a page matches on name, ItemType other than 0, no parent, and a
-            ' non-empty PROGRAM_CODE.
+            ' non-empty ProgramCode.
             Query.AppendLine(String.Format("SELECT count(*) FROM " & TABLE_NAME & " Where {0}='{1}'", FieldNames.Descripcion, SqlText(PageName), FieldNames.ProgramCode, SqlText(PageName), FieldNames.ItemType, 0))
             Query.AppendLine(String.Format("And {2}<>'{3}'", FieldNames.Descripcion, SqlText(PageName), FieldNames.ItemType, 0))
             Query.AppendLine("and ParentId is null")
-            Query.AppendLine("and isnull(PROGRAM_CODE,'')<>''")
+            Query.AppendLine("and isnull(PROGRAMCODE,'')<>''")
 
             Dim Result As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query.ToString, Me.ConnectionString)
             ' A missing or non-numeric count counts as "does not exist".
@@ -118,8 +118,8 @@ Namespace Welravia.DataLayer
             Dim Id As Integer = Nothing
             If RibbonConfigurationInfo Is Nothing = False Then
                 Dim Params = RibbonConfigurationInfo
-                ' Same positional insert as InsertChild, but without a MenuOptionId value.
-                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',{2},{3}, '{4}')", Params.ParentId, SqlText(Params.Descripcion), Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
+                ' Same positional insert as InsertChild, with a NULL MenuOptionId.
+                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',NULL,{2},{3}, '{4}')", Params.ParentId, SqlText(Params.Descripcion), Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
             End If
             Return Id
         End Function
@@ -209,7 +209,7 @@ Namespace Welravia.DataLayer
             Dim Sentence As String = String.Empty
 
             Sentence += "delete  from F_CFG_RIBBON_ITEM"
-            Sentence += String.Format(" where Id not in (SELECT parentid FROM F_CFG_RIBBON_ITEM WHERE  ParentId = {0})", PageId)
+            Sentence += String.Format(" where Id not in (SELECT ISNULL(ParentId, 0) FROM F_CFG_RIBBON_ITEM) And ParentId = {0}", PageId)
             Sentence += " And itemType=2"
 
 
