@@ -6,8 +6,8 @@ Public Class WelraviaTests
     Public Sub New(fixture As ServerFixture)
     End Sub
 
-    Private Function Scalar(Sql As String, Optional Cnn As String = Nothing) As Object
-        Return SqlHelper.ExecuteScalar(Sql, If(Cnn, Wel))
+    Private Function Scalar(Sql As String) As Object
+        Return SqlHelper.ExecuteScalar(Sql, Wel)
     End Function
 
     <Fact>
@@ -79,8 +79,8 @@ Public Class WelraviaTests
     <Fact>
     Public Sub AuditEntriesAreWrittenAndReported()
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora", Wel)
-        SqlHelper.ExecuteNonQuery("INSERT INTO usuarios (Nombre, Puesto, UserName) VALUES ('Ana Ruiz', 'Clerk', 'ana')", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString)
-        Dim UserId = CInt(Scalar("SELECT MAX(ID) FROM usuarios", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString))
+        Dim UserId = 4107
+        SqlHelper.ExecuteNonQuery("INSERT INTO usuarios (ID, Nombre, Puesto, UserName) VALUES (4107, 'Ana Ruiz', 'Clerk', 'ana')", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString)
         Dim Log As New CLS_Bitacora()
         Dim First = Log.PushBitacora(UserId, CType(3, CLS_BitacoraInfo.eType), "O'Neil logged in", "PC-1")
         Dim Second = Log.PushBitacora(New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.ID = UserId, .Iniciales = "AR", .Nombre = "Ana"}, CType(4, CLS_BitacoraInfo.eType),

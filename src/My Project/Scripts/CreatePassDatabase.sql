@@ -2,6 +2,6 @@
 
 -- Welravia (issue 10): the users that the audit log reports name, and the users' groups.
 IF OBJECT_ID('usuarios', 'U') IS NULL
-CREATE TABLE usuarios (ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Nombre NVARCHAR(100) NULL, Puesto NVARCHAR(100) NULL, UserName NVARCHAR(50) NULL);
+CREATE TABLE usuarios (ID INT NULL, Nombre NVARCHAR(100) NULL, Puesto NVARCHAR(100) NULL, UserName NVARCHAR(50) NULL);
 IF OBJECT_ID('t_permiso07', 'U') IS NULL
 CREATE TABLE t_permiso07 (INICPW NVARCHAR(10) NOT NULL, group6 NVARCHAR(50) NOT NULL);
