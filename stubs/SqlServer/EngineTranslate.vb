@@ -512,6 +512,8 @@ Namespace SqlServerStandIn
                 End If
                 Return Tsql("cv", {Expr(e), "'datetime'"})
             End If
+            ' A string beside a bit is read as a bit ('True', 'False', '1'), as bit ranks above it.
+            If BaseType(TypeOfExpr(other)) = "bit" AndAlso TypeOf e Is StringLiteral Then Return Session.Lit(Conv(CType(e, StringLiteral).Value, "bit"))
             Return Expr(e)
         End Function
 
