@@ -60,7 +60,7 @@ Public Class CLS_MenuPermitions
         End If
 
 
-        script = New StringBuilder("DELETE FROM XIClientMenuPermissions Where XIInitials ='")
+        script = New StringBuilder($"DELETE FROM XIClientMenuPermissions Where XIInitials ='{SqlText(Initials)}'")
         script.AppendLine()
         script.AppendLine("    --check for existing -- delete --")
         script.AppendLine("SET NOCOUNT ON")
@@ -98,7 +98,7 @@ Public Class CLS_MenuPermitions
         If Not renglones Is Nothing AndAlso renglones.Rows.Count > 0 Then
             Dim script As New StringBuilder()
             For Each row As DataRow In renglones.Rows
-                script.AppendLine($"EXEC Usp_SaveUserPermition '{SqlText(Initials)}', {row("NOMCODIGO")}, {1}")
+                script.AppendLine($"EXEC Usp_SaveUserPermition '{SqlText(Initials)}', {row("CODIGONIVMEN")}, {1}")
             Next
             ExecuteNonQuery(script.ToString, ConnectionString)
             Return True
@@ -160,7 +160,7 @@ Public Class CLS_MenuPermitions
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
 
-            sql = $"EXEC Usp_GetGroupPermitions '{criteria}'"
+            sql = $"EXEC Usp_GetGroupPermitions '{SqlText(criteria)}'"
         End If
 
         dtGroup = ExecuteDatatable(sql, ConnectionString)
@@ -193,14 +193,13 @@ Public Class CLS_MenuPermitions
 
             Dim criteria As String = "WHERE XINITIALS IN ("
             For Each x_row As DataRow In dtGroup.Rows
-                criteria &= $"'{x_row("INICPW")}',"
+                criteria &= $"'{x_row("group6")}',"
             Next
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
 
-            x_sql.AppendLine($"@criteria = '{criteria}'")
+            x_sql.AppendLine($"@criteria = '{SqlText(criteria)}'")
         End If
-        x_sql.AppendLine("GO")
         Return ExecuteDatatable(x_sql.ToString(), Me.ConnectionString)
     End Function
 
@@ -218,14 +217,13 @@ Public Class CLS_MenuPermitions
 
             Dim criteria As String = "WHERE XINITIALS IN ("
             For Each x_row As DataRow In dtGroup.Rows
-                criteria &= $"'{x_row("INICPW")}',"
+                criteria &= $"'{x_row("group6")}',"
             Next
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
 
-            x_sql.AppendLine($"@criteria = '{criteria}'")
+            x_sql.AppendLine($"@criteria = '{SqlText(criteria)}'")
         End If
-        x_sql.AppendLine("GO")
         Return ExecuteDatatable(x_sql.ToString(), Me.ConnectionString)
     End Function
 

@@ -203,7 +203,7 @@ Public Class CLS_NIVMEN00
                     ' here. ABCPUSER is removed first because it is matched through SECMEN00.
                     PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery( _
                            String.Format("DELETE FROM ABCPUSER WHERE INITIALS+ID in(" _
-                                & "SELECT INITSEC+CODIGONIVMEN+BREAK FROM SECMEN00" _
+                                & "SELECT INITSEC+CODNIVMENN FROM SECMEN00" _
                                 & " WHERE CODNIVMENN = {0})", MenuId.ToString), _ConnectionString)
 
                     PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery( _
@@ -273,11 +273,11 @@ Public Class CLS_NIVMEN00
         Try
 
             Dim SqlCommand As New System.Text.StringBuilder
-            SqlCommand.AppendLine(String.Format("SELECT m.*,mo.* FROM NIVMEN00 m LEFT JOIN NIVMENUOPC00 mo ON m.CODIGONIVMEN=mo.CODMENU"))
+            SqlCommand.AppendLine(String.Format("SELECT m.* FROM NIVMEN00 m LEFT JOIN NIVMENUOPC00 mo ON m.CODIGONIVMEN=mo.CODMENU"))
             SqlCommand.AppendLine(String.Format(" WHERE [{0}]='{1}' ", "NOMBRE", LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuInfo.OptionName)))
             SqlCommand.AppendLine(String.Format(" AND [{0}]='{1}' ", "CODIGOPROG", LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuInfo.ProgramCode)))
             SqlCommand.AppendLine(String.Format(" AND [{0}]='{1}' ", "ACTIVO", MenuInfo.IsActive))
-            SqlCommand.AppendLine(String.Format(" AND [{0}]='{1}' ", "CODSISTEMA", MenuInfo.ParentId))
+            SqlCommand.AppendLine(String.Format(" AND [{0}]='{1}' ", "CODSISTEMA", MenuInfo.SystemId))
 
             Dim dt As DataTable = _
             LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable( _
@@ -323,7 +323,7 @@ Public Class CLS_NIVMEN00
                     If Not IsDBNull(Row.Item("CODPADRE")) Then .ParentId = Row.Item("CODPADRE")
                     .Code = Row.Item("CODIGO").ToString.Trim
                     .OptionName = Row.Item("NOMBRE").ToString.Trim
-                    .Description = Row.Item("DESCRIPCION").ToString.Trim
+                    .Description = Row.Item("DESCRIPCIONNOM").ToString.Trim
                     If Not IsDBNull(Row.Item("ACTIVO")) Then .IsActive = Row.Item("ACTIVO")
                     If Not IsDBNull(Row.Item("CODSISTEMA")) Then .SystemId = Row.Item("CODSISTEMA")
                     If Not IsDBNull(Row.Item("PERMITEPOST")) Then .Permit = Row.Item("PERMITEPOST")
@@ -376,7 +376,7 @@ Public Class CLS_NIVMEN00
 
                     If .Description.Trim.ToUpper <> Constraint.Description.Trim.ToUpper Then
                         If Not String.IsNullOrEmpty(SqlCommand.ToString.Trim) Then SqlCommand.Append(" AND ")
-                        SqlCommand.Append(String.Format(" ([DESCRIPCION]='{0}')", _
+                        SqlCommand.Append(String.Format(" ([DESCRIPCIONNOM]='{0}')", _
                                                         PROCNASA.Funciones.sqlEscape(.Description)))
                     End If
 
@@ -574,7 +574,7 @@ Public Class CLS_NIVMEN00
                     ' @MENUID has to be captured straight after the first insert. @@IDENTITY holds
                     ' the last identity value generated in the session, so any later insert in
                     ' this batch would replace it.
-                    sSQLText.AppendLine("SET @MENUID=@@IDENTITY")
+                    sSQLText.AppendLine("DECLARE @MENUID INT=@@IDENTITY")
                     sSQLText.AppendLine("PRINT @MENUID")
                     sSQLText.AppendLine("--INSERTAR ASOCIANDO USUARIOS DEL MENU PADRE")
                     ' The "=" subquery must yield at most one NIVMEN00 row. If several rows match
@@ -586,18 +586,6 @@ Public Class CLS_NIVMEN00
                                                 & " WHERE UNIQUENAME IN(SELECT CODIGONIVMENUOPC" _
                                                 & " FROM NIVMENUOPC00 WHERE CODMENU ={0} AND TIPO=1))", MenuConfig.ParentId, MenuConfig.OptionName))
 
-                    sSQLText.AppendLine(String.Format("INSERT INTO NIVMEN00([CODPADRE],[CODIGO],[NOMBRE],[DESCRIPCIONNOM],[ACTIVO],[CODSISTEMA],[PERMITEPOST],[ISBOTON],[CODIGOPROG],[UNIQUENAME], [FECHAMODI] , [USUARIOMODI]) " _
-                   & "VALUES({0},'{1}','{2}','{3}',{4},{5},{6},{7},'{8}','{9}', GETDATE(),'admin');",
-                   MenuConfig.ParentId,
-                   LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuConfig.Code),
-                   LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuConfig.OptionName),
-                   LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuConfig.Description),
-                   IIf(MenuConfig.IsActive, 1, 0),
-                   MenuConfig.SystemId,
-                   MenuConfig.Permit,
-                   IIf(MenuConfig.IsShortcut, 1, 0),
-                   LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuConfig.ProgramCode),
-                   LORVAVEX.PROCNASA.Funciones.sqlEscape(MenuConfig.UniqueName)))
 
                     ' This final SELECT is the only result set the batch returns, so ExecuteScalar
                     ' yields the id captured after the first insert.
@@ -626,7 +614,6 @@ Public Class CLS_NIVMEN00
                                 sSQLText.AppendLine(String.Format("--CREAR REGISTRO PARA EL USUARIO {0} EN SECMEN00 MENÚ {1}", _
                                                                   usr.Initials, ScalarObject.ToString))
 
-                                sSQLText.AppendLine("SELECT * FROM SECMEN00 WHERE CODNIVMENN=")
                                 sSQLText.AppendLine(String.Format("INSERT INTO SECMEN00 (CODNIVMENN, INITSEC,[BREAK]) VALUES ({1},'{0}',0)", _
                                                                   LORVAVEX.PROCNASA.Funciones.sqlEscape(usr.Initials), _
                                                                   ScalarObject.ToString))
@@ -662,7 +649,7 @@ Public Class CLS_NIVMEN00
                             ' @MENUID is reused here and now holds the identity of the row added
                             ' by GetInsertString, not the menu id. The NIVMENUOPC00 and FILEDATA
                             ' statements below key on this new value.
-                            sSQLText.AppendLine("SET @MENUID=@@IDENTITY")
+                            sSQLText.AppendLine("DECLARE @MENUID INT=@@IDENTITY")
                             sSQLText.AppendLine("PRINT @MENUID")
                             sSQLText.AppendLine("--INSERTAR ASOCIANDO USUARIOS DEL MENU PADRE")
                             ' Links the new menu (CODMENU) to the new file row, copying CODIGO
@@ -1134,7 +1121,7 @@ Public Class CLS_NIVMEN00
                     If Row.Table.Columns.Contains("CODPADRE") AndAlso Not IsDBNull(Row.Item("CODPADRE")) Then .ParentId = Row.Item("CODPADRE")
                     If Row.Table.Columns.Contains("CODIGO") Then .Code = Row.Item("CODIGO").ToString.Trim
                     If Row.Table.Columns.Contains("NOMBRE") Then .OptionName = Row.Item("NOMBRE").ToString.Trim
-                    If Row.Table.Columns.Contains("DESCRIPCION") Then .Description = Row.Item("DESCRIPCION").ToString.Trim
+                    If Row.Table.Columns.Contains("DESCRIPCIONNOM") Then .Description = Row.Item("DESCRIPCIONNOM").ToString.Trim
                     If Row.Table.Columns.Contains("ACTIVO") AndAlso Not IsDBNull(Row.Item("ACTIVO")) Then .IsActive = Row.Item("ACTIVO")
                     If Row.Table.Columns.Contains("CODSISTEMA") AndAlso Not IsDBNull(Row.Item("CODSISTEMA")) Then .SystemId = Row.Item("CODSISTEMA")
                     If Row.Table.Columns.Contains("PERMITEPOST") AndAlso Not IsDBNull(Row.Item("PERMITEPOST")) Then .Permit = Row.Item("PERMITEPOST")
