@@ -197,7 +197,7 @@ Public Class DorvovikTests
         Users.Update(Saved)
         Assert.Equal("jd@example.com", Users.GetEntityObject("jdoe").Email)
         Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id))
-        Assert.Contains(Users.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CStr(r("USUARIO")) = "jdoe")
+        Assert.Contains(Users.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) "jdoe".Equals(r("USUARIO")))
         Assert.Null(Users.GetEntityObject(-1))
     End Sub
 End Class

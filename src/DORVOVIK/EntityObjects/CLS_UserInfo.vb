@@ -1,6 +1,11 @@
 Namespace DORVOVIK.EntityObjects
     ''' <summary>A user of the Pass database.</summary>
     Public Class CLS_UserInfo
+        ''' <summary>A user's level, as NIVEL_USUARIOS stores it.</summary>
+        Public Enum enumLevel
+            User = 1
+        End Enum
+
         Public Property Id As Integer
         Public Property ChiefId As Integer
         Public Property Code As String = String.Empty
