@@ -136,5 +136,18 @@ Namespace My.Resources
                 Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("logoprinksmall"))))
             End Get
         End Property
+
+        ' InternalBooks part 2 (issue 15)
+        Friend ReadOnly Property GetSimpleHelp() As String
+            Get
+                Return ResourceManager.GetString("GetSimpleHelp")
+            End Get
+        End Property
+
+        Friend ReadOnly Property NoBookName() As String
+            Get
+                Return ResourceManager.GetString("NoBookName")
+            End Get
+        End Property
     End Module
 End Namespace

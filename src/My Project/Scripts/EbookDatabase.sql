@@ -111,3 +111,71 @@ CREATE TABLE iSemaphoreConfig (
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
+
+-- InternalBooks part 2 (issue 15): the internal books of CLS_ForumQuestionDAL … CLS_ResultadoProceso_DAL, found by name through eBOOK_DataDictionaryBooks,
+-- and the framework's data dictionary tables DDDICNASA (columns per table, filled from the tables made so far) and DDSPNASA (stored procedures).
+IF OBJECT_ID('iQuestions', 'U') IS NULL
+CREATE TABLE iQuestions (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Name VARCHAR(500) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iQuestions')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iQuestions', 'iQuestions');
+
+IF OBJECT_ID('iForumTopic', 'U') IS NULL
+CREATE TABLE iForumTopic (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Name VARCHAR(500) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iForumTopic')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iForumTopic', 'iForumTopic');
+
+IF OBJECT_ID('Meses', 'U') IS NULL
+CREATE TABLE Meses (Id INT NOT NULL PRIMARY KEY, Name VARCHAR(50) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'Meses')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('Meses', 'Meses');
+
+IF OBJECT_ID('ProgramParameters', 'U') IS NULL
+CREATE TABLE ProgramParameters (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ID_Procedure INT NULL,
+    NAME VARCHAR(100) NULL,
+    DESCRIPTION VARCHAR(500) NULL,
+    Comparator VARCHAR(20) NULL,
+    Default_Value VARCHAR(500) NULL,
+    Environment_Variable INT NULL,
+    Field_Type VARCHAR(50) NULL,
+    Id_Help INT NULL,
+    Mandatory BIT NULL,
+    Read_Only BIT NULL,
+    Type VARCHAR(50) NULL,
+    FatherField VARCHAR(100) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProgramParameters')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProgramParameters', 'ProgramParameters');
+
+IF OBJECT_ID('ProceduresDb', 'U') IS NULL
+CREATE TABLE ProceduresDb (
+    PK_PROCEDURES_DB INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CODE VARCHAR(50) NULL,
+    NAME VARCHAR(128) NULL,
+    DESCRIPTION VARCHAR(500) NULL,
+    PROCEDURESQL VARCHAR(MAX) NULL,
+    FG_INTERACTIVE_MODE INT NULL,
+    CONFIRMATIONMENSSAGE VARCHAR(500) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProceduresDb')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProceduresDb', 'ProceduresDb');
+
+IF OBJECT_ID('DICCIONARIODETALLE', 'U') IS NULL
+CREATE TABLE DICCIONARIODETALLE (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    PK_DICCIONARIO_MAESTRA INT NULL,
+    CODIGO_00_2 INT NULL,
+    DICCIONARIO_TIPO VARCHAR(50) NULL,
+    CODIGO_02_5 VARCHAR(10) NULL,
+    NAME VARCHAR(128) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'DICCIONARIODETALLE')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('DICCIONARIODETALLE', 'DICCIONARIODETALLE');
+
+IF OBJECT_ID('DDDICNASA', 'U') IS NULL
+CREATE TABLE DDDICNASA (CODE VARCHAR(128) NOT NULL, FIELDNAME VARCHAR(128) NOT NULL, NAME VARCHAR(128) NULL);
+IF NOT EXISTS (SELECT * FROM DDDICNASA)
+INSERT INTO DDDICNASA (CODE, FIELDNAME, NAME) SELECT TABLE_NAME, COLUMN_NAME, COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS;
+IF OBJECT_ID('DDSPNASA', 'U') IS NULL
+CREATE TABLE DDSPNASA (SPNAME VARCHAR(128) NOT NULL);

@@ -34,7 +34,7 @@ Namespace eBook.DataLayer.InternalBooks
             ' The header table name is looked up at run time for the months book, so each call
             ' queries the database twice: once for the name and once for the rows.
             Try
-                Dim HeaderTable As String = Functions.GetHeaderTableName(BookEnums.MesesFoliosInfo, CONFIG.SystemConnectionString)
+                Dim HeaderTable As String = Functions.GetHeaderTableName(BookName, CONFIG.SystemConnectionString)
 
                 ' The column names come from NameOf, so the table must have columns named exactly
                 ' like the CLS_MonthInfo Id and Name properties. NOLOCK reads without shared locks

@@ -277,13 +277,13 @@ Public Class CLS_ProceduresDbDAL
                 If Not row.Item("DICCIONARIO_TIPO").ToString.Trim() = String.Empty Then
                     Select Case row.Item("DICCIONARIO_TIPO").ToString().Trim().ToUpper()
                         Case "DICCIONARIO"
-                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & "GO" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & "GO" & Environment.NewLine))
+                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & ";" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & ";" & Environment.NewLine))
                         Case "DICCIONARIODETALLE"
-                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & "GO" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & "GO" & Environment.NewLine))
+                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & ";" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & ";" & Environment.NewLine))
                         Case "TESTS"
-                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & "GO" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & "GO" & Environment.NewLine))
+                            sbcmd.AppendFormat("{0}IF NOT EXISTS(SELECT FIELDNAME FROM  DDDICNASA WHERE CODE = '{1}' AND  FIELDNAME = 'ACTIVE') ALTER TABLE   [DICCIONARIODETALLE] ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & ";" & Environment.NewLine(), String.Empty), Funciones.sqlEscape(row.Item("NAME").ToString.Trim()), IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & ";" & Environment.NewLine))
                         Case "COLUMNAS"
-                            sbcmd.AppendFormat("{0}ALTER TABLE {1} ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & "GO" & Environment.NewLine(), String.Empty), "[" & row.Item("NAME").ToString.Trim().Replace("]", "]]") & "]", IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & "GO" & Environment.NewLine))
+                            sbcmd.AppendFormat("{0}ALTER TABLE {1} ADD [ACTIVE] BIT NULL DEFAULT(1){2}", IIf(sbcmd.ToString().Trim() <> String.Empty, Environment.NewLine() & ";" & Environment.NewLine(), String.Empty), "[" & row.Item("NAME").ToString.Trim().Replace("]", "]]") & "]", IIf(String.Compare(row.Item("CODIGO_02_5").ToString(), "I", True) = 0, String.Empty, Environment.NewLine & ";" & Environment.NewLine))
                     End Select
 
                 End If
@@ -304,12 +304,12 @@ Public Class CLS_ProceduresDbDAL
         strbuider.AppendLine(String.Format("CREATED IN: {0}", Now))
         strbuider.AppendLine("IN EBOOK HERBARIUM ")
         strbuider.AppendLine("*/")
-        strbuider.AppendLine(operationtext)
+        strbuider.AppendLine("--" & operationtext)
 
         If sbcmd.ToString().Trim() <> String.Empty Then
             strbuider.AppendLine(sbcmd.ToString())
         End If
-        strbuider.AppendLine("GO")
+        strbuider.AppendLine(";")
         strbuider.AppendLine("/*")
         strbuider.Append(ProcedureInfo.StoredProcedure)
         strbuider.AppendLine()
@@ -337,6 +337,7 @@ Public Class CLS_ProceduresDbDAL
                 End Try
             End Using
         End If
+        Return True
 
     End Function
 
