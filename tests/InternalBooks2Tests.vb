@@ -76,4 +76,92 @@ Public Class InternalBooks2Tests
         Assert.Null(Parameters.GetEntityObjects(Info.Id))
         Assert.Null(Parameters.GetEntityObjects(Nothing, 9))
     End Sub
+    Private Function NewBook(Name As String, Table As String) As Integer
+        Return CInt(SQLDisconectedSchema.ExecuteScalar(String.Format("INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME) VALUES ('{0}', '{1}'); SELECT SCOPE_IDENTITY()", Name, Table), Cnn))
+    End Function
+
+    <Fact>
+    Public Sub IntegradorScreensAreSavedAndGiveTheViewOfTheirBook()
+        Dim Screens As New CLS_IntegradorConfigDAL()
+        Dim Info As New CLS_IntegradorConfigInfo With {.Clave = "INT1", .Nombre = "Sales", .Descripcion = "Sales desk", .BookId = 4, .ViewId = 8, .UsarAgenda = True,
+                                                      .ShowEmailButton = True, .SysAdd = 1, .NoDelete = 1, .AutoSummaryTypeNum = True}
+        Info.Id = Screens.Insert(Info)
+        Dim Saved = Screens.GetEntityObject(Info.Id)
+        Assert.Equal({"INT1", "Sales", "Sales desk"}, {Saved.Clave, Saved.Nombre, Saved.Descripcion})
+        Assert.Equal({4, 8, 1, 0, 1}, {Saved.BookId, Saved.ViewId, Saved.SysAdd, Saved.NoAdd, Saved.NoDelete})
+        Assert.True(Saved.UsarAgenda And Saved.ShowEmailButton And Saved.AutoSummaryTypeNum)
+        Info.Nombre = "Sales floor"
+        Info.ShowEmailButton = False
+        Assert.Equal(1, Screens.Update(Info))
+        Saved = Screens.GetEntityObject("INT1")
+        Assert.Equal("Sales floor", Saved.Nombre)
+        Assert.False(Saved.ShowEmailButton)
+        Assert.Equal(Info.Id, Screens.GetId("INT1"))
+        Assert.Equal(CObj("INT1"), Screens.GetSimpleReport().Rows(0)("Clave"))
+        Assert.Equal(CObj(4), Screens.GetSimpleIntegradorActualizarProyectobyBiblioteca().Rows(0)("BOOK_ID"))
+        Assert.Equal(CObj(8), Screens.GetViewTableIntegradorBook(NewBook("Integradores", "iIntegradorConfig")).Rows(0)("VIEW_ID"))
+        Assert.Throws(Of Exception)(Function() Screens.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub IntegradorTabsAreSavedSearchedAndListed()
+        Dim Tabs As New CLS_IntegradorPestanasDAL()
+        Dim Info As New CLS_IntegradorPestanasInfo With {.BookId = 12, .PageName = "Lines", .PageDescription = "Order lines", .RelationFieldName = "OrderId",
+                                                        .RelationType = CType(2, CLS_IntegradorPestanasInfo.eRelationType), .IdConfiguracion = 3, .ViewId = 5, .OrderIndex = 1, .CampoPadreRelacional = "Id"}
+        Info.Id = Tabs.Insert(Info)
+        Dim Saved = Tabs.GetEntityObject(Info.Id)
+        Assert.Equal({"Lines", "Order lines", "OrderId", "Id"}, {Saved.PageName, Saved.PageDescription, Saved.RelationFieldName, Saved.CampoPadreRelacional})
+        Assert.Equal({12, 2, 3, 5, 1}, {Saved.BookId, CInt(Saved.RelationType), Saved.IdConfiguracion, Saved.ViewId, Saved.OrderIndex})
+        Info.PageDescription = "Lines of the order"
+        Assert.Equal(1, Tabs.Update(Info))
+        Assert.Equal(Info.Id, Tabs.GetTabId_ByIntregadorIdAndTabName(3, "Lines"))
+        Assert.Equal(0, Tabs.GetTabId_ByIntregadorIdAndTabName(3, "Other"))
+        Assert.Equal(Info.Id, Tabs.FindBy(New CLS_IntegradorPestanasInfo With {.IdConfiguracion = 3, .PageDescription = "of the"}).Single().Id)
+        Assert.Null(Tabs.FindBy(New CLS_IntegradorPestanasInfo With {.IdConfiguracion = 4}))
+        Assert.Equal(CObj(1), Tabs.GetSimpleReport().Rows(0)("OrderIndex"))
+        Assert.Equal(CObj("Relacionado: OrderId" & vbCr & "Tipo: 2"), Tabs.GetSimpleReportByIdConfig(3).Rows(0)("Relacion"))
+        Assert.Equal(0, Tabs.GetSimpleReportByIdConfig(4).Rows.Count)
+        Assert.Throws(Of Exception)(Function() Tabs.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub CaptureConfigurationsKeepTheirStatusFolioAndFields()
+        Dim Policies As New CLS_PolicyDAL()
+        Dim Fields As New CLS_PolicyFieldConfigDAL()
+        Run("CREATE TABLE Vouchers (Id INT IDENTITY(1,1) PRIMARY KEY, RecordId VARCHAR(20)); INSERT INTO Vouchers (RecordId) VALUES ('D1');" &
+            "ALTER TABLE cfgDocumentos ADD RecordId VARCHAR(20), Grupo VARCHAR(20), Cuenta VARCHAR(20);" &
+            "INSERT INTO cfgDocumentos (CODIGO, CONFIG_CAPTURAS_ID, RecordId, Grupo, Cuenta) VALUES ('D1', 1, 'x', 'G1', '100'), ('D2', 1, '', 'G2', '200'), ('D3', 2, '', 'G3', '300')")
+        Dim Info As New CLS_PolicyConfigInfo With {.Code = "PZ", .Name = "Daily", .ActualFolio = 41, .BookId = NewBook("Vouchers", "Vouchers"), .TemplateId = 2, .AccountingSystemId = 6, .Status = CLS_PolicyConfigInfo.eStatus.activo}
+        Info.Id = Policies.Insert(Info)
+        Assert.Equal(1, Info.Id)
+        Dim Saved = Policies.GetPolicyInfo("PZ")
+        Assert.Equal(CLS_PolicyConfigInfo.eStatus.activo, Saved.Status)
+        Assert.Equal({41L, 6L}, {Saved.ActualFolio, CLng(Saved.AccountingSystemId)})
+        Assert.Equal(CObj("Daily"), Policies.GetSimpleHelpTable().Rows(0)("Name"))
+        Assert.Equal(42, Policies.GetNextGroupFolio(Info.Id))
+        Assert.Equal(42L, Policies.GetPolicyInfo(Info.Id).ActualFolio)
+        Info.Status = CLS_PolicyConfigInfo.eStatus.inactivo
+        Policies.Update(Info)
+        Assert.Equal(CLS_PolicyConfigInfo.eStatus.inactivo, Policies.GetAllConfigurations().Single().Status)
+        Assert.Equal(0, Policies.GetSimpleHelpTable().Rows.Count)
+
+        For Each Field In {New CLS_PolicyFieldConfigInfo With {.FieldName = "RecordId", .SectionType = "E", .IsIdCaptura = True},
+                           New CLS_PolicyFieldConfigInfo With {.FieldName = "Grupo", .SectionType = "E", .IsGroup = True},
+                           New CLS_PolicyFieldConfigInfo With {.FieldName = "Cuenta", .SectionType = "E", .FieldType = "T", .IsCharge = True}}
+            Field.ConfigurationId = Info.Id
+            Field.Id = Fields.Insert(Field)
+        Next
+        Dim Config = Fields.GetFieldsConfiguration(CStr(Info.Id))
+        Assert.Equal({"RecordId", "Grupo"}, {Policies.GetIdCapturaField(Config).FieldName, Policies.GetGroupField(Config).FieldName})
+        Assert.True(Config(2).IsCharge)
+        Assert.False(Config(2).IsCredit)
+        Config(2).IsCredit = True
+        Fields.Update(Config(2))
+        Assert.True(Fields.GetFieldsConfiguration(CStr(Info.Id))(2).IsCredit)
+        Dim Groups = Policies.GetGroupHelpDocuments(Info, Config)
+        Assert.Equal({"G1|100", "G2|200"}, Groups.Rows.Cast(Of DataRow).Select(Function(r) r("Grupo") & "|" & r("Cuenta")).OrderBy(Function(g) g).ToArray())
+        Assert.Throws(Of Exception)(Function() Policies.GetGroupHelpDocuments(Info, Config.Take(1).ToList()))
+        Assert.True(Fields.ClearFields(Info.Id))
+        Assert.Empty(Fields.GetFieldsConfiguration(CStr(Info.Id)))
+    End Sub
 End Class

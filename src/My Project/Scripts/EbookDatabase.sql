@@ -179,3 +179,77 @@ IF NOT EXISTS (SELECT * FROM DDDICNASA)
 INSERT INTO DDDICNASA (CODE, FIELDNAME, NAME) SELECT TABLE_NAME, COLUMN_NAME, COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS;
 IF OBJECT_ID('DDSPNASA', 'U') IS NULL
 CREATE TABLE DDSPNASA (SPNAME VARCHAR(128) NOT NULL);
+
+IF OBJECT_ID('iIntegradorConfig', 'U') IS NULL
+CREATE TABLE iIntegradorConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    UsarAgenda INT NULL,
+    BOOK_ID INT NULL,
+    VIEW_ID INT NULL,
+    ScheduleId INT NULL,
+    ShowEmailButton BIT NULL,
+    SysAdd INT NULL, NoAdd INT NULL, SysEdit INT NULL, NoEdit INT NULL, SysDelete INT NULL, NoDelete INT NULL,
+    SysTracing INT NULL, NoTracing INT NULL, SysTools INT NULL, NoTools INT NULL,
+    AutoSummaryTypeNum BIT NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iIntegradorConfig')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iIntegradorConfig', 'iIntegradorConfig');
+
+IF OBJECT_ID('iIntegradorPestanas', 'U') IS NULL
+CREATE TABLE iIntegradorPestanas (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IdLibro INT NULL,
+    PageName VARCHAR(100) NULL,
+    PageDescription VARCHAR(500) NULL,
+    RelationFieldName VARCHAR(100) NULL,
+    RelationType INT NULL,
+    IdConfiguracion INT NULL,
+    ViewId INT NULL,
+    OrderIndex INT NULL,
+    CampoPadreRelacional VARCHAR(100) NULL,
+    Active CHAR(1) NULL DEFAULT 'A'
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iIntegradorPestanas')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iIntegradorPestanas', 'iIntegradorPestanas');
+
+IF OBJECT_ID('dbCONF_CAPTURAS', 'U') IS NULL
+CREATE TABLE dbCONF_CAPTURAS (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    ActualFolio BIGINT NULL,
+    BookId INT NULL,
+    TemplateId INT NULL,
+    AccountingSystemId INT NULL,
+    Status CHAR(1) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'dbCONF_CAPTURAS')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('dbCONF_CAPTURAS', 'dbCONF_CAPTURAS');
+
+IF OBJECT_ID('dbCONF_CAPTURAScampos', 'U') IS NULL
+CREATE TABLE dbCONF_CAPTURAScampos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ConfigurationId INT NULL,
+    FieldName VARCHAR(128) NULL,
+    FieldType VARCHAR(50) NULL,
+    SectionType VARCHAR(10) NULL,
+    IsCharge VARCHAR(2) NULL,
+    IsCredit VARCHAR(2) NULL,
+    IsGroup VARCHAR(2) NULL,
+    IsIdCaptura VARCHAR(2) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'dbCONF_CAPTURAScampos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('dbCONF_CAPTURAScampos', 'dbCONF_CAPTURAScampos');
+
+-- Help documents of the capture configurations; their group and field columns are the ones each configuration names.
+IF OBJECT_ID('cfgDocumentos', 'U') IS NULL
+CREATE TABLE cfgDocumentos (CODIGO VARCHAR(50) NULL, CONFIG_CAPTURAS_ID INT NULL);
+
+-- Counters by key, read by dbo.FUNC_OBTENER_CONTADOR.
+IF OBJECT_ID('CONTADORES', 'U') IS NULL
+CREATE TABLE CONTADORES (Clave VARCHAR(20) NOT NULL PRIMARY KEY, Contador INT NOT NULL DEFAULT 0);
+IF OBJECT_ID('dbo.FUNC_OBTENER_CONTADOR', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.FUNC_OBTENER_CONTADOR(@Clave VARCHAR(20)) RETURNS INT AS BEGIN RETURN (SELECT Contador FROM CONTADORES WHERE Clave = @Clave) END');

@@ -3,12 +3,13 @@ Namespace eBOOK.DataLayer
     Public Module ModEnums
 
         ''' <summary>
-        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number.
+        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, SiNo as True or False.
         ''' </summary>
         Public Enum FieldType
             Texto
             Numero
             Clave
+            SiNo
         End Enum
 
         ''' <summary>
@@ -20,6 +21,15 @@ Namespace eBOOK.DataLayer
             Public Const masterInternalID_7 As String = "masterInternalID_7"
             Public Const masterInternalID_8 As String = "masterInternalID_8"
         End Class
+
+        ' Messages of the internal books' errors (issue 15).
+        Public Const MsgExcepcion As String = "Ocurrió un error:"
+        Public Const MsgExcepcion_1 As String = "Ocurrió un error al actualizar:"
+        Public Const MsgExcepcion_2 As String = "Ocurrió un error al insertar:"
+        Public Const MsgExcepcion_4 As String = "Ocurrió un error al buscar:"
+        Public Const MsgExcepcion_6 As String = "El renglón no puede ser nulo."
+        Public Const MsgExcepcion_12 As String = "El objeto a guardar no puede ser nulo."
+        Public Const MsgExcepcion_13 As String = "El objeto de búsqueda no puede ser nulo."
 
     End Module
 

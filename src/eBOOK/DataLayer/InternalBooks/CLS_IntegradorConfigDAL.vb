@@ -187,7 +187,7 @@ Public Class CLS_IntegradorConfigDAL
                 With Additional
                     Dim Campos As New List(Of CLS_FieldValues) From {
                         New CLS_FieldValues(NameOf(CLS_IntegradorConfigInfo.Id), .Id, FieldType.Numero),
-                        New CLS_FieldValues(NameOf(CLS_IntegradorConfigInfo.Clave), .Clave, FieldType.Numero),
+                        New CLS_FieldValues(NameOf(CLS_IntegradorConfigInfo.Clave), .Clave, FieldType.Texto),
                         New CLS_FieldValues(NameOf(CLS_IntegradorConfigInfo.Nombre), .Nombre, FieldType.Texto),
                         New CLS_FieldValues(NameOf(CLS_IntegradorConfigInfo.Descripcion), .Descripcion, FieldType.Texto),
                           New CLS_FieldValues("BOOK_ID", .BookId, FieldType.Numero),

@@ -57,7 +57,7 @@ Namespace eBook.DataLayer.InternalBooks
         ''' <remarks></remarks>
         Public Function GetAllConfigurations() As List(Of CLS_PolicyConfigInfo)
             Try
-                Dim HeadertableName As String = Functions.GetHeaderTableName(BookEnums.PolicyBookInfo, ConnectionString)
+                Dim HeadertableName As String = Functions.GetHeaderTableName(BookName, ConnectionString)
 
                 ' An empty or missing table name throws the exception below. That exception is
                 ' caught by this method's own Catch and wrapped a second time.
@@ -76,7 +76,7 @@ Namespace eBook.DataLayer.InternalBooks
 
                     Return listReturn
                 Else
-                    Throw New Exception(String.Format("No se encontró alguna tabla de encabezados asignada al libro: {0}", BookEnums.PolicyBookInfo))
+                    Throw New Exception(String.Format("No se encontró alguna tabla de encabezados asignada al libro: {0}", BookName))
                 End If
 
             Catch ex As Exception
@@ -97,7 +97,7 @@ Namespace eBook.DataLayer.InternalBooks
             Dim PolicyInfo As CLS_PolicyConfigInfo = Nothing
             Try
 
-                Dim ConfigTable As String = Functions.GetHeaderTableName(BookEnums.PolicyBookInfo, ConnectionString)
+                Dim ConfigTable As String = Functions.GetHeaderTableName(BookName, ConnectionString)
 
                 ' ConfigId is an Integer, so only its digits (and a sign) reach the SQL text. The
                 ' method returns Nothing when no row matches, and uses only the first row when
@@ -125,7 +125,7 @@ Namespace eBook.DataLayer.InternalBooks
             Dim PolicyInfo As CLS_PolicyConfigInfo = Nothing
             Try
 
-                Dim ConfigTable As String = Functions.GetHeaderTableName(BookEnums.PolicyBookInfo, ConnectionString)
+                Dim ConfigTable As String = Functions.GetHeaderTableName(BookName, ConnectionString)
 
                 ' Single quotes are doubled so the value stays inside the SQL string literal. A
                 ' Nothing code becomes '' and matches rows whose Code is empty.
@@ -189,7 +189,7 @@ Namespace eBook.DataLayer.InternalBooks
         ''' <remarks></remarks>
         Public Function GetSimpleHelpTable() As DataTable
             Try
-                Dim HeaderTable As String = Functions.GetHeaderTableName(BookEnums.PolicyBookInfo, ConnectionString)
+                Dim HeaderTable As String = Functions.GetHeaderTableName(BookName, ConnectionString)
 
                 ' Only active rows (Status 'A') are listed, with just the Id and Name columns.
                 Dim Query As String = String.Format("SELECT {0}, {1} FROM {2} WHERE Status='A' ", NameOf(CLS_PolicyConfigInfo.Id), NameOf(CLS_PolicyConfigInfo.Name), HeaderTable)
@@ -211,11 +211,11 @@ Namespace eBook.DataLayer.InternalBooks
         Public Function GetNextGroupFolio(ByVal ConfigurationId As Integer) As Integer
             Try
 
-                Dim HeaderTableName As String = Functions.GetHeaderTableName(BookEnums.PolicyBookInfo, ConnectionString)
+                Dim HeaderTableName As String = Functions.GetHeaderTableName(BookName, ConnectionString)
 
-                ' The batch runs four statements in one round trip: a counter read, the increment,
-                ' a read of the new ActualFolio, and a second counter read.
-                Dim Query As New System.Text.StringBuilder("SELECT dbo.FUNC_OBTENER_CONTADOR('FP')")
+                ' The batch runs three statements in one round trip: the increment, a read of the
+                ' new ActualFolio, which is returned, and a counter read.
+                Dim Query As New System.Text.StringBuilder()
                 Query.AppendLine()
                 ' Every call adds one to ActualFolio for that Id, for example 41 becomes 42, even
                 ' if the caller discards the result. An Id with no row updates nothing.
@@ -251,13 +251,13 @@ Namespace eBook.DataLayer.InternalBooks
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.BookId), CStr(.BookId), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Code), .Code, ModEnums.FieldType.Clave))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Name), .Name, ModEnums.FieldType.Texto))
-                RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Status), CStr(.Status), ModEnums.FieldType.Texto))
+                RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Status), If(.Status = CLS_PolicyConfigInfo.eStatus.activo, "A", "I"), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.TemplateId), CStr(.TemplateId), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.AccountingSystemId), CStr(.AccountingSystemId), ModEnums.FieldType.Numero))
             End With
 
             'guardamos el nuevo grupo de folios
-            Dim NewPolicyConfigInfoId As Integer = Functions.InsertinBook(BookEnums.PolicyBookInfo, RecordList, Nothing)
+            Dim NewPolicyConfigInfoId As Integer = Functions.InsertinBook(BookName, RecordList, Nothing)
             ' Id is not part of the field list, so the new identifier comes from InsertinBook.
             Return NewPolicyConfigInfoId
         End Function
@@ -277,14 +277,14 @@ Namespace eBook.DataLayer.InternalBooks
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.BookId), CStr(.BookId), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Code), .Code, ModEnums.FieldType.Clave))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Name), .Name, ModEnums.FieldType.Texto))
-                RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Status), CStr(.Status), ModEnums.FieldType.Texto))
+                RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Status), If(.Status = CLS_PolicyConfigInfo.eStatus.activo, "A", "I"), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.TemplateId), CStr(.TemplateId), ModEnums.FieldType.Texto))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.Id), CStr(.Id), ModEnums.FieldType.Numero))
                 RecordList.Add(New CLS_FieldValues(NameOf(CLS_PolicyConfigInfo.AccountingSystemId), CStr(.AccountingSystemId), ModEnums.FieldType.Numero))
             End With
 
             'Actualizamos el registro de la Configuración
-            Dim PolicyConfigInfoId As Long = Functions.UpdateinBook(BookEnums.PolicyBookInfo, RecordList, Nothing, CLng(Math.Abs(PolicyConfigInfo.Id)))
+            Dim PolicyConfigInfoId As Long = Functions.UpdateinBook(BookName, RecordList, Nothing, CLng(Math.Abs(PolicyConfigInfo.Id)))
             Return PolicyConfigInfoId
         End Function
 

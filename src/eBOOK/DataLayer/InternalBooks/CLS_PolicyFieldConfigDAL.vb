@@ -39,21 +39,21 @@ Public Class CLS_PolicyFieldConfigDAL
                     .FieldType = s($"{CmpPolicyFieldConfig.FieldType}").ToString.Trim
                     .SectionType = s($"{CmpPolicyFieldConfig.SectionType}").ToString.Trim
 
-                    ' Only the exact text "SI", after trimming, sets a flag. Any other value,
+                    ' Only the exact text "1", as the flags are written, after trimming, sets a flag. Any other value,
                     ' including DBNull (which becomes ""), leaves it False.
-                    If s($"{CmpPolicyFieldConfig.IsCharge}").ToString.Trim = "SI" Then
+                    If s($"{CmpPolicyFieldConfig.IsCharge}").ToString.Trim = "1" Then
                         .IsCharge = True
                     End If
 
-                    If s($"{CmpPolicyFieldConfig.IsCredit}").ToString.Trim = "SI" Then
+                    If s($"{CmpPolicyFieldConfig.IsCredit}").ToString.Trim = "1" Then
                         .IsCredit = True
                     End If
 
-                    If s($"{CmpPolicyFieldConfig.IsGroup}").ToString.Trim = "SI" Then
+                    If s($"{CmpPolicyFieldConfig.IsGroup}").ToString.Trim = "1" Then
                         .IsGroup = True
                     End If
 
-                    If s($"{CmpPolicyFieldConfig.IsIdCaptura}").ToString.Trim = "SI" Then
+                    If s($"{CmpPolicyFieldConfig.IsIdCaptura}").ToString.Trim = "1" Then
                         .IsIdCaptura = True
                     End If
 
