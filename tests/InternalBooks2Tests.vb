@@ -164,4 +164,36 @@ Public Class InternalBooks2Tests
         Assert.True(Fields.ClearFields(Info.Id))
         Assert.Empty(Fields.GetFieldsConfiguration(CStr(Info.Id)))
     End Sub
+    <Fact>
+    Public Sub IntegratorConfigurationsAreSavedWithPagesBoundAndSoftDeleted()
+        Dim Integrators As New CLS_IntegratorConfig_DAL()
+        Run("INSERT INTO eIntegratorPage (CLAVE_INTEGRADOR, NOMBRE) VALUES ('IC1', 'Main'), ('IC2', 'Other'); INSERT INTO eIntegratorSubset (CLAVE_INTEGRADOR, NOMBRE) VALUES ('IC1', 'Open')")
+        Dim Info As New CLS_IntegratorConfig_Info With {.Key = "IC1", .Name = "Orders", .Description = "Order desk", .ShowEmailButton = True, .UseSchedule = True, .BookName = "Orders",
+                                                       .ViewKey = "V1", .ScheduleKey = "S1", .AddProcessId = 1, .RefreshDataTime = 30}
+        Info.Id = Integrators.Insert(Info)
+        Dim Saved = Integrators.GetIntegratorConfig(Info.Id)
+        Assert.Equal({"IC1", "Orders", "Order desk", "Orders", "V1", "S1"}, {Saved.Key, Saved.Name, Saved.Description, Saved.BookName, Saved.ViewKey, Saved.ScheduleKey})
+        Assert.True(Saved.ShowEmailButton And Saved.UseSchedule)
+        Assert.False(Saved.SummaryTypeNum)
+        Assert.Equal({1, 30}, {Saved.AddProcessId, Saved.RefreshDataTime})
+        Assert.Equal(CObj("Main"), Saved.Pages.Rows.Cast(Of DataRow).Single()("NOMBRE"))
+        Assert.Equal(CObj("Open"), Saved.Subsets.Rows.Cast(Of DataRow).Single()("NOMBRE"))
+        Info.Name = "All orders"
+        Assert.Equal(1, Integrators.Update(Info))
+        Assert.Equal("All orders", Integrators.GetIntegratorConfig("IC1").Name)
+        Assert.Equal(Info.Id, Integrators.GetId("IC1"))
+        Assert.Equal(CObj("IC1"), Integrators.GetSimpleReport().Rows(0)("CLAVE_INTEGRADOR"))
+
+        Info.EditProcessId = 7
+        Info.DeleteProcessId = 8
+        Assert.Equal(1, Integrators.SaveBindingProcessButtons(Info))
+        Saved = Integrators.GetIntegratorConfig("IC1")
+        Assert.Equal({1, 7, 8}, {Saved.AddProcessId, Saved.EditProcessId, Saved.DeleteProcessId})
+        Assert.Equal(0, Integrators.SaveBindingProcessButtons(New CLS_IntegratorConfig_Info))
+
+        Assert.Equal(1, Integrators.Delete("IC1"))
+        Assert.Null(Integrators.GetIntegratorConfig(Info.Id))
+        Assert.Equal(-Info.Id, Integrators.GetIntegratorConfig("IC1").Id)
+        Assert.Throws(Of Exception)(Function() Integrators.Insert(Nothing))
+    End Sub
 End Class

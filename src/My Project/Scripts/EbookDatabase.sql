@@ -253,3 +253,38 @@ IF OBJECT_ID('CONTADORES', 'U') IS NULL
 CREATE TABLE CONTADORES (Clave VARCHAR(20) NOT NULL PRIMARY KEY, Contador INT NOT NULL DEFAULT 0);
 IF OBJECT_ID('dbo.FUNC_OBTENER_CONTADOR', 'FN') IS NULL
 EXEC('CREATE FUNCTION dbo.FUNC_OBTENER_CONTADOR(@Clave VARCHAR(20)) RETURNS INT AS BEGIN RETURN (SELECT Contador FROM CONTADORES WHERE Clave = @Clave) END');
+
+-- eIntegratorConfig: CVE_INTEGRADOR_CFG is the configuration's id, copied from the identity when a row is made, so that a soft delete can negate it.
+IF OBJECT_ID('eIntegratorConfig', 'U') IS NULL
+CREATE TABLE eIntegratorConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CVE_INTEGRADOR_CFG INT NULL,
+    CLAVE_INTEGRADOR VARCHAR(50) NULL,
+    NOMBRE VARCHAR(100) NULL,
+    DESCRIPCION VARCHAR(500) NULL,
+    BOTON_CORREO BIT NULL,
+    RESUMEN_NUMERICO BIT NULL,
+    USAR_AGENDA BIT NULL,
+    LIBRO VARCHAR(100) NULL,
+    CLAVE_VISTA VARCHAR(50) NULL,
+    CLAVE_AGENDA VARCHAR(50) NULL,
+    PROCESO_AGREGAR INT NULL,
+    PROCESO_EDITAR INT NULL,
+    PROCESO_BORRAR INT NULL,
+    TIEMPO_REFRESCO INT NULL,
+    PERSONALIZA_USUARIO BIT NULL
+);
+IF OBJECT_ID('eIntegratorConfig_Key', 'TR') IS NULL
+EXEC('CREATE TRIGGER eIntegratorConfig_Key ON eIntegratorConfig AFTER INSERT AS UPDATE eIntegratorConfig SET CVE_INTEGRADOR_CFG = Id WHERE Id IN (SELECT Id FROM inserted)');
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorConfig')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorConfig', 'eIntegratorConfig');
+
+IF OBJECT_ID('eIntegratorPage', 'U') IS NULL
+CREATE TABLE eIntegratorPage (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CLAVE_INTEGRADOR VARCHAR(50) NULL, NOMBRE VARCHAR(100) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorPage')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorPage', 'eIntegratorPage');
+
+IF OBJECT_ID('eIntegratorSubset', 'U') IS NULL
+CREATE TABLE eIntegratorSubset (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CLAVE_INTEGRADOR VARCHAR(50) NULL, NOMBRE VARCHAR(100) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorSubset')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorSubset', 'eIntegratorSubset');
