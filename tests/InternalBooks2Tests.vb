@@ -196,4 +196,116 @@ Public Class InternalBooks2Tests
         Assert.Equal(-Info.Id, Integrators.GetIntegratorConfig("IC1").Id)
         Assert.Throws(Of Exception)(Function() Integrators.Insert(Nothing))
     End Sub
+    ''' <summary>Runs Work as user ADM with the Minetra database switched on, as the programs do after they reach it.</summary>
+    Private Sub OnMinetra(Work As Action(Of String))
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Iniciales = "ADM"}
+        [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.TRUE
+        Try
+            Work(Fixture.ConnectionString("Minetra"))
+        Finally
+            [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.FALSE
+            [GLOBAL].gUsuario = Nothing
+        End Try
+    End Sub
+
+    Private Shared Function NewNotification(Code As String) As CLS_Notificacion_Info
+        Return New CLS_Notificacion_Info With {.NotificationCode = Code, .ProcessCode = "CLOSE", .Name = "Month closed", .Description = "Tells O'Neil", .SendingMethod = CLS_Notificacion_Info.eSendingMethod.SMS,
+                                              .EmailTemplateName = "closed.html", .VariableId = 4, .Sender = "ops", .SendingRule = "always", .NumberFieldsToDisplay = 5, .TableFieldsdetails = "A,B", .GroupFieldDetails = "A"}
+    End Function
+
+    <Fact>
+    Public Sub NotificationDefinitionsAreSavedInTheirBook()
+        Dim Notifications As New CLS_Notificacion_DAL()
+        Dim Info = NewNotification("N1")
+        Info.Id = Notifications.Insert(Info)
+        Dim Saved = Notifications.GetEntityObject(Info.Id)
+        Assert.Equal({"N1", "CLOSE", "Tells O'Neil", "closed.html", "ops", "always", "A,B", "A"}, {Saved.NotificationCode, Saved.ProcessCode, Saved.Description, Saved.EmailTemplateName, Saved.Sender, Saved.SendingRule, Saved.TableFieldsdetails, Saved.GroupFieldDetails})
+        Assert.Equal(CLS_Notificacion_Info.eSendingMethod.SMS, Saved.SendingMethod)
+        Assert.Equal({4, 5}, {Saved.VariableId, Saved.NumberFieldsToDisplay})
+        Assert.Equal(Info.Id, Notifications.GetId("N1"))
+        Assert.Equal(0, Notifications.GetId("N9"))
+        Info.SendingMethod = CLS_Notificacion_Info.eSendingMethod.WhatsApp
+        Assert.Equal(1, Notifications.Update(Info))
+        Assert.Equal(CLS_Notificacion_Info.eSendingMethod.WhatsApp, Notifications.GetEntityHeader(Notifications.GetAllNotificacion().Rows(0)).SendingMethod)
+
+        Dim Transaction As New CLS_SqlCommandWithTransaction(Cnn)
+        Dim Other = NewNotification("N2")
+        Other.Id = Notifications.Insert(Other, Transaction)
+        Other.Name = "Month reopened"
+        Assert.Equal(1, Notifications.Update(Other, Transaction))
+        Transaction.RollBackTransaction()
+        Assert.Equal(0, Notifications.GetId("N2"))
+        Transaction = New CLS_SqlCommandWithTransaction(Cnn)
+        Other.Id = Notifications.Insert(Other, Transaction)
+        Transaction.CommitTransaction()
+        Assert.Equal("Month reopened", Notifications.GetEntityObject(Other.Id).Name)
+        Assert.Throws(Of Exception)(Function() Notifications.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub NotificationDefinitionsAreKeptInTheMinetraTables()
+        Dim Notifications As New CLS_Notificacion_DAL()
+        Assert.Null(Notifications.GetEntityObject(1, Fixture.ConnectionString("Minetra")))
+        OnMinetra(Sub(Minetra)
+                      Dim Info = NewNotification("M1")
+                      Info.AttachResult = True
+                      Info.Id = Notifications.Insert(Info, Minetra)
+                      Assert.True(Info.Id > 0)
+                      Dim Saved = Notifications.GetEntityObject(Info.Id, Minetra)
+                      Assert.Equal({"M1", "Tells O'Neil", "A,B"}, {Saved.NotificationCode, Saved.Description, Saved.TableFieldsdetails})
+                      Assert.True(Saved.AttachResult)
+                      Assert.Equal(Info.Id, Notifications.GetId("M1", Minetra))
+                      Info.Name = "Closed"
+                      Assert.Equal(1, Notifications.Update(Info, Minetra))
+                      Assert.Equal(CObj("Closed"), Notifications.GetAllNotificacion(Minetra).Rows(0)("Nombre"))
+                      Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT usuario_creacion FROM notificacion WHERE Id_Notificacion = " & Info.Id, Minetra))
+
+                      Using Connection As New SqlConnection(Minetra)
+                          Connection.Open()
+                          Dim Transaction = Connection.BeginTransaction()
+                          Dim Other = NewNotification("M2")
+                          Other.Id = Notifications.Insert(Other, Transaction)
+                          Other.Description = "Second"
+                          Assert.Equal(1, Notifications.Update(Other, Transaction))
+                          Assert.Equal(Other.Id, Notifications.GetId("M2", Transaction))
+                          Assert.True(Notifications.DeleteDbMinetra("M1", Transaction))
+                          Assert.True(Notifications.Delete("M2", Transaction))
+                          Transaction.Commit()
+                      End Using
+                      Assert.Equal(0, Notifications.GetId("M2", Minetra))
+                      Assert.Equal(CObj("0D"), SQLDisconectedSchema.ExecuteScalar("SELECT CAST(estado_registro AS VARCHAR) + Accion FROM notificacion WHERE Notificacion_Codigo = 'M1'", Minetra))
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ModuleProcessesAreSavedInTheirBookAndInTheMinetraTable()
+        Dim Processes As New CLS_ProcesoModulo_DAL()
+        Dim Info As New CLS_ProcesoModulo_Info With {.Code = "P-1", .Name = "Close", .Description = "Closes the month", .ModuleName = "Ledger"}
+        Info.Id = Processes.Insert(Info)
+        Assert.Equal({"P-1", "Close", "Ledger"}, {Processes.GetEntityObject(Info.Id).Code, Processes.GetEntityObject(Info.Id).Name, Processes.GetEntityObject(Info.Id).ModuleName})
+        Assert.Equal(Info.Id, Processes.GetId("P-1"))
+        Info.Name = "Close month"
+        Assert.Equal(1, Processes.Update(Info))
+        Assert.Equal("Close month", Processes.GetEntityObject(Info.Id).Name)
+        Assert.Equal(0, Processes.GetId(" "))
+
+        OnMinetra(Sub(Minetra)
+                      Assert.Equal(1, Processes.Insert(New CLS_ProcesoModulo_Info With {.Code = "M-1", .Name = "Open", .ModuleName = "Ledger"}, Minetra))
+                      Dim Id = Processes.GetId("M-1", Minetra)
+                      Dim Saved = Processes.GetEntityObject(Id, Minetra)
+                      Assert.Equal({"M-1", "Open"}, {Saved.Code, Saved.Name})
+                      Saved.Description = "Opens the month"
+                      Assert.Equal(1, Processes.Update(Saved, Minetra))
+                      Assert.Equal(CObj("Opens the month"), Processes.GetProcesosModulo(Minetra).Rows(0)("DESCPRMO"))
+                      Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT USUAMOCO FROM TAE_PROMODU WHERE FECHMOPR IS NOT NULL AND Idprmo = " & Id, Minetra))
+                      Using Connection As New SqlConnection(Minetra)
+                          Connection.Open()
+                          Dim Transaction = Connection.BeginTransaction()
+                          Assert.Equal(1, Processes.Insert(New CLS_ProcesoModulo_Info With {.Code = "M-2", .Name = "Audit"}, Transaction))
+                          Assert.Equal(1, Processes.Update(New CLS_ProcesoModulo_Info With {.Id = Processes.GetId("M-2", Transaction), .Code = "M-2", .Name = "Audits"}, Transaction))
+                          Transaction.Rollback()
+                      End Using
+                      Assert.Equal(0, Processes.GetId("M-2", Minetra))
+                  End Sub)
+    End Sub
 End Class

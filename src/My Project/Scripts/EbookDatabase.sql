@@ -288,3 +288,35 @@ IF OBJECT_ID('eIntegratorSubset', 'U') IS NULL
 CREATE TABLE eIntegratorSubset (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CLAVE_INTEGRADOR VARCHAR(50) NULL, NOMBRE VARCHAR(100) NULL);
 IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorSubset')
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorSubset', 'eIntegratorSubset');
+
+IF OBJECT_ID('ProcesosModulos', 'U') IS NULL
+CREATE TABLE ProcesosModulos (
+    Idprmo INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    Description VARCHAR(500) NULL,
+    ModuleName VARCHAR(100) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProcesosModulos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProcesosModulos', 'ProcesosModulos');
+
+IF OBJECT_ID('Notificaciones', 'U') IS NULL
+CREATE TABLE Notificaciones (
+    Id_Notificacion INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Proceso_Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    Id_Medio_Envio VARCHAR(20) NULL,
+    Plantilla_Envio VARCHAR(100) NULL,
+    Variable_Id INT NULL,
+    Adjunta_Resultado BIT NULL,
+    Campos_Tabla VARCHAR(MAX) NULL,
+    Remitente VARCHAR(100) NULL,
+    Regla_Envio VARCHAR(MAX) NULL,
+    Numero_registros_detalle INT NULL,
+    Campos_tabla_detalle VARCHAR(MAX) NULL,
+    Campos_agrupacion_tabla_detalle VARCHAR(MAX) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'Notificaciones')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('Notificaciones', 'Notificaciones');

@@ -1,1 +1,50 @@
 -- UpgradeRalriRabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.
+
+-- InternalBooks part 2 (issue 15): processes per module (TAE_PROMODU, read through the view ProcesosModulos under the book's column names) and notification definitions.
+IF OBJECT_ID('TAE_PROMODU', 'U') IS NULL
+CREATE TABLE TAE_PROMODU (
+    Idprmo INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    USUAINCO VARCHAR(10) NULL,
+    INPRMODU DATETIME NULL,
+    FECHINPR DATETIME NULL,
+    CODIPRMO VARCHAR(50) NULL,
+    NOMBPRMO VARCHAR(100) NULL,
+    DESCPRMO VARCHAR(500) NULL,
+    MODUINPR VARCHAR(100) NULL,
+    USUAMOCO VARCHAR(10) NULL,
+    FECHMOPR DATETIME NULL
+);
+IF OBJECT_ID('ProcesosModulos', 'V') IS NULL
+EXEC('CREATE VIEW ProcesosModulos AS SELECT Idprmo, CODIPRMO AS Code, NOMBPRMO AS Name, DESCPRMO AS Description, MODUINPR AS ModuleName FROM TAE_PROMODU');
+
+IF OBJECT_ID('notificacion', 'U') IS NULL
+CREATE TABLE notificacion (
+    Id_Notificacion INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    estado_registro INT NULL,
+    fecha_creacion DATETIME NULL,
+    fecha_actualizacion DATETIME NULL,
+    usuario_creacion VARCHAR(10) NULL,
+    usuario_actualizacion VARCHAR(10) NULL,
+    Accion CHAR(1) NULL,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Proceso_Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    Id_Medio_Envio VARCHAR(20) NULL,
+    Plantilla_Envio VARCHAR(100) NULL,
+    Variable_Id INT NULL,
+    Adjunta_Resultado BIT NULL,
+    Campos_Tabla VARCHAR(MAX) NULL,
+    Remitente VARCHAR(100) NULL,
+    Regla_Envio VARCHAR(MAX) NULL,
+    Numero_registros_detalle INT NULL,
+    Campos_tabla_detalle VARCHAR(MAX) NULL,
+    Campos_agrupacion_tabla_detalle VARCHAR(MAX) NULL
+);
+IF OBJECT_ID('notificacion_comp', 'U') IS NULL
+CREATE TABLE notificacion_comp (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Accion CHAR(1) NULL,
+    usuario_actualizacion VARCHAR(10) NULL
+);

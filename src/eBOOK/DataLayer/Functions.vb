@@ -32,7 +32,7 @@ Namespace eBOOK.DataLayer
             Using Command As New SqlClient.SqlCommand
                 Dim Sql As String = InsertScript(Table, Fields, Nothing, Command) & " DECLARE @Id INT = SCOPE_IDENTITY();"
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString) & " SELECT @Id"
-                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Return CInt(Scalar(Command, ConnectionString))
             End Using
         End Function
 
@@ -52,8 +52,38 @@ Namespace eBOOK.DataLayer
                 Command.Parameters.AddWithValue("@Id", Id)
                 Dim Sql As String = String.Format("UPDATE {0} SET {1} WHERE [{2}] = @Id; DECLARE @Rows INT = @@ROWCOUNT;", Table, String.Join(", ", Sets), Key)
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString, Key) & " SELECT @Rows"
-                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Return CInt(Scalar(Command, ConnectionString))
             End Using
+        End Function
+
+        ''' <summary>
+        ''' InsertinBook and UpdateinBook inside the caller's transaction: the book is looked up and written
+        ''' on its connection.
+        ''' </summary>
+        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
+            Return InTransaction(Transaction, Function(ConnectionString) InsertinBook(Book, Fields, Details, ConnectionString))
+        End Function
+
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Id As Long, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
+            Return InTransaction(Transaction, Function(ConnectionString) UpdateinBook(Book, Fields, Details, Id, ConnectionString))
+        End Function
+
+        <ThreadStatic> Private CurrentTransaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction
+
+        Private Function InTransaction(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, Integer)) As Integer
+            CurrentTransaction = Transaction
+            Try
+                Return Work(Transaction.Connection.ConnectionString)
+            Finally
+                CurrentTransaction = Nothing
+            End Try
+        End Function
+
+        Private Function Scalar(ByVal Command As SqlClient.SqlCommand, ByVal ConnectionString As String) As Object
+            If CurrentTransaction Is Nothing Then Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString)
+            Command.Connection = CurrentTransaction.Connection
+            Command.Transaction = CurrentTransaction.Transaction
+            Return Command.ExecuteScalar()
         End Function
 
         Private Function Connection(ByVal ConnectionString As String) As String
@@ -65,7 +95,7 @@ Namespace eBOOK.DataLayer
             If TypeOf Book Is String Then Sql = String.Format("SELECT COALESCE(({0}), (SELECT TOP 1 {1} FROM eBOOK_DataDictionaryBooks WHERE DdbName = @Book))", Sql, DictionaryColumn)
             Using Command As New SqlClient.SqlCommand(Sql)
                 Command.Parameters.AddWithValue("@Book", Book)
-                Return Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, Connection(ConnectionString))).Trim
+                Return Convert.ToString(Scalar(Command, Connection(ConnectionString))).Trim
             End Using
         End Function
 
@@ -78,7 +108,7 @@ Namespace eBOOK.DataLayer
         Private Function KeyColumn(ByVal Table As String, ByVal ConnectionString As String) As String
             Using Command As New SqlClient.SqlCommand("SELECT name FROM sys.columns WHERE object_id = OBJECT_ID(@Table) AND is_identity = 1")
                 Command.Parameters.AddWithValue("@Table", Table)
-                Dim Key As String = Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
+                Dim Key As String = Convert.ToString(Scalar(Command, ConnectionString))
                 If String.IsNullOrEmpty(Key) Then Throw New Exception(String.Format("La tabla {0} no tiene columna identidad", Table))
                 Return Key
             End Using

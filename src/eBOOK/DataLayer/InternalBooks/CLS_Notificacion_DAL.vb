@@ -91,10 +91,10 @@ Public Class CLS_Notificacion_DAL
         Try
             If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.True AndAlso Not String.IsNullOrWhiteSpace(NotificationCode)) Then
 
-                ' This overload uses BookName itself as the table name, without the CLS_MAESTRA
+                ' This overload reads the Minetra table notificacion, without the CLS_MAESTRA
                 ' lookup used by GetId(Id). A blank code or a connection flag that is not True
                 ' returns 0 without querying.
-                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0} Where Notificacion_Codigo = '{1}'", BookName, EscapeSql(NotificationCode)), ConnectionString)
+                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0} Where Notificacion_Codigo = '{1}'", "notificacion", EscapeSql(NotificationCode)), ConnectionString)
                 If dtt IsNot Nothing AndAlso dtt.Rows.Count > 0 Then
                     Return Integer.Parse(dtt.Rows(0)("Id_Notificacion").ToString())
                 End If
@@ -111,7 +111,7 @@ Public Class CLS_Notificacion_DAL
 
                 ' Transact must not be Nothing: its Connection is read here, and a null fails
                 ' inside the Try with a wrapped error.
-                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0} Where Notificacion_Codigo = '{1}'", BookName, EscapeSql(NotificationCode)), Transact.Connection, Transact)
+                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0} Where Notificacion_Codigo = '{1}'", "notificacion", EscapeSql(NotificationCode)), Transact.Connection, Transact)
                 If dtt IsNot Nothing AndAlso dtt.Rows.Count > 0 Then
                     Return Integer.Parse(dtt.Rows(0)("Id_Notificacion").ToString())
                 End If
@@ -149,9 +149,9 @@ Public Class CLS_Notificacion_DAL
     Public Function GetAllNotificacion(ByVal ConnectionString As String) As DataTable
         Try
             If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.True) Then
-                ' Uses BookName as the table name. Returns Nothing, not an empty table, when the
+                ' Reads the Minetra table notificacion. Returns Nothing, not an empty table, when the
                 ' connection flag is not True.
-                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0}", BookName), ConnectionString)
+                Dim dtt As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0}", "notificacion"), ConnectionString)
                 Return dtt
             End If
             Return Nothing
@@ -240,17 +240,17 @@ Public Class CLS_Notificacion_DAL
                 sqlScript.AppendLine()
                 sqlScript.AppendLine("(estado_registro,fecha_creacion,fecha_actualizacion,usuario_creacion,usuario_actualizacion")
                 ' {0} fills both usuario_creacion and usuario_actualizacion with the current
-                ' user's initials. estado_registro is always 1, and both dates come from sysdate.
+                ' user's initials. estado_registro is always 1, and both dates come from GETDATE().
                 ' {7}, {8} and {12} are written unquoted as numbers, with AttachResult as 1 or 0.
                 ' SendingMethod is stored as its enum name, which GetEntityHeader maps back.
                 sqlScript.AppendFormat(
                 ",Notificacion_Codigo,Proceso_Codigo,Nombre,Descripcion,Id_Medio_Envio,Plantilla_Envio,Variable_Id,Adjunta_Resultado,Campos_Tabla,Remitente,Regla_Envio,Numero_registros_detalle,Campos_tabla_detalle,Campos_agrupacion_tabla_detalle) " &
-                 "Values (1, sysdate,sysdate,'{0}','{0}','{1}','{2}','{3}','{4}','{5}','{6}',{7},{8},'{9}','{10}','{11}',{12},'{13}','{14}'", EscapeSql([GLOBAL].gUsuario.Iniciales), EscapeSql(EntityObject.NotificationCode), EscapeSql(EntityObject.ProcessCode), EscapeSql(EntityObject.Name), EscapeSql(EntityObject.Description), EntityObject.SendingMethod.ToString(), EscapeSql(EntityObject.EmailTemplateName), EntityObject.VariableId, If(EntityObject.AttachResult, 1, 0), EscapeSql(EntityObject.TableFields), EscapeSql(EntityObject.Sender), EscapeSql(EntityObject.SendingRule), EntityObject.NumberFieldsToDisplay, EscapeSql(EntityObject.TableFieldsdetails), EscapeSql(EntityObject.GroupFieldDetails))
+                 "Values (1, GETDATE(),GETDATE(),'{0}','{0}','{1}','{2}','{3}','{4}','{5}','{6}',{7},{8},'{9}','{10}','{11}',{12},'{13}','{14}'", EscapeSql([GLOBAL].gUsuario.Iniciales), EscapeSql(EntityObject.NotificationCode), EscapeSql(EntityObject.ProcessCode), EscapeSql(EntityObject.Name), EscapeSql(EntityObject.Description), EntityObject.SendingMethod.ToString(), EscapeSql(EntityObject.EmailTemplateName), EntityObject.VariableId, If(EntityObject.AttachResult, 1, 0), EscapeSql(EntityObject.TableFields), EscapeSql(EntityObject.Sender), EscapeSql(EntityObject.SendingRule), EntityObject.NumberFieldsToDisplay, EscapeSql(EntityObject.TableFieldsdetails), EscapeSql(EntityObject.GroupFieldDetails))
                 sqlScript.AppendLine()
                 sqlScript.AppendLine(")")
                 sqlScript.AppendLine(String.Empty)
                 sqlScript.AppendLine("select SCOPE_IDENTITY()")
-                Return SqlHelper.ExecuteNonQuery(sqlScript.ToString(), ConnectionString)
+                Return CInt(SqlHelper.ExecuteScalar(sqlScript.ToString(), ConnectionString))
             End If
             ' Reached both when EntityObject is Nothing and when ConnectionExistsDbMinetra is not
             ' True; both cases give the same message.
@@ -281,14 +281,14 @@ Public Class CLS_Notificacion_DAL
                 sqlScript.AppendLine("(estado_registro,fecha_creacion,fecha_actualizacion,usuario_creacion,usuario_actualizacion")
                 sqlScript.AppendFormat(
                 ",Notificacion_Codigo,Proceso_Codigo,Nombre,Descripcion,Id_Medio_Envio,Plantilla_Envio,Variable_Id,Adjunta_Resultado,Campos_Tabla,Remitente,Regla_Envio,Numero_registros_detalle,Campos_tabla_detalle,Campos_agrupacion_tabla_detalle) " &
-                 "Values (1, sysdate,sysdate,'{0}','{0}','{1}','{2}','{3}','{4}','{5}','{6}',{7},{8},'{9}','{10}','{11}',{12},'{13}','{14}'", EscapeSql([GLOBAL].gUsuario.Iniciales), EscapeSql(EntityObject.NotificationCode), EscapeSql(EntityObject.ProcessCode), EscapeSql(EntityObject.Name), EscapeSql(EntityObject.Description), EntityObject.SendingMethod.ToString(), EscapeSql(EntityObject.EmailTemplateName), EntityObject.VariableId, If(EntityObject.AttachResult, 1, 0), EscapeSql(EntityObject.TableFields), EscapeSql(EntityObject.Sender), EscapeSql(EntityObject.SendingRule), EntityObject.NumberFieldsToDisplay, EscapeSql(EntityObject.TableFieldsdetails), EscapeSql(EntityObject.GroupFieldDetails))
+                 "Values (1, GETDATE(),GETDATE(),'{0}','{0}','{1}','{2}','{3}','{4}','{5}','{6}',{7},{8},'{9}','{10}','{11}',{12},'{13}','{14}'", EscapeSql([GLOBAL].gUsuario.Iniciales), EscapeSql(EntityObject.NotificationCode), EscapeSql(EntityObject.ProcessCode), EscapeSql(EntityObject.Name), EscapeSql(EntityObject.Description), EntityObject.SendingMethod.ToString(), EscapeSql(EntityObject.EmailTemplateName), EntityObject.VariableId, If(EntityObject.AttachResult, 1, 0), EscapeSql(EntityObject.TableFields), EscapeSql(EntityObject.Sender), EscapeSql(EntityObject.SendingRule), EntityObject.NumberFieldsToDisplay, EscapeSql(EntityObject.TableFieldsdetails), EscapeSql(EntityObject.GroupFieldDetails))
                 sqlScript.AppendLine()
                 sqlScript.AppendLine(")")
                 sqlScript.AppendLine(String.Empty)
                 sqlScript.AppendLine("select SCOPE_IDENTITY()")
                 ' Runs in the caller's transaction; Transact must not be Nothing. The same
                 ' exception below covers a Nothing entity and a connection flag that is not True.
-                Return SqlHelper.ExecuteNonQuery(sqlScript.ToString(), Transact.Connection, Transact, 0)
+                Return CInt(SqlHelper.ExecuteScalar(sqlScript.ToString(), Transact.Connection, Transact))
             End If
             Throw New Exception("No se ha asignado una instancia al objeto")
         Catch ex As Exception

@@ -106,7 +106,7 @@ Public Class CLS_ProcesoModulo_DAL
         Try
             ' A blank or whitespace code returns 0 without querying; callers treat 0 as not found.
             If Not String.IsNullOrWhiteSpace(Code) Then
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE CodeUnico = '{1}'", BookName, SqlText(Code)), Me.ConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE Code = '{1}'", BookName, SqlText(Code)), Me.ConnectionString)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     ' If Idprmo is DBNull, ToString gives an empty string, so Parse throws and the
                     ' error is rethrown as a plain Exception.
@@ -132,7 +132,7 @@ Public Class CLS_ProcesoModulo_DAL
             ' A flag other than True and a blank code both give 0, the same result as a code that
             ' is not found.
             If PROCNASA.GLOBAL.ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.[True] AndAlso Not String.IsNullOrWhiteSpace(Code) Then
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE CodeUnico = '{1}'", BookName, SqlText(Code)), ConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE Code = '{1}'", BookName, SqlText(Code)), ConnectionString)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     Return Integer.Parse(dt.Rows(0).Item("Idprmo").ToString)
                 Else
@@ -156,7 +156,7 @@ Public Class CLS_ProcesoModulo_DAL
                 ' The lookup runs on the transaction's own connection, so it sees rows that the
                 ' same transaction wrote but has not yet committed. Transact must not be Nothing
                 ' once the flag is True and the code is not blank.
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE CodeUnico = '{1}'", BookName, SqlText(Code)), Transact.Connection, Transact)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT Idprmo FROM {0} WHERE Code = '{1}'", BookName, SqlText(Code)), Transact.Connection, Transact)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     Return Integer.Parse(dt.Rows(0).Item("Idprmo").ToString)
                 Else
@@ -235,7 +235,7 @@ Public Class CLS_ProcesoModulo_DAL
                 ' initials, then the database clock for both INPRMODU and FECHINPR, then code,
                 ' name, description and module. gUsuario must be set, or the access fails and the
                 ' error is rethrown as "Error insertando".
-                sqlInsert.AppendFormat("'{0}',SYSDATE,SYSDATE, '{1}','{2}','{3}','{4}'", SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName))
+                sqlInsert.AppendFormat("'{0}',GETDATE(),GETDATE(), '{1}','{2}','{3}','{4}'", SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName))
                 sqlInsert.AppendLine()
                 sqlInsert.AppendLine(")")
                 sqlInsert.AppendLine("")
@@ -262,7 +262,7 @@ Public Class CLS_ProcesoModulo_DAL
                 Dim sqlInsert As New Text.StringBuilder("INSERT INTO TAE_PROMODU (USUAINCO,INPRMODU,FECHINPR,CODIPRMO,NOMBPRMO,DESCPRMO,MODUINPR )")
                 sqlInsert.AppendLine()
                 sqlInsert.AppendLine("Values (")
-                sqlInsert.AppendFormat("'{0}',SYSDATE,SYSDATE, '{1}','{2}','{3}','{4}'", SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName))
+                sqlInsert.AppendFormat("'{0}',GETDATE(),GETDATE(), '{1}','{2}','{3}','{4}'", SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName))
                 sqlInsert.AppendLine()
                 sqlInsert.AppendLine(")")
                 sqlInsert.AppendLine("")
@@ -307,7 +307,7 @@ Public Class CLS_ProcesoModulo_DAL
                 ' Only the modification user and date are stamped here; the creation columns set
                 ' by Insert are not touched. If no row has this Id, nothing is updated and the
                 ' result is 0.
-                sqlUpdate.AppendFormat("Update TAE_PROMODU Set CODIPRMO = '{0}',NOMBPRMO = '{1}',DESCPRMO = '{2}',MODUINPR = '{3}', USUAMOCO = '{4}', FECHMOPR = SYSDATE Where Idprmo = {5}", SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName), SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), EntityObject.Id)
+                sqlUpdate.AppendFormat("Update TAE_PROMODU Set CODIPRMO = '{0}',NOMBPRMO = '{1}',DESCPRMO = '{2}',MODUINPR = '{3}', USUAMOCO = '{4}', FECHMOPR = GETDATE() Where Idprmo = {5}", SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName), SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), EntityObject.Id)
                 Return SqlHelper.ExecuteNonQuery(sqlUpdate.ToString, ConnectionString)
             Else
                 Throw New Exception("No se ingreso una entidad valida para ejecutar la instrucción de insercion en la base de datos")
@@ -325,7 +325,7 @@ Public Class CLS_ProcesoModulo_DAL
         Try
             If PROCNASA.GLOBAL.ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.[True] AndAlso EntityObject IsNot Nothing Then
                 Dim sqlUpdate As New Text.StringBuilder()
-                sqlUpdate.AppendFormat("Update TAE_PROMODU Set CODIPRMO = '{0}',NOMBPRMO = '{1}',DESCPRMO = '{2}',MODUINPR = '{3}', USUAMOCO = '{4}', FECHMOPR = SYSDATE Where Idprmo = {5}", SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName), SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), EntityObject.Id)
+                sqlUpdate.AppendFormat("Update TAE_PROMODU Set CODIPRMO = '{0}',NOMBPRMO = '{1}',DESCPRMO = '{2}',MODUINPR = '{3}', USUAMOCO = '{4}', FECHMOPR = GETDATE() Where Idprmo = {5}", SqlText(EntityObject.Code), SqlText(EntityObject.Name), SqlText(EntityObject.Description), SqlText(EntityObject.ModuleName), SqlText(PROCNASA.GLOBAL.gUsuario.Iniciales), EntityObject.Id)
                 Return SqlHelper.ExecuteNonQuery(sqlUpdate.ToString, Transact.Connection, Transact, Nothing)
             Else
                 Throw New Exception("No se ingreso una entidad valida para ejecutar la instrucción de insercion en la base de datos")
