@@ -308,4 +308,45 @@ Public Class InternalBooks2Tests
                       Assert.Equal(0, Processes.GetId("M-2", Minetra))
                   End Sub)
     End Sub
+    <Fact>
+    Public Sub SatelliteProductsAreKeptLocallyAndInTheCorporateRegistryWithTheirSyncLog()
+        [GLOBAL].CONFIG.DbSystem = "eBook"
+        Try
+            Dim Products As New CLS_ProductoSatelliteDAL()
+            Dim Info As New CLS_ProductoSatelliteInfo With {.Name = "Scanner", .Version = "1.0", .Description = "Scans receipts", .URL = "http://localhost/s", .ExeFile = "scan.exe", .Icon = "scan.ico"}
+            Info.Id = Products.Insert(Info)
+            Assert.Equal({"1.0", "scan.exe", "scan.ico"}, {Products.GetEntityObject(Info.Id).Version, Products.GetEntityObjectByName("Scanner").ExeFile, Products.GetProductos().Single().Icon})
+            Info.Version = "1.1"
+            Info.Description = "Scans"
+            Products.Update(Info)
+            Info.Version = "1.2"
+            Info.Description = "ignored"
+            Products.UpdateVersion(Info)
+            Assert.Equal(CObj("1.2|Scans"), Products.GetProductosAsTable().Rows.Cast(Of DataRow).Select(Function(r) r("Version") & "|" & r("Descripcion")).Single())
+            Products.Delete(Info.Id)
+            Assert.Null(Products.GetProductos())
+
+            Info.License = "LIC-1"
+            Info.ExpirationDate = New Date(2027, 3, 1, 15, 30, 0)
+            Assert.Equal(1, Products.InsertInDbMinetra(Info, "P7", "LIC-1"))
+            Dim Corporate = Products.GetEntityObjectRow(1)
+            Assert.Equal({"P7", "LIC-1", "Scanner"}, {CStr(Corporate("ProyectoID")), CStr(Corporate("Licencia")), CStr(Corporate("Nombre"))})
+            Assert.Equal(New Date(2027, 3, 1, 15, 30, 0), CDate(Corporate("FechaExpiracion")))
+            Assert.Null(Products.GetEntityObjectByName("Scanner", "P7"))
+            [GLOBAL].CONFIG.LicenseSerial = "LIC-1"
+            Info.Id = 1
+            Info.Version = "2.0"
+            Products.UpdateInDbMinetra(Info, "P7", "LIC-1")
+            Assert.Equal("2.0", Products.GetEntityObjectByName("Scanner", "P7").Version)
+            Assert.Equal(CObj("2.0"), Products.GetProductosTable().Rows(0)("Version"))
+            Products.DeleteInDbMinetra(1)
+            Assert.Null(Products.GetProductosTable())
+
+            Assert.Equal(1, Products.SaveBitacora(New With {.FechaInstalacion = New Date(2026, 1, 2), .ProyectoID = "P7", .Licencia = "LIC-1", .SystemID = "S1", .Sistema = "Scanner", .Mensaje = "synced"}))
+            Assert.Equal(CObj("P7|LIC-1|S1|Scanner|synced|Terminado"), SQLDisconectedSchema.ExecuteScalar("SELECT compania_id + '|' + integracion_id + '|' + cliente_id + '|' + sistema + '|' + mensaje + '|' + estado FROM bitacora", Fixture.ConnectionString("Minetra")))
+        Finally
+            [GLOBAL].CONFIG.DbSystem = Nothing
+            [GLOBAL].CONFIG.LicenseSerial = Nothing
+        End Try
+    End Sub
 End Class

@@ -48,3 +48,35 @@ CREATE TABLE notificacion_comp (
     Accion CHAR(1) NULL,
     usuario_actualizacion VARCHAR(10) NULL
 );
+
+-- Satellite products per licence and project (ids numbered per licence and project by the code) and their synchronization log.
+IF OBJECT_ID('ProductoSatelite', 'U') IS NULL
+CREATE TABLE ProductoSatelite (
+    ID INT NOT NULL,
+    ProyectoID VARCHAR(50) NULL,
+    Licencia VARCHAR(100) NULL,
+    Nombre VARCHAR(100) NULL,
+    Version VARCHAR(50) NULL,
+    Descripcion VARCHAR(500) NULL,
+    URL VARCHAR(500) NULL,
+    ExeFile VARCHAR(255) NULL,
+    Icono VARCHAR(255) NULL,
+    FechaExpiracion DATETIME NULL,
+    FechaInstalacion DATETIME NULL,
+    UltimaActualizacion VARCHAR(100) NULL
+);
+IF OBJECT_ID('bitacora', 'U') IS NULL
+CREATE TABLE bitacora (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    fecha DATETIME NULL,
+    fecha_desde DATETIME NULL,
+    fecha_hasta DATETIME NULL,
+    fecha_validado DATETIME NULL,
+    validador VARCHAR(10) NULL,
+    compania_id VARCHAR(50) NULL,
+    integracion_id VARCHAR(100) NULL,
+    cliente_id VARCHAR(50) NULL,
+    sistema VARCHAR(100) NULL,
+    mensaje VARCHAR(MAX) NULL,
+    estado VARCHAR(20) NULL
+);

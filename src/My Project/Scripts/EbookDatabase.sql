@@ -320,3 +320,18 @@ CREATE TABLE Notificaciones (
 );
 IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'Notificaciones')
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('Notificaciones', 'Notificaciones');
+
+IF OBJECT_ID('ProductoSatelite', 'U') IS NULL
+CREATE TABLE ProductoSatelite (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(100) NULL,
+    Version VARCHAR(50) NULL,
+    Descripcion VARCHAR(500) NULL,
+    URL VARCHAR(500) NULL,
+    ExeFile VARCHAR(255) NULL,
+    Icono VARCHAR(255) NULL,
+    FechaExpiracion DATETIME NULL,
+    FechaInstalacion DATETIME NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProductoSatelite')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProductoSatelite', 'ProductoSatelite');

@@ -254,7 +254,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 sql2.Clear()
                 sql2.AppendFormat("INSERT INTO {0} ", "ProductoSatelite")
 
-                sql2.Append(" (")
+                sql2.Append(" (ID,")
                 sql2.AppendFormat("{0},", "Nombre")
                 sql2.AppendFormat("{0},", "Version")
                 sql2.AppendFormat("{0},", "Descripcion")
@@ -271,7 +271,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If Not SateliteInfo.InstallationDate = Nothing Then
                     sql2.AppendFormat("{0},", "FechaInstalacion")
                 End If
-                sql2.Append("UltimaActualizacion,")
+                sql2.Append("ProyectoID,UltimaActualizacion,")
                 sql2.AppendFormat("{0}", "Licencia")
                 sql2.Append(") VALUES ( ")
 
@@ -283,10 +283,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 sql2.AppendFormat("'{0}',", SqlText(SateliteInfo.ExeFile))
                 sql2.AppendFormat("'{0}',", SqlText(SateliteInfo.Icon))
                 If Not SateliteInfo.ExpirationDate = Nothing Then
-                    sql2.AppendFormat("'{0}',", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss tt"))
+                    sql2.AppendFormat("'{0}',", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss"))
                 End If
                 If Not SateliteInfo.InstallationDate = Nothing Then
-                    sql2.AppendFormat("'{0}',", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss tt"))
+                    sql2.AppendFormat("'{0}',", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss"))
                 End If
                 sql2.AppendFormat("'{0}',", SqlText(ProjectId))
                 sql2.AppendFormat("'{0}',", SqlText(License))
@@ -317,10 +317,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' Dates equal to Nothing are left out of the SET list, so the stored value is kept
                 ' rather than overwritten with Date.MinValue.
                 If Not SateliteInfo.ExpirationDate = Nothing Then
-                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaExpiracion", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss tt"))
+                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaExpiracion", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss"))
                 End If
                 If Not SateliteInfo.InstallationDate = Nothing Then
-                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaInstalacion", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss tt"))
+                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaInstalacion", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss"))
                 End If
                 strBuilder.AppendFormat(" UltimaActualizacion = '{0}',", SqlText(License))
                 strBuilder.AppendFormat(" {0} = '{1}'", "Licencia", SqlText(SateliteInfo.License))
@@ -371,13 +371,13 @@ Namespace eBOOK.DataLayer.InternalBooks
         Public Function SaveBitacora(ByVal Status As Object) As Integer
             Try
                 Dim Statement As New Text.StringBuilder("INSERT INTO bitacora")
-                Statement.Append(" (fecha,fecha_desde,fecha_hasta,fecha_validado,validador,compania_id,integracion_id,cliente_id,sistema,mensaje,estado)")
+                Statement.Append(" (fecha,fecha_desde,fecha_hasta,validador,compania_id,integracion_id,cliente_id,sistema,mensaje,estado)")
                 Statement.Append(" VALUES (")
                 ' fecha and fecha_hasta both take the current time; fecha_desde is the
                 ' installation date of Status.
-                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss tt"))
-                Statement.AppendFormat("'{0}',", CDate(Status.FechaInstalacion).ToString("yyyy-MM-dd HH:mm:ss tt"))
-                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss tt"))
+                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
+                Statement.AppendFormat("'{0}',", CDate(Status.FechaInstalacion).ToString("yyyy-MM-dd HH:mm:ss"))
+                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
                 ' With no signed-in user the validator is written as an empty string.
                 Statement.AppendFormat("'{0}',", SqlText(If(PROCNASA.GLOBAL.gUsuario IsNot Nothing, PROCNASA.GLOBAL.gUsuario.Iniciales, String.Empty)))
                 Statement.AppendFormat("'{0}',", SqlText(Status.ProyectoID))
