@@ -349,4 +349,53 @@ Public Class InternalBooks2Tests
             [GLOBAL].CONFIG.LicenseSerial = Nothing
         End Try
     End Sub
+    Private Shared Function NewResult(Key As String, ParamArray Details As String()) As CLS_ResultadoProceso_Info
+        Dim Result As New CLS_ResultadoProceso_Info With {.ExecutionKey = Key, .ProcessCode = "CLOSE", .Caption = "Close", .Description = "Month closed", .Data0 = "a", .Data9 = "z",
+                                                          .StartDate = New Date(2026, 12, 1, 8, 0, 0), .EndDate = New Date(2026, 12, 1, 9, 30, 0), .SuccessExecution = True, .ProjectId = 5}
+        For Each Detail In Details
+            Result.FieldsRelations.Add(New CLS_ResultadoProceso_Info.CLS_FieldRelation_Info With {.DetExecutionKey = Key, .DetData0 = Detail, .DetData19 = Detail & "!"})
+        Next
+        Return Result
+    End Function
+
+    <Fact>
+    Public Sub ProcessResultsAreSavedWithTheirDetailRowsInTheirBook()
+        Dim Results As New CLS_ResultadoProceso_DAL()
+        Dim Info = NewResult("E1", "r1", "r2")
+        Info.Id = Results.Insert(Info)
+        Dim Saved = Results.GetEntityObject(Info.Id)
+        Assert.Equal({"E1", "CLOSE", "Close", "a", "z"}, {Saved.ExecutionKey, Saved.ProcessCode, Saved.Caption, Saved.Data0, Saved.Data9})
+        Assert.Equal({New Date(2026, 12, 1, 8, 0, 0), New Date(2026, 12, 1, 9, 30, 0)}, {Saved.StartDate, Saved.EndDate})
+        Assert.True(Saved.SuccessExecution)
+        Assert.Equal(5, Saved.ProjectId)
+        Info.Caption = "Closed"
+        Info.FieldsRelations.RemoveAt(0)
+        Assert.Equal(1, Results.Update(Info))
+        Assert.Equal(CObj("Closed"), Results.GetProcessResult("E1").Rows(0)("Caption"))
+        Dim Detail = Results.GetProcessResultAndDetails("E1", 0).Single().FieldsRelations.Single()
+        Assert.Equal({"r2", "r2!"}, {Detail.DetData0, Detail.DetData19})
+        Assert.Null(Results.GetProcessResult("E9"))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessResultsAreKeptInTheMinetraTables()
+        Dim Results As New CLS_ResultadoProceso_DAL()
+        OnMinetra(Sub(Minetra)
+                      Dim Info = NewResult("E2", "d1", "d2", "d3")
+                      Info.Id = Results.Insert(Info, Minetra)
+                      Assert.True(Info.Id > 0)
+                      Assert.Equal("Month closed", Results.GetEntityObject(Info.Id, Minetra).Description)
+                      Dim Full = Results.GetProcessResultAndDetails("E2", 2, Minetra).Single()
+                      Assert.Equal(Info.Id, Full.Id)
+                      Assert.Equal(2, Full.FieldsRelations.Count)
+                      Assert.Equal("E2", Full.FieldsRelations(0).DetExecutionKey)
+                      Info.Caption = "Reopened"
+                      Info.SuccessExecution = False
+                      Assert.Equal(1, Results.Update(Info, Minetra))
+                      Assert.Equal(CObj("Reopened"), Results.GetProcessResult("E2", Minetra).Rows(0)("Caption"))
+                      Assert.Equal(CObj(False), Results.GetProcessResult("E2", 5, Minetra).Rows(0)("SuccessExecution"))
+                      Assert.Null(Results.GetProcessResult("E2", 6, Minetra))
+                      Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT MAX(Ownership) FROM MINETRA_ResultadoProcesosDet WHERE ProcessId = " & Info.Id, Minetra))
+                  End Sub)
+    End Sub
 End Class

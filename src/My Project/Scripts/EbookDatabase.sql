@@ -335,3 +335,33 @@ CREATE TABLE ProductoSatelite (
 );
 IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProductoSatelite')
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProductoSatelite', 'ProductoSatelite');
+
+-- The book ResultadoProcesos keeps its records in tables named as in the Minetra database; its detail rows carry the header's Id.
+IF OBJECT_ID('MINETRA_ResultadoProcesos', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Ownership VARCHAR(10) NULL,
+    ExecutionKey VARCHAR(100) NULL,
+    ProcessCode VARCHAR(50) NULL,
+    Caption VARCHAR(200) NULL,
+    Description VARCHAR(MAX) NULL,
+    AttachedFiles VARCHAR(MAX) NULL,
+    Data0 VARCHAR(500) NULL, Data1 VARCHAR(500) NULL, Data2 VARCHAR(500) NULL, Data3 VARCHAR(500) NULL, Data4 VARCHAR(500) NULL, Data5 VARCHAR(500) NULL, Data6 VARCHAR(500) NULL, Data7 VARCHAR(500) NULL, Data8 VARCHAR(500) NULL, Data9 VARCHAR(500) NULL,
+    StartDate DATETIME NULL,
+    EndDate DATETIME NULL,
+    SuccessExecution BIT NULL,
+    ProjectId INT NULL,
+    InsertDate DATETIME NULL,
+    ModifyUser VARCHAR(10) NULL,
+    ModifyDate DATETIME NULL
+);
+IF OBJECT_ID('MINETRA_ResultadoProcesosDet', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesosDet (
+    Id INT NOT NULL,
+    Ownership VARCHAR(10) NULL,
+    DetExecutionKey VARCHAR(100) NULL,
+    DetData0 VARCHAR(500) NULL, DetData1 VARCHAR(500) NULL, DetData2 VARCHAR(500) NULL, DetData3 VARCHAR(500) NULL, DetData4 VARCHAR(500) NULL, DetData5 VARCHAR(500) NULL, DetData6 VARCHAR(500) NULL, DetData7 VARCHAR(500) NULL, DetData8 VARCHAR(500) NULL, DetData9 VARCHAR(500) NULL, DetData10 VARCHAR(500) NULL, DetData11 VARCHAR(500) NULL, DetData12 VARCHAR(500) NULL, DetData13 VARCHAR(500) NULL, DetData14 VARCHAR(500) NULL, DetData15 VARCHAR(500) NULL, DetData16 VARCHAR(500) NULL, DetData17 VARCHAR(500) NULL, DetData18 VARCHAR(500) NULL, DetData19 VARCHAR(500) NULL,
+    ProcessId INT NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ResultadoProcesos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('ResultadoProcesos', 'MINETRA_ResultadoProcesos', 'MINETRA_ResultadoProcesosDet');

@@ -155,6 +155,8 @@ Namespace eBOOK.DataLayer
                 Value = DBNull.Value
             ElseIf Field.FieldType = FieldType.Numero Then
                 Value = CDec(Value)
+            ElseIf Field.FieldType = FieldType.Fecha Then
+                Value = CDate(Value)
             Else
                 Value = CStr(Value)
             End If

@@ -3,13 +3,14 @@ Namespace eBOOK.DataLayer
     Public Module ModEnums
 
         ''' <summary>
-        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, SiNo as True or False.
+        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, SiNo as True or False, Fecha as a date.
         ''' </summary>
         Public Enum FieldType
             Texto
             Numero
             Clave
             SiNo
+            Fecha
         End Enum
 
         ''' <summary>

@@ -115,15 +115,15 @@ Namespace eBOOK.DataLayer.InternalBooks
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
 
                         Dim strReturnFields As String = String.Empty
-                        ' Zero or a negative count leaves the column list as "Id, ExecutionKey". A
-                        ' count of 5 splices ",TOP 5 *" directly after ExecutionKey.
-                        If NumberFieldsToDisplay > 0 Then strReturnFields = String.Format(",TOP {0} *", NumberFieldsToDisplay)
+                        ' Zero or a negative count reads every detail row. A
+                        ' count of 5 reads the first five (TOP 5).
+                        If NumberFieldsToDisplay > 0 Then strReturnFields = String.Format("TOP {0} ", NumberFieldsToDisplay)
 
                         For Each drP As DataRow In dt.Rows
                             ' Every header row is mapped first, because its Id is needed to filter
-                            ' the detail rows by ProcessId.
+                            ' the detail rows, which the book links by the header key Id.
                             Dim ResultadoProceso = GetEntityObject(drP)
-                            tblResultadoProcesosDetail = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT Id, ExecutionKey{0} FROM {1} WHERE ProcessId = {2}", strReturnFields, tbl_CLS_ResultadoProcesoDet_Name, ResultadoProceso.Id), Me.ConnectionString)
+                            tblResultadoProcesosDetail = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT {0}* FROM {1} WHERE Id = {2}", strReturnFields, tbl_CLS_ResultadoProcesoDet_Name, ResultadoProceso.Id), Me.ConnectionString)
                             If Not tblResultadoProcesosDetail Is Nothing AndAlso tblResultadoProcesosDetail.Rows.Count > 0 Then
                                 For Each drD As DataRow In tblResultadoProcesosDetail.Rows
                                     ' Each header starts with the FieldsRelations list that
@@ -158,12 +158,12 @@ Namespace eBOOK.DataLayer.InternalBooks
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
 
                         Dim strReturnFields As String = String.Empty
-                        If NumberFieldsToDisplay > 0 Then strReturnFields = String.Format(",TOP {0} *", NumberFieldsToDisplay)
+                        If NumberFieldsToDisplay > 0 Then strReturnFields = String.Format("TOP {0} ", NumberFieldsToDisplay)
 
                         Dim tblResultadoProcesosDetail As DataTable
                         For Each drP As DataRow In dt.Rows
                             Dim ResultadoProceso = GetEntityObject(drP)
-                            tblResultadoProcesosDetail = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT Id, ExecutionKey{0} FROM MINETRA_ResultadoProcesosDet WHERE ProcessId = {1}", strReturnFields, ResultadoProceso.Id), ConnectionString)
+                            tblResultadoProcesosDetail = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT {0}* FROM MINETRA_ResultadoProcesosDet WHERE ProcessId = {1}", strReturnFields, ResultadoProceso.Id), ConnectionString)
                             If Not tblResultadoProcesosDetail Is Nothing AndAlso tblResultadoProcesosDetail.Rows.Count > 0 Then
                                 For Each drD As DataRow In tblResultadoProcesosDetail.Rows
                                     ResultadoProceso.FieldsRelations.Add(GetEntityObjectDetail(drD))
@@ -305,7 +305,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                         ' All details go into one INSERT with a multi-row VALUES list. SQL Server
                         ' accepts at most 1000 rows in such a list, so a larger FieldsRelations
                         ' makes the whole statement fail.
-                        strBuilder.AppendFormat("INSERT INTO MINETRA_ResultadoProcesosDet (Ownership, ExecutionKey, Data0, Data1, Data2, Data3, Data4, Data5, Data6, Data7, Data8, Data9, Data10, Data11, Data12, Data13, Data14, Data15, Data16, Data17, Data18, Data19, ProcessId) VALUES")
+                        strBuilder.AppendFormat("INSERT INTO MINETRA_ResultadoProcesosDet (Ownership, DetExecutionKey, DetData0, DetData1, DetData2, DetData3, DetData4, DetData5, DetData6, DetData7, DetData8, DetData9, DetData10, DetData11, DetData12, DetData13, DetData14, DetData15, DetData16, DetData17, DetData18, DetData19, ProcessId) VALUES")
                         For Each det In EntityObject.FieldsRelations
                             ' A comma goes before every row except the first. Two details produce
                             ' "VALUES(...),(...);".
@@ -324,7 +324,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ' detail rows.
                     scriptSQL.AppendLine("SELECT @ResultadoProcesosId;")
 
-                    Return DataAccess.SqlHelper.ExecuteNonQuery(scriptSQL.ToString, ConnectionString)
+                    Return CInt(DataAccess.SqlHelper.ExecuteScalar(scriptSQL.ToString, ConnectionString))
                 End If
                 Throw New Exception("Entity Object is null")
             Catch ex As Exception
@@ -447,8 +447,8 @@ Namespace eBOOK.DataLayer.InternalBooks
         End Function
 
         ''' <summary>
-        ''' Builds the value list for one detail. Its field names carry the Det prefix, unlike the
-        ''' column names used in the direct INSERT.
+        ''' Builds the value list for one detail. Its field names carry the Det prefix, as in the
+        ''' direct INSERT.
         ''' </summary>
         Private Function GetParametersDetail(Detail As CLS_ResultadoProceso_Info.CLS_FieldRelation_Info) As List(Of Common.DataLayer.CLS_FieldValues)
             Try
