@@ -151,7 +151,9 @@ Namespace SqlServerStandIn
 
         Friend Shared Function ElementName(se As SelectScalarExpression) As String
             If se.ColumnName IsNot Nothing Then Return If(se.ColumnName.Identifier?.Value, se.ColumnName.Value)
-            Dim c = TryCast(se.Expression, ColumnReferenceExpression)
+            Dim x = se.Expression
+            While TypeOf x Is ParenthesisExpression : x = CType(x, ParenthesisExpression).Expression : End While
+            Dim c = TryCast(x, ColumnReferenceExpression)
             If c IsNot Nothing AndAlso c.MultiPartIdentifier IsNot Nothing Then Return c.MultiPartIdentifier.Identifiers.Last().Value
             Return ""
         End Function
