@@ -398,4 +398,71 @@ Public Class InternalBooks2Tests
                       Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT MAX(Ownership) FROM MINETRA_ResultadoProcesosDet WHERE ProcessId = " & Info.Id, Minetra))
                   End Sub)
     End Sub
+    Private Shared Function NewStep(Cycle As Integer, Key As String, Order As Integer, Digitizes As Boolean) As Integer
+        Return New CLS_PasosFlujoDeTrabajoDAL().Insert(New CLS_PasosFlujoDeTrabajoInfo With {.IdCiclo = Cycle, .ClavePaso = Key, .Nombre = "Step " & Key, .OrdenDelPaso = Order, .DigitalizaParaFirmar = Digitizes})
+    End Function
+
+    <Fact>
+    Public Sub WorkflowStepsAreSavedReadAndDeleted()
+        Dim Steps As New CLS_PasosFlujoDeTrabajoDAL()
+        Dim Info As New CLS_PasosFlujoDeTrabajoInfo With {.IdCiclo = 70, .ClavePaso = "S1", .Nombre = "Review", .Descripcion = "Reviews", .OrdenDelPaso = 1, .PermiteImportarDocto = True, .DigitalizaParaFirmar = True, .ReglasPaso = "none"}
+        Info.Id = Steps.Insert(Info)
+        Dim Saved = Steps.GetEntityObject(Info.Id)
+        Assert.Equal({"S1", "Review", "Reviews", "none"}, {Saved.ClavePaso, Saved.Nombre, Saved.Descripcion, Saved.ReglasPaso})
+        Assert.Equal({70, 1}, {Saved.IdCiclo, Saved.OrdenDelPaso})
+        Assert.True(Saved.PermiteImportarDocto And Saved.DigitalizaParaFirmar)
+        Info.Nombre = "Double review"
+        Info.DigitalizaParaFirmar = False
+        Assert.Equal(1, Steps.Update(Info))
+        Assert.Equal("Double review", Steps.GetEntityObjectByNumDoc(Info.Id).Nombre)
+        Assert.False(Steps.GetEntityObjectByOrdenPaso(1, 70).DigitalizaParaFirmar)
+        Assert.Equal("S1", Steps.GetEntityObject_dr(Steps.GetEntityObject_dt(Info.Id).Rows(0)).ClavePaso)
+        Assert.Contains(Steps.GetEntityObject_dt().Rows.Cast(Of DataRow), Function(r) CInt(r("Id")) = Info.Id)
+        Assert.NotEqual(0, Steps.GetEntityObject().Id)
+        Steps.Delete(Info.Id)
+        Assert.Null(Steps.GetEntityObject_dt(Info.Id))
+        Assert.Equal(0, Steps.GetEntityObject(Info.Id).Id)
+        Assert.Throws(Of Exception)(Function() Steps.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub WorkflowStepsAreListedByCycleCourseAndTheme()
+        Run("INSERT INTO iTemas (Clave, ClaveTipoDeCapacitacion) VALUES ('T-ETH', 'INT'); INSERT INTO iCursos (Nombre, TemaId) SELECT 'Ethics', MAX(Id) FROM iTemas;" &
+            "INSERT INTO iCursosxCiclosEscolares (CicloId, CursoId) SELECT 71, MAX(Id) FROM iCursos")
+        Dim First = NewStep(71, "B", 1, False)
+        Dim Second = NewStep(71, "A", 2, False)
+        NewStep(72, "C", 1, False)
+        Dim Steps As New CLS_PasosFlujoDeTrabajoDAL()
+        Assert.Equal({"A", "B"}, Steps.GetSimpleHelpTable(71).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ClavePaso"))).ToArray())
+        Dim ByTheme = Steps.GetFilterSimpleHelpTable(71)
+        Assert.Equal({First, Second}, ByTheme.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Id"))).ToArray())
+        Assert.Equal({"T-ETH", "INT"}, {CStr(ByTheme.Rows(0)("Tema")), CStr(ByTheme.Rows(0)("TipoCapacitacion"))})
+        Assert.Equal(CObj("A"), Steps.GetFilterByID(71, Second).Rows.Cast(Of DataRow).Single()("ClavePaso"))
+        Assert.Equal(0, Steps.GetFilterSimpleHelpTable(72).Rows.Count)
+        Assert.Equal(CObj(Second), Steps.GetOrdenPasoById(New CLS_GruposFirmantesInfo With {.CicloId = 71, .PasoFlujoTrabajo = 2}).Rows(0)("Id"))
+        Assert.Null(Steps.GetOrdenPasoById(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub SigningPermissionsFollowTheUsersGroupsAndSteps()
+        Dim Scanning = NewStep(73, "1", 1, True)
+        Dim Signing = NewStep(73, "2", 2, False)
+        Dim Group = Function(StepId As Integer, Order As Integer) CInt(SQLDisconectedSchema.ExecuteScalar(String.Format("INSERT INTO iGruposxDocumentar (ClavePaso, PasoFlujoTrabajo) VALUES ({0}, {1}); SELECT SCOPE_IDENTITY()", StepId, Order), Cnn))
+        Dim Scanners = Group(Scanning, 1)
+        Dim Signers = Group(Signing, 2)
+        Run("INSERT INTO iCatalogoDeIntegrantes (Clave, Nombre, Iniciales, IdCiclo) VALUES ('M1', 'Ana', 'AN', 73); SET IDENTITY_INSERT iCatalogoDeIntegrantesxGrupoxDocumentar ON;" &
+            String.Format("INSERT INTO iCatalogoDeIntegrantesxGrupoxDocumentar (Id, IdGrupo, ClaveIntegrante) VALUES ({0}, {1}, 'M1'); SET IDENTITY_INSERT iCatalogoDeIntegrantesxGrupoxDocumentar OFF;", Scanning, Scanners) &
+            String.Format("INSERT INTO tblDataGrupoDeFirmantexDocumentoDeTrabajo (iDocumentosdeTrabajo, iGruposxDocumentar, iCiclosEscolares) VALUES (500, {0}, 73)", Scanners))
+        Dim Steps As New CLS_PasosFlujoDeTrabajoDAL()
+        Assert.Equal({"1", "2"}, Steps.GetWorkFlowStep("AN", 73).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ClavePaso"))).ToArray())
+        Assert.Null(Steps.GetWorkFlowStep("O'B", 73))
+        Dim Groups = Steps.GetGruposUsuario("AN", 73).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"1", "Ana"}, {CStr(Groups("PasoFlujoTrabajo")), CStr(Groups("Nombre"))})
+        Assert.True(Steps.GetDigitalizadorActive(73, Scanners))
+        Assert.False(Steps.GetDigitalizadorActive(73, Signers))
+        Assert.True(Steps.GetPermisoFirmaDigit(73, Scanners))
+        Assert.False(Steps.GetPermisoFirmaDigit(73, Signers))
+        Assert.True(Steps.ValidateDigitGruposUsuario(73, Scanners, 500))
+        Assert.False(Steps.ValidateDigitGruposUsuario(73, Scanners, 501))
+    End Sub
 End Class

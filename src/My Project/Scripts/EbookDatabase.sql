@@ -365,3 +365,51 @@ CREATE TABLE MINETRA_ResultadoProcesosDet (
 );
 IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ResultadoProcesos')
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('ResultadoProcesos', 'MINETRA_ResultadoProcesos', 'MINETRA_ResultadoProcesosDet');
+
+-- Workflow steps of the signing cycles, their signer groups and members, courses and themes, and the steps per theme.
+IF OBJECT_ID('iPasosFlujoDeTrabajo', 'U') IS NULL
+CREATE TABLE iPasosFlujoDeTrabajo (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IdCiclo INT NULL,
+    ClavePaso VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    OrdenDelPaso INT NULL,
+    PermiteImportarDocto BIT NULL,
+    DigitalizaParaFirmar BIT NULL,
+    ReglasPaso VARCHAR(MAX) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iPasosFlujoDeTrabajo')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iPasosFlujoDeTrabajo', 'iPasosFlujoDeTrabajo');
+
+IF OBJECT_ID('iGruposxDocumentar', 'U') IS NULL
+CREATE TABLE iGruposxDocumentar (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, ClavePaso INT NULL, PasoFlujoTrabajo INT NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iGruposxDocumentar')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iGruposxDocumentar', 'iGruposxDocumentar');
+
+IF OBJECT_ID('iCatalogoDeIntegrantesxGrupoxDocumentar', 'U') IS NULL
+CREATE TABLE iCatalogoDeIntegrantesxGrupoxDocumentar (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, IdGrupo INT NULL, ClaveIntegrante VARCHAR(50) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iCatalogoDeIntegrantesxGrupoxDocumentar')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iCatalogoDeIntegrantesxGrupoxDocumentar', 'iCatalogoDeIntegrantesxGrupoxDocumentar');
+
+IF OBJECT_ID('iCatalogoDeIntegrantes', 'U') IS NULL
+CREATE TABLE iCatalogoDeIntegrantes (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Clave VARCHAR(50) NULL, Nombre VARCHAR(100) NULL, Iniciales VARCHAR(10) NULL, IdCiclo INT NULL);
+
+IF OBJECT_ID('iCursosxCiclosEscolares', 'U') IS NULL
+CREATE TABLE iCursosxCiclosEscolares (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CicloId INT NULL, CursoId INT NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iCursosxCiclosEscolares')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iCursosxCiclosEscolares', 'iCursosxCiclosEscolares');
+
+IF OBJECT_ID('iCursos', 'U') IS NULL
+CREATE TABLE iCursos (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Nombre VARCHAR(100) NULL, TemaId INT NULL);
+IF OBJECT_ID('iTemas', 'U') IS NULL
+CREATE TABLE iTemas (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Clave VARCHAR(50) NULL, ClaveTipoDeCapacitacion VARCHAR(50) NULL);
+IF OBJECT_ID('CU012_ConsultaDePasosPorTema', 'V') IS NULL
+EXEC('CREATE VIEW CU012_ConsultaDePasosPorTema AS SELECT p.*, t.Clave AS iTemas FROM iPasosFlujoDeTrabajo p JOIN iCursosxCiclosEscolares cc ON cc.CicloId = p.IdCiclo JOIN iCursos c ON c.Id = cc.CursoId JOIN iTemas t ON t.Id = c.TemaId');
+
+IF OBJECT_ID('tblDataGrupoDeFirmantexDocumentoDeTrabajo', 'U') IS NULL
+CREATE TABLE tblDataGrupoDeFirmantexDocumentoDeTrabajo (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, iDocumentosdeTrabajo INT NULL, iGruposxDocumentar INT NULL, iCiclosEscolares INT NULL);
+
+-- The catalogue key of the member with these initials.
+IF OBJECT_ID('dbo.Funcion_Integrante_Grupo_Usuario', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.Funcion_Integrante_Grupo_Usuario(@Iniciales VARCHAR(10)) RETURNS VARCHAR(50) AS BEGIN RETURN (SELECT TOP 1 Clave FROM iCatalogoDeIntegrantes WHERE Iniciales = @Iniciales) END');

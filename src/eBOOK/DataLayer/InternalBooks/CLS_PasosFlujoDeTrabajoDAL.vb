@@ -433,7 +433,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' Steps come from CU012_ConsultaDePasosPorTema joined to iTemas on the theme key,
                 ' ordered by OrdenDelPaso. Tema and TipoCapacitacion are added as extra columns
                 ' for display.
-                Return SqlHelper.ExecuteDatatable(String.Format("SELECT {1}.*, iTemas.Clave AS Tema, iTemas.ClaveTipoDeCapacitacion AS TipoCapacitacion FROM iTemas INNER JOIN CU012_ConsultaDePasosPorTema ON iTemas.Clave = CU012_ConsultaDePasosPorTema.iTemas WHERE CU012_ConsultaDePasosPorTema.IdCiclo = {2} AND iTemas.Id = {3} ORDER BY OrdenDelPaso", HeaderTableNameCurso, HeaderTableName, CicloId.ToString, IdTema.ToString), ConnectionString)
+                Return SqlHelper.ExecuteDatatable(String.Format("SELECT CU012_ConsultaDePasosPorTema.*, iTemas.Clave AS Tema, iTemas.ClaveTipoDeCapacitacion AS TipoCapacitacion FROM iTemas INNER JOIN CU012_ConsultaDePasosPorTema ON iTemas.Clave = CU012_ConsultaDePasosPorTema.iTemas WHERE CU012_ConsultaDePasosPorTema.IdCiclo = {2} AND iTemas.Id = {3} ORDER BY OrdenDelPaso", HeaderTableNameCurso, HeaderTableName, CicloId.ToString, IdTema.ToString), ConnectionString)
 
             Catch ex As Exception
                 Dim msg As String = String.Format("Error loading Search :: DAL Message: {0}", ex.Message)
@@ -457,7 +457,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim CursoId As Integer = SqlHelper.ExecuteScalar(String.Format("SELECT " & CFE.CLS_CursosxCiclosEscolaresInfo.CursoIdFieldName & " FROM {0} WHERE " & CFE.CLS_CursosxCiclosEscolaresInfo.CicloIdFieldName & "={1}", HeaderTableNameCurso, CicloId.ToString), ConnectionString)
                 Dim IdTema As Integer = SqlHelper.ExecuteScalar(String.Format("SELECT TemaId FROM iCursos WHERE iCursos.Id= {0}", CursoId), ConnectionString)
 
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT {1}.*, iTemas.Clave AS Tema, iTemas.ClaveTipoDeLaCapacitacion AS TipoCapacitacion FROM iTemas INNER JOIN CU012_ConsultaDePasosPorTema ON iTemas.Clave = CU012_ConsultaDePasosPorTema.iTemas WHERE CU012_ConsultaDePasosPorTema.IdCiclo = {2} AND " & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & "={3} AND iTemas.Id = {4} ORDER BY " & CFE.CLS_PasosFlujoDeTrabajoInfo.OrdenDelPasoFieldName, HeaderTableNameCurso, HeaderTableName, CicloId, FilterId, IdTema.ToString), ConnectionString)
+                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT CU012_ConsultaDePasosPorTema.*, iTemas.Clave AS Tema, iTemas.ClaveTipoDeCapacitacion AS TipoCapacitacion FROM iTemas INNER JOIN CU012_ConsultaDePasosPorTema ON iTemas.Clave = CU012_ConsultaDePasosPorTema.iTemas WHERE CU012_ConsultaDePasosPorTema.IdCiclo = {2} AND CU012_ConsultaDePasosPorTema." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & "={3} AND iTemas.Id = {4} ORDER BY " & CFE.CLS_PasosFlujoDeTrabajoInfo.OrdenDelPasoFieldName, HeaderTableNameCurso, HeaderTableName, CicloId, FilterId, IdTema.ToString), ConnectionString)
 
             Catch
             End Try
@@ -510,15 +510,15 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' first: A'B is sent as 'A''B'. Without the Replace, initials containing an
                 ' apostrophe end the literal early and the query fails. The rows kept are those
                 ' whose catalogue Clave equals the result of dbo.Funcion_Integrante_Grupo_Usuario
-                ' for these initials, sorted by member name.
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT DISTINCT({0}), {1} FROM {5} JOIN {3} ON {5}.Id = {3}.{0} JOIN {6} ON {6}.Clave=dbo.{7}('{8}') WHERE {11}='{10}' ORDER BY {12}",
+                ' for these initials, sorted by step order.
+                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT DISTINCT({5}.{0}), {1} FROM {5} JOIN {3} ON {5}.Id = {3}.{0} JOIN {6} ON {6}.Clave=dbo.{7}('{8}') WHERE {5}.{11}='{10}' ORDER BY {1}",
                                                                 CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName,
                                                                 CFE.CLS_PasosFlujoDeTrabajoInfo.OrdenDelPasoFieldName,
                                                                 TableNameGruposIntegrantes,
                                                                 TableNameGruposPasos,
                                                                 CFE.CLS_GruposFirmantesInfo.PasoFlujoTrabajoFieldName,
                                                                 HeaderTableName,
-                                                                CFD.CLS_CatalogoDeIntegrantesInfo.ClaveFieldName,
+                                                                CFD.CLS_CatalogoDeIntegrantesInfo.TableName,
                                                                 "Funcion_Integrante_Grupo_Usuario",
                                                                 Replace(Iniciales, "'", "''"),
                                                                 CFE.CLS_PasosFlujoDeTrabajoInfo.IdCicloFieldName,
@@ -588,7 +588,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim TableNamePasos As String = Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
                 Dim TableNameGruposPasos As String = Functions.GetHeaderTableName("iGruposxDocumentar", [GLOBAL].CONFIG.SystemConnectionString)
 
-                Return SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {2} WHERE {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdCicloFieldName & "={0} AND {3}.Id={1} AND {3}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName,
+                Return SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {2}, {3} WHERE {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdCicloFieldName & "={0} AND {3}.Id={1} AND {3}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & " AND {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName & "=1",
                                                                IdCiclo,
                                                                IdGrupo,
                                                                TableNamePasos,
@@ -623,7 +623,7 @@ Namespace eBOOK.DataLayer.InternalBooks
         End Function
 
         ''' <summary>
-        ''' Counts the cycle's steps joined to the given group. The query yields a single COUNT row,
+        ''' Counts the cycle's steps joined to the given group that digitize to sign. The query yields a single COUNT row,
         ''' so DISTINCT cannot change the value, and any count above zero returns True.
         ''' </summary>
         Public Function GetPermisoFirmaDigit(IdCiclo As Integer, IdGrupo As Integer) As Boolean
@@ -632,7 +632,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim TableNamePasos As String = Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
                 Dim TableNameGruposPasos As String = Functions.GetHeaderTableName("iGruposxDocumentar", [GLOBAL].CONFIG.SystemConnectionString)
 
-                Return SqlHelper.ExecuteScalar(String.Format("SELECT DISTINCT(COUNT(*)) FROM {2} JOIN {3} ON {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={3}." & CFE.CLS_GruposFirmantesInfo.PasoFlujoTrabajoFieldName & " WHERE {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdCicloFieldName & "={0} AND {3}.Id={1} AND {3}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName,
+                Return SqlHelper.ExecuteScalar(String.Format("SELECT DISTINCT(COUNT(*)) FROM {2} JOIN {3} ON {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={3}." & CFE.CLS_GruposFirmantesInfo.PasoFlujoTrabajoFieldName & " WHERE {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdCicloFieldName & "={0} AND {3}.Id={1} AND {3}." & CFE.CLS_PasosFlujoDeTrabajoInfo.ClavePasoFieldName & "={2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & " AND {2}." & CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName & "=1",
                                                                IdCiclo,
                                                                IdGrupo,
                                                                TableNamePasos,
