@@ -14,19 +14,4 @@ Namespace eBOOK.DataLayer.InternalBooks
         Public Const Apostrophe As String = "'"
     End Class
 
-    ''' <summary>
-    ''' Columns of the book dbCONF_CAPTURAScampos (CLS_PolicyFieldConfigDAL); each is written by its name.
-    ''' </summary>
-    Public Enum CmpPolicyFieldConfig
-        Id
-        ConfigurationId
-        FieldName
-        FieldType
-        SectionType
-        IsCharge
-        IsCredit
-        IsGroup
-        IsIdCaptura
-    End Enum
-
 End Namespace
