@@ -623,8 +623,9 @@ Namespace eBOOK.DataLayer.InternalBooks
         End Function
 
         ''' <summary>
-        ''' Counts the cycle's steps joined to the given group that digitize to sign. The query yields a single COUNT row,
-        ''' so DISTINCT cannot change the value, and any count above zero returns True.
+        ''' Counts the cycle's steps joined to the given group that digitize to sign. The query
+        ''' yields a single COUNT row, so DISTINCT cannot change the value, and any count above
+        ''' zero returns True.
         ''' </summary>
         Public Function GetPermisoFirmaDigit(IdCiclo As Integer, IdGrupo As Integer) As Boolean
 

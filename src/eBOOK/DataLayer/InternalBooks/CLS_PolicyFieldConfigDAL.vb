@@ -39,7 +39,7 @@ Public Class CLS_PolicyFieldConfigDAL
                     .FieldType = s($"{CmpPolicyFieldConfig.FieldType}").ToString.Trim
                     .SectionType = s($"{CmpPolicyFieldConfig.SectionType}").ToString.Trim
 
-                    ' Only the exact text "1", as the flags are written, after trimming, sets a flag. Any other value,
+                    ' Only the text "1" that Insert and Update write, after trimming, sets a flag. Any other value,
                     ' including DBNull (which becomes ""), leaves it False.
                     If s($"{CmpPolicyFieldConfig.IsCharge}").ToString.Trim = "1" Then
                         .IsCharge = True

@@ -115,8 +115,8 @@ Namespace eBOOK.DataLayer.InternalBooks
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
 
                         Dim strReturnFields As String = String.Empty
-                        ' Zero or a negative count reads every detail row. A
-                        ' count of 5 reads the first five (TOP 5).
+                        ' Zero or a negative count reads every detail row; a count of 5 reads the
+                        ' first five (TOP 5).
                         If NumberFieldsToDisplay > 0 Then strReturnFields = String.Format("TOP {0} ", NumberFieldsToDisplay)
 
                         For Each drP As DataRow In dt.Rows
