@@ -217,11 +217,15 @@ Public Class InternalBooks2Tests
     Public Sub NotificationDefinitionsAreSavedInTheirBook()
         Dim Notifications As New CLS_Notificacion_DAL()
         Dim Info = NewNotification("N1")
+        Info.AttachResult = True
+        Info.TableFields = "Total"
         Info.Id = Notifications.Insert(Info)
         Dim Saved = Notifications.GetEntityObject(Info.Id)
         Assert.Equal({"N1", "CLOSE", "Tells O'Neil", "closed.html", "ops", "always", "A,B", "A"}, {Saved.NotificationCode, Saved.ProcessCode, Saved.Description, Saved.EmailTemplateName, Saved.Sender, Saved.SendingRule, Saved.TableFieldsdetails, Saved.GroupFieldDetails})
         Assert.Equal(CLS_Notificacion_Info.eSendingMethod.SMS, Saved.SendingMethod)
         Assert.Equal({4, 5}, {Saved.VariableId, Saved.NumberFieldsToDisplay})
+        Assert.True(Saved.AttachResult)
+        Assert.Equal("Total", Saved.TableFields)
         Assert.Equal(Info.Id, Notifications.GetId("N1"))
         Assert.Equal(0, Notifications.GetId("N9"))
         Info.SendingMethod = CLS_Notificacion_Info.eSendingMethod.WhatsApp
@@ -411,12 +415,14 @@ Public Class InternalBooks2Tests
         Assert.Equal({"S1", "Review", "Reviews", "none"}, {Saved.ClavePaso, Saved.Nombre, Saved.Descripcion, Saved.ReglasPaso})
         Assert.Equal({70, 1}, {Saved.IdCiclo, Saved.OrdenDelPaso})
         Assert.True(Saved.PermiteImportarDocto And Saved.DigitalizaParaFirmar)
+        Dim FromRow = Steps.GetEntityObject_dr(Steps.GetEntityObject_dt(Info.Id).Rows(0))
+        Assert.Equal("S1", FromRow.ClavePaso)
+        Assert.True(FromRow.PermiteImportarDocto And FromRow.DigitalizaParaFirmar)
         Info.Nombre = "Double review"
         Info.DigitalizaParaFirmar = False
         Assert.Equal(1, Steps.Update(Info))
         Assert.Equal("Double review", Steps.GetEntityObjectByNumDoc(Info.Id).Nombre)
         Assert.False(Steps.GetEntityObjectByOrdenPaso(1, 70).DigitalizaParaFirmar)
-        Assert.Equal("S1", Steps.GetEntityObject_dr(Steps.GetEntityObject_dt(Info.Id).Rows(0)).ClavePaso)
         Assert.Contains(Steps.GetEntityObject_dt().Rows.Cast(Of DataRow), Function(r) CInt(r("Id")) = Info.Id)
         Assert.NotEqual(0, Steps.GetEntityObject().Id)
         Steps.Delete(Info.Id)

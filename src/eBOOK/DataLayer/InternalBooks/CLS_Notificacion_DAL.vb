@@ -376,7 +376,7 @@ Public Class CLS_Notificacion_DAL
     ''' <summary>
     ''' Builds the column/value list used by the book-based Insert and Update. Integers are passed
     ''' as text, e.g. VariableId 5 becomes "5". Clave, Texto and Numero tell the book layer how to
-    ''' treat each value. Adjunta_Resultado and Campos_Tabla are not in this list.
+    ''' treat each value.
     ''' </summary>
     Private Function CreateFieldValue(ByVal o As EntityObjects.InternalBooks.CLS_Notificacion_Info) As Generic.List(Of CLS_FieldValues)
         Try
@@ -391,6 +391,8 @@ Public Class CLS_Notificacion_DAL
                 FieldsValues.Add(New CLS_FieldValues("Plantilla_Envio", .EmailTemplateName, ModEnums.FieldType.Texto))
                 FieldsValues.Add(New CLS_FieldValues("Remitente", .Sender, ModEnums.FieldType.Texto))
                 FieldsValues.Add(New CLS_FieldValues("Regla_Envio", .SendingRule, ModEnums.FieldType.Texto))
+                FieldsValues.Add(New CLS_FieldValues("Adjunta_Resultado", CStr(.AttachResult), ModEnums.FieldType.SiNo))
+                FieldsValues.Add(New CLS_FieldValues("Campos_Tabla", .TableFields, ModEnums.FieldType.Texto))
                 FieldsValues.Add(New CLS_FieldValues("Variable_Id", CStr(.VariableId), ModEnums.FieldType.Numero))
                 FieldsValues.Add(New CLS_FieldValues("Numero_registros_detalle", CStr(.NumberFieldsToDisplay), ModEnums.FieldType.Numero))
                 FieldsValues.Add(New CLS_FieldValues("Campos_tabla_detalle", .TableFieldsdetails, ModEnums.FieldType.Texto))

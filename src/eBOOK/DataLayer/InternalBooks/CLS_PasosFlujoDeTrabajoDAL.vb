@@ -288,6 +288,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     .Descripcion = If(Not IsDBNull(Row(CFE.CLS_PasosFlujoDeTrabajoInfo.DescripcionFieldName)), Row(CFE.CLS_PasosFlujoDeTrabajoInfo.DescripcionFieldName), String.Empty)
                     .OrdenDelPaso = If(Not IsDBNull(Row(CFE.CLS_PasosFlujoDeTrabajoInfo.OrdenDelPasoFieldName)), Row(CFE.CLS_PasosFlujoDeTrabajoInfo.OrdenDelPasoFieldName), 1)
                     .PermiteImportarDocto = If(Not IsDBNull(Row(CFE.CLS_PasosFlujoDeTrabajoInfo.PermiteImportarDoctoFieldName)), Row(CFE.CLS_PasosFlujoDeTrabajoInfo.PermiteImportarDoctoFieldName), False)
+                    .DigitalizaParaFirmar = If(Not IsDBNull(Row(CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName)), Row(CFE.CLS_PasosFlujoDeTrabajoInfo.DigitalizaParaFirmarFieldName), False)
                     .ReglasPaso = If(Not IsDBNull(Row(CFE.CLS_PasosFlujoDeTrabajoInfo.ReglasPasoFieldName)), Row(CFE.CLS_PasosFlujoDeTrabajoInfo.ReglasPasoFieldName), False)
 
                 End With
