@@ -123,3 +123,112 @@ CREATE TABLE CONFIG99 (
     ApiKey NVARCHAR(200) NULL,
     Sender NVARCHAR(100) NULL
 );
+
+-- InternalBooks part 2 (issue 15): processes per module (TAE_PROMODU, read through the view ProcesosModulos under the book's column names) and notification definitions.
+IF OBJECT_ID('TAE_PROMODU', 'U') IS NULL
+CREATE TABLE TAE_PROMODU (
+    Idprmo INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    USUAINCO VARCHAR(10) NULL,
+    INPRMODU DATETIME NULL,
+    FECHINPR DATETIME NULL,
+    CODIPRMO VARCHAR(50) NULL,
+    NOMBPRMO VARCHAR(100) NULL,
+    DESCPRMO VARCHAR(500) NULL,
+    MODUINPR VARCHAR(100) NULL,
+    USUAMOCO VARCHAR(10) NULL,
+    FECHMOPR DATETIME NULL
+);
+IF OBJECT_ID('ProcesosModulos', 'V') IS NULL
+EXEC('CREATE VIEW ProcesosModulos AS SELECT Idprmo, CODIPRMO AS Code, NOMBPRMO AS Name, DESCPRMO AS Description, MODUINPR AS ModuleName FROM TAE_PROMODU');
+
+IF OBJECT_ID('notificacion', 'U') IS NULL
+CREATE TABLE notificacion (
+    Id_Notificacion INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    estado_registro INT NULL,
+    fecha_creacion DATETIME NULL,
+    fecha_actualizacion DATETIME NULL,
+    usuario_creacion VARCHAR(10) NULL,
+    usuario_actualizacion VARCHAR(10) NULL,
+    Accion CHAR(1) NULL,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Proceso_Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    Id_Medio_Envio VARCHAR(20) NULL,
+    Plantilla_Envio VARCHAR(100) NULL,
+    Variable_Id INT NULL,
+    Adjunta_Resultado BIT NULL,
+    Campos_Tabla VARCHAR(MAX) NULL,
+    Remitente VARCHAR(100) NULL,
+    Regla_Envio VARCHAR(MAX) NULL,
+    Numero_registros_detalle INT NULL,
+    Campos_tabla_detalle VARCHAR(MAX) NULL,
+    Campos_agrupacion_tabla_detalle VARCHAR(MAX) NULL
+);
+IF OBJECT_ID('notificacion_comp', 'U') IS NULL
+CREATE TABLE notificacion_comp (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Accion CHAR(1) NULL,
+    usuario_actualizacion VARCHAR(10) NULL
+);
+
+-- Satellite products per licence and project (ids numbered per licence and project by the code) and their synchronization log.
+IF OBJECT_ID('ProductoSatelite', 'U') IS NULL
+CREATE TABLE ProductoSatelite (
+    ID INT NOT NULL,
+    ProyectoID VARCHAR(50) NULL,
+    Licencia VARCHAR(100) NULL,
+    Nombre VARCHAR(100) NULL,
+    Version VARCHAR(50) NULL,
+    Descripcion VARCHAR(500) NULL,
+    URL VARCHAR(500) NULL,
+    ExeFile VARCHAR(255) NULL,
+    Icono VARCHAR(255) NULL,
+    FechaExpiracion DATETIME NULL,
+    FechaInstalacion DATETIME NULL,
+    UltimaActualizacion VARCHAR(100) NULL
+);
+IF OBJECT_ID('bitacora', 'U') IS NULL
+CREATE TABLE bitacora (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    fecha DATETIME NULL,
+    fecha_desde DATETIME NULL,
+    fecha_hasta DATETIME NULL,
+    fecha_validado DATETIME NULL,
+    validador VARCHAR(10) NULL,
+    compania_id VARCHAR(50) NULL,
+    integracion_id VARCHAR(100) NULL,
+    cliente_id VARCHAR(50) NULL,
+    sistema VARCHAR(100) NULL,
+    mensaje VARCHAR(MAX) NULL,
+    estado VARCHAR(20) NULL
+);
+
+-- Process results and their detail rows (ProcessId is the header's Id).
+IF OBJECT_ID('MINETRA_ResultadoProcesos', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Ownership VARCHAR(10) NULL,
+    ExecutionKey VARCHAR(100) NULL,
+    ProcessCode VARCHAR(50) NULL,
+    Caption VARCHAR(200) NULL,
+    Description VARCHAR(MAX) NULL,
+    AttachedFiles VARCHAR(MAX) NULL,
+    Data0 VARCHAR(500) NULL, Data1 VARCHAR(500) NULL, Data2 VARCHAR(500) NULL, Data3 VARCHAR(500) NULL, Data4 VARCHAR(500) NULL, Data5 VARCHAR(500) NULL, Data6 VARCHAR(500) NULL, Data7 VARCHAR(500) NULL, Data8 VARCHAR(500) NULL, Data9 VARCHAR(500) NULL,
+    StartDate DATETIME NULL,
+    EndDate DATETIME NULL,
+    SuccessExecution BIT NULL,
+    ProjectId INT NULL,
+    InsertDate DATETIME NULL,
+    ModifyUser VARCHAR(10) NULL,
+    ModifyDate DATETIME NULL
+);
+IF OBJECT_ID('MINETRA_ResultadoProcesosDet', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesosDet (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Ownership VARCHAR(10) NULL,
+    DetExecutionKey VARCHAR(100) NULL,
+    DetData0 VARCHAR(500) NULL, DetData1 VARCHAR(500) NULL, DetData2 VARCHAR(500) NULL, DetData3 VARCHAR(500) NULL, DetData4 VARCHAR(500) NULL, DetData5 VARCHAR(500) NULL, DetData6 VARCHAR(500) NULL, DetData7 VARCHAR(500) NULL, DetData8 VARCHAR(500) NULL, DetData9 VARCHAR(500) NULL, DetData10 VARCHAR(500) NULL, DetData11 VARCHAR(500) NULL, DetData12 VARCHAR(500) NULL, DetData13 VARCHAR(500) NULL, DetData14 VARCHAR(500) NULL, DetData15 VARCHAR(500) NULL, DetData16 VARCHAR(500) NULL, DetData17 VARCHAR(500) NULL, DetData18 VARCHAR(500) NULL, DetData19 VARCHAR(500) NULL,
+    ProcessId INT NULL
+);

@@ -155,3 +155,305 @@ VALUES ('CRM_Hotels', 'CRM_Hotels', 0, '1', 1, 'CRM_Hotels');
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'CRM_RelHotel')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('CRM_RelHotel', 'CRM_RelHotel', 0, '1', 1, 'CRM_RelHotel');
+
+-- InternalBooks part 2 (issue 15): the internal books of CLS_ForumQuestionDAL … CLS_ResultadoProceso_DAL, found by name through eBOOK_DataDictionaryBooks,
+-- and the framework's data dictionary tables DDDICNASA (columns per table, filled from the tables made so far) and DDSPNASA (stored procedures).
+IF OBJECT_ID('iQuestions', 'U') IS NULL
+CREATE TABLE iQuestions (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Name VARCHAR(500) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iQuestions')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iQuestions', 'iQuestions');
+
+IF OBJECT_ID('iForumTopic', 'U') IS NULL
+CREATE TABLE iForumTopic (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Name VARCHAR(500) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iForumTopic')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iForumTopic', 'iForumTopic');
+
+IF OBJECT_ID('Meses', 'U') IS NULL
+CREATE TABLE Meses (Id INT NOT NULL PRIMARY KEY, Name VARCHAR(50) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'Meses')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('Meses', 'Meses');
+
+IF OBJECT_ID('ProgramParameters', 'U') IS NULL
+CREATE TABLE ProgramParameters (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ID_Procedure INT NULL,
+    NAME VARCHAR(100) NULL,
+    DESCRIPTION VARCHAR(500) NULL,
+    Comparator VARCHAR(20) NULL,
+    Default_Value VARCHAR(500) NULL,
+    Environment_Variable INT NULL,
+    Field_Type VARCHAR(50) NULL,
+    Id_Help INT NULL,
+    Mandatory BIT NULL,
+    Read_Only BIT NULL,
+    Type VARCHAR(50) NULL,
+    FatherField VARCHAR(100) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProgramParameters')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProgramParameters', 'ProgramParameters');
+
+IF OBJECT_ID('ProceduresDb', 'U') IS NULL
+CREATE TABLE ProceduresDb (
+    PK_PROCEDURES_DB INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CODE VARCHAR(50) NULL,
+    NAME VARCHAR(128) NULL,
+    DESCRIPTION VARCHAR(500) NULL,
+    PROCEDURESQL VARCHAR(MAX) NULL,
+    FG_INTERACTIVE_MODE INT NULL,
+    CONFIRMATIONMENSSAGE VARCHAR(500) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProceduresDb')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProceduresDb', 'ProceduresDb');
+
+IF OBJECT_ID('DICCIONARIODETALLE', 'U') IS NULL
+CREATE TABLE DICCIONARIODETALLE (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    PK_DICCIONARIO_MAESTRA INT NULL,
+    CODIGO_00_2 INT NULL,
+    DICCIONARIO_TIPO VARCHAR(50) NULL,
+    CODIGO_02_5 VARCHAR(10) NULL,
+    NAME VARCHAR(128) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'DICCIONARIODETALLE')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('DICCIONARIODETALLE', 'DICCIONARIODETALLE');
+
+IF OBJECT_ID('DDDICNASA', 'U') IS NULL
+CREATE TABLE DDDICNASA (CODE VARCHAR(128) NOT NULL, FIELDNAME VARCHAR(128) NOT NULL, NAME VARCHAR(128) NULL);
+IF NOT EXISTS (SELECT * FROM DDDICNASA)
+INSERT INTO DDDICNASA (CODE, FIELDNAME, NAME) SELECT TABLE_NAME, COLUMN_NAME, COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS;
+IF OBJECT_ID('DDSPNASA', 'U') IS NULL
+CREATE TABLE DDSPNASA (SPNAME VARCHAR(128) NOT NULL);
+
+IF OBJECT_ID('iIntegradorConfig', 'U') IS NULL
+CREATE TABLE iIntegradorConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    UsarAgenda INT NULL,
+    BOOK_ID INT NULL,
+    VIEW_ID INT NULL,
+    ScheduleId INT NULL,
+    ShowEmailButton BIT NULL,
+    SysAdd INT NULL, NoAdd INT NULL, SysEdit INT NULL, NoEdit INT NULL, SysDelete INT NULL, NoDelete INT NULL,
+    SysTracing INT NULL, NoTracing INT NULL, SysTools INT NULL, NoTools INT NULL,
+    AutoSummaryTypeNum BIT NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iIntegradorConfig')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iIntegradorConfig', 'iIntegradorConfig');
+
+IF OBJECT_ID('iIntegradorPestanas', 'U') IS NULL
+CREATE TABLE iIntegradorPestanas (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IdLibro INT NULL,
+    PageName VARCHAR(100) NULL,
+    PageDescription VARCHAR(500) NULL,
+    RelationFieldName VARCHAR(100) NULL,
+    RelationType INT NULL,
+    IdConfiguracion INT NULL,
+    ViewId INT NULL,
+    OrderIndex INT NULL,
+    CampoPadreRelacional VARCHAR(100) NULL,
+    Active CHAR(1) NULL DEFAULT 'A'
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iIntegradorPestanas')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iIntegradorPestanas', 'iIntegradorPestanas');
+
+IF OBJECT_ID('dbCONF_CAPTURAS', 'U') IS NULL
+CREATE TABLE dbCONF_CAPTURAS (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    ActualFolio BIGINT NULL,
+    BookId INT NULL,
+    TemplateId INT NULL,
+    AccountingSystemId INT NULL,
+    Status CHAR(1) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'dbCONF_CAPTURAS')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('dbCONF_CAPTURAS', 'dbCONF_CAPTURAS');
+
+IF OBJECT_ID('dbCONF_CAPTURAScampos', 'U') IS NULL
+CREATE TABLE dbCONF_CAPTURAScampos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ConfigurationId INT NULL,
+    FieldName VARCHAR(128) NULL,
+    FieldType VARCHAR(50) NULL,
+    SectionType VARCHAR(10) NULL,
+    IsCharge VARCHAR(2) NULL,
+    IsCredit VARCHAR(2) NULL,
+    IsGroup VARCHAR(2) NULL,
+    IsIdCaptura VARCHAR(2) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'dbCONF_CAPTURAScampos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('dbCONF_CAPTURAScampos', 'dbCONF_CAPTURAScampos');
+
+-- Help documents of the capture configurations; their group and field columns are the ones each configuration names.
+IF OBJECT_ID('cfgDocumentos', 'U') IS NULL
+CREATE TABLE cfgDocumentos (CODIGO VARCHAR(50) NULL, CONFIG_CAPTURAS_ID INT NULL);
+
+-- Counters by key, read by dbo.FUNC_OBTENER_CONTADOR.
+IF OBJECT_ID('CONTADORES', 'U') IS NULL
+CREATE TABLE CONTADORES (Clave VARCHAR(20) NOT NULL PRIMARY KEY, Contador INT NOT NULL DEFAULT 0);
+IF OBJECT_ID('dbo.FUNC_OBTENER_CONTADOR', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.FUNC_OBTENER_CONTADOR(@Clave VARCHAR(20)) RETURNS INT AS BEGIN RETURN (SELECT Contador FROM CONTADORES WHERE Clave = @Clave) END');
+
+-- eIntegratorConfig: CVE_INTEGRADOR_CFG is the configuration's id, copied from the identity when a row is made, so that a soft delete can negate it.
+IF OBJECT_ID('eIntegratorConfig', 'U') IS NULL
+CREATE TABLE eIntegratorConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CVE_INTEGRADOR_CFG INT NULL,
+    CLAVE_INTEGRADOR VARCHAR(50) NULL,
+    NOMBRE VARCHAR(100) NULL,
+    DESCRIPCION VARCHAR(500) NULL,
+    BOTON_CORREO BIT NULL,
+    RESUMEN_NUMERICO BIT NULL,
+    USAR_AGENDA BIT NULL,
+    LIBRO VARCHAR(100) NULL,
+    CLAVE_VISTA VARCHAR(50) NULL,
+    CLAVE_AGENDA VARCHAR(50) NULL,
+    PROCESO_AGREGAR INT NULL,
+    PROCESO_EDITAR INT NULL,
+    PROCESO_BORRAR INT NULL,
+    TIEMPO_REFRESCO INT NULL,
+    PERSONALIZA_USUARIO BIT NULL
+);
+IF OBJECT_ID('eIntegratorConfig_Key', 'TR') IS NULL
+EXEC('CREATE TRIGGER eIntegratorConfig_Key ON eIntegratorConfig AFTER INSERT AS UPDATE eIntegratorConfig SET CVE_INTEGRADOR_CFG = Id WHERE Id IN (SELECT Id FROM inserted)');
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorConfig')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorConfig', 'eIntegratorConfig');
+
+IF OBJECT_ID('eIntegratorPage', 'U') IS NULL
+CREATE TABLE eIntegratorPage (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CLAVE_INTEGRADOR VARCHAR(50) NULL, NOMBRE VARCHAR(100) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorPage')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorPage', 'eIntegratorPage');
+
+IF OBJECT_ID('eIntegratorSubset', 'U') IS NULL
+CREATE TABLE eIntegratorSubset (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CLAVE_INTEGRADOR VARCHAR(50) NULL, NOMBRE VARCHAR(100) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'eIntegratorSubset')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('eIntegratorSubset', 'eIntegratorSubset');
+
+IF OBJECT_ID('ProcesosModulos', 'U') IS NULL
+CREATE TABLE ProcesosModulos (
+    Idprmo INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    Description VARCHAR(500) NULL,
+    ModuleName VARCHAR(100) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProcesosModulos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProcesosModulos', 'ProcesosModulos');
+
+IF OBJECT_ID('Notificaciones', 'U') IS NULL
+CREATE TABLE Notificaciones (
+    Id_Notificacion INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Notificacion_Codigo VARCHAR(50) NULL,
+    Proceso_Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    Id_Medio_Envio VARCHAR(20) NULL,
+    Plantilla_Envio VARCHAR(100) NULL,
+    Variable_Id INT NULL,
+    Adjunta_Resultado BIT NULL,
+    Campos_Tabla VARCHAR(MAX) NULL,
+    Remitente VARCHAR(100) NULL,
+    Regla_Envio VARCHAR(MAX) NULL,
+    Numero_registros_detalle INT NULL,
+    Campos_tabla_detalle VARCHAR(MAX) NULL,
+    Campos_agrupacion_tabla_detalle VARCHAR(MAX) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'Notificaciones')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('Notificaciones', 'Notificaciones');
+
+IF OBJECT_ID('ProductoSatelite', 'U') IS NULL
+CREATE TABLE ProductoSatelite (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(100) NULL,
+    Version VARCHAR(50) NULL,
+    Descripcion VARCHAR(500) NULL,
+    URL VARCHAR(500) NULL,
+    ExeFile VARCHAR(255) NULL,
+    Icono VARCHAR(255) NULL,
+    FechaExpiracion DATETIME NULL,
+    FechaInstalacion DATETIME NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ProductoSatelite')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('ProductoSatelite', 'ProductoSatelite');
+
+-- The book ResultadoProcesos keeps its records in tables named as in the Minetra database; its detail rows carry the header's Id.
+IF OBJECT_ID('MINETRA_ResultadoProcesos', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Ownership VARCHAR(10) NULL,
+    ExecutionKey VARCHAR(100) NULL,
+    ProcessCode VARCHAR(50) NULL,
+    Caption VARCHAR(200) NULL,
+    Description VARCHAR(MAX) NULL,
+    AttachedFiles VARCHAR(MAX) NULL,
+    Data0 VARCHAR(500) NULL, Data1 VARCHAR(500) NULL, Data2 VARCHAR(500) NULL, Data3 VARCHAR(500) NULL, Data4 VARCHAR(500) NULL, Data5 VARCHAR(500) NULL, Data6 VARCHAR(500) NULL, Data7 VARCHAR(500) NULL, Data8 VARCHAR(500) NULL, Data9 VARCHAR(500) NULL,
+    StartDate DATETIME NULL,
+    EndDate DATETIME NULL,
+    SuccessExecution BIT NULL,
+    ProjectId INT NULL,
+    InsertDate DATETIME NULL,
+    ModifyUser VARCHAR(10) NULL,
+    ModifyDate DATETIME NULL
+);
+IF OBJECT_ID('MINETRA_ResultadoProcesosDet', 'U') IS NULL
+CREATE TABLE MINETRA_ResultadoProcesosDet (
+    Id INT NOT NULL,
+    Ownership VARCHAR(10) NULL,
+    DetExecutionKey VARCHAR(100) NULL,
+    DetData0 VARCHAR(500) NULL, DetData1 VARCHAR(500) NULL, DetData2 VARCHAR(500) NULL, DetData3 VARCHAR(500) NULL, DetData4 VARCHAR(500) NULL, DetData5 VARCHAR(500) NULL, DetData6 VARCHAR(500) NULL, DetData7 VARCHAR(500) NULL, DetData8 VARCHAR(500) NULL, DetData9 VARCHAR(500) NULL, DetData10 VARCHAR(500) NULL, DetData11 VARCHAR(500) NULL, DetData12 VARCHAR(500) NULL, DetData13 VARCHAR(500) NULL, DetData14 VARCHAR(500) NULL, DetData15 VARCHAR(500) NULL, DetData16 VARCHAR(500) NULL, DetData17 VARCHAR(500) NULL, DetData18 VARCHAR(500) NULL, DetData19 VARCHAR(500) NULL,
+    ProcessId INT NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'ResultadoProcesos')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('ResultadoProcesos', 'MINETRA_ResultadoProcesos', 'MINETRA_ResultadoProcesosDet');
+
+-- Workflow steps of the signing cycles, their signer groups and members, courses and themes, and the steps per theme.
+IF OBJECT_ID('iPasosFlujoDeTrabajo', 'U') IS NULL
+CREATE TABLE iPasosFlujoDeTrabajo (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IdCiclo INT NULL,
+    ClavePaso VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    OrdenDelPaso INT NULL,
+    PermiteImportarDocto BIT NULL,
+    DigitalizaParaFirmar BIT NULL,
+    ReglasPaso VARCHAR(MAX) NULL
+);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iPasosFlujoDeTrabajo')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iPasosFlujoDeTrabajo', 'iPasosFlujoDeTrabajo');
+
+IF OBJECT_ID('iGruposxDocumentar', 'U') IS NULL
+CREATE TABLE iGruposxDocumentar (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, ClavePaso INT NULL, PasoFlujoTrabajo INT NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iGruposxDocumentar')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iGruposxDocumentar', 'iGruposxDocumentar');
+
+IF OBJECT_ID('iCatalogoDeIntegrantesxGrupoxDocumentar', 'U') IS NULL
+CREATE TABLE iCatalogoDeIntegrantesxGrupoxDocumentar (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, IdGrupo INT NULL, ClaveIntegrante VARCHAR(50) NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iCatalogoDeIntegrantesxGrupoxDocumentar')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iCatalogoDeIntegrantesxGrupoxDocumentar', 'iCatalogoDeIntegrantesxGrupoxDocumentar');
+
+IF OBJECT_ID('iCatalogoDeIntegrantes', 'U') IS NULL
+CREATE TABLE iCatalogoDeIntegrantes (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Clave VARCHAR(50) NULL, Nombre VARCHAR(100) NULL, Iniciales VARCHAR(10) NULL, IdCiclo INT NULL);
+
+IF OBJECT_ID('iCursosxCiclosEscolares', 'U') IS NULL
+CREATE TABLE iCursosxCiclosEscolares (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, CicloId INT NULL, CursoId INT NULL);
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'iCursosxCiclosEscolares')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName) VALUES ('iCursosxCiclosEscolares', 'iCursosxCiclosEscolares');
+
+IF OBJECT_ID('iCursos', 'U') IS NULL
+CREATE TABLE iCursos (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Nombre VARCHAR(100) NULL, TemaId INT NULL);
+IF OBJECT_ID('iTemas', 'U') IS NULL
+CREATE TABLE iTemas (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Clave VARCHAR(50) NULL, ClaveTipoDeCapacitacion VARCHAR(50) NULL);
+IF OBJECT_ID('CU012_ConsultaDePasosPorTema', 'V') IS NULL
+EXEC('CREATE VIEW CU012_ConsultaDePasosPorTema AS SELECT p.*, t.Clave AS iTemas FROM iPasosFlujoDeTrabajo p JOIN iCursosxCiclosEscolares cc ON cc.CicloId = p.IdCiclo JOIN iCursos c ON c.Id = cc.CursoId JOIN iTemas t ON t.Id = c.TemaId');
+
+IF OBJECT_ID('tblDataGrupoDeFirmantexDocumentoDeTrabajo', 'U') IS NULL
+CREATE TABLE tblDataGrupoDeFirmantexDocumentoDeTrabajo (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, iDocumentosdeTrabajo INT NULL, iGruposxDocumentar INT NULL, iCiclosEscolares INT NULL);
+
+-- The catalogue key of the member with these initials.
+IF OBJECT_ID('dbo.Funcion_Integrante_Grupo_Usuario', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.Funcion_Integrante_Grupo_Usuario(@Iniciales VARCHAR(10)) RETURNS VARCHAR(50) AS BEGIN RETURN (SELECT TOP 1 Clave FROM iCatalogoDeIntegrantes WHERE Iniciales = @Iniciales) END');
