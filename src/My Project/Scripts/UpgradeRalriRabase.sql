@@ -82,3 +82,31 @@ CREATE TABLE ADM_USUARIOS (
     CINICIALES VARCHAR(10) NULL,
     CGRUPO VARCHAR(20) NULL
 );
+-- CHK_NET (issue 8): the corporate Projects table (CLS_Project); connection fields are stored encrypted.
+IF OBJECT_ID('Projects', 'U') IS NULL
+CREATE TABLE Projects (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ConfigurationName VARCHAR(100) NULL,
+    ProjectKey VARCHAR(50) NULL,
+    CreationDate DATETIME NULL DEFAULT GETDATE(),
+    EbookServer VARCHAR(255) NULL,
+    EbookDatabase VARCHAR(255) NULL,
+    EbookUser VARCHAR(255) NULL,
+    EbookPassword VARCHAR(255) NULL,
+    PasswordServer VARCHAR(255) NULL,
+    PasswordDatabase VARCHAR(255) NULL,
+    PasswordUser VARCHAR(255) NULL,
+    PasswordPassword VARCHAR(255) NULL,
+    WelraviaServer VARCHAR(255) NULL,
+    WelraviaDatabase VARCHAR(255) NULL,
+    WelraviaUser VARCHAR(255) NULL,
+    WelraviaPassword VARCHAR(255) NULL,
+    RalriRabase VARCHAR(255) NULL,
+    MinetraServer VARCHAR(255) NULL,
+    MinetraUser VARCHAR(255) NULL,
+    MinetraPassword VARCHAR(255) NULL,
+    Serial VARCHAR(50) NULL,
+    IdObjeto VARCHAR(50) NULL,
+    Version VARCHAR(20) NULL,
+    Consecutivo INT NULL
+);
