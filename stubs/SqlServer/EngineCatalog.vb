@@ -44,7 +44,7 @@ Namespace SqlServerStandIn
             Return String.Concat(views.Select(Function(kv) $"CREATE TEMP VIEW IF NOT EXISTS {Q(kv.Key)} AS {kv.Value};"))
         End Function
 
-        Friend Const ObjectsTable = "CREATE TABLE IF NOT EXISTS main.__objects(id INTEGER PRIMARY KEY, name nvarchar(128) COLLATE NOCASE, type char(2), parent nvarchar(128), definition nvarchar(-1), created datetime);"
+        Friend Const ObjectsTable = "CREATE TABLE IF NOT EXISTS main.__objects(id INTEGER PRIMARY KEY, name nvarchar(128) COLLATE NOCASE, type char(2) COLLATE NOCASE, parent nvarchar(128), definition nvarchar(-1), created datetime);"
 
         Private Sub EnsureCatalog()
             Run(ObjectsTable & CatalogViews())
