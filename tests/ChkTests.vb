@@ -26,4 +26,28 @@ Public Class ChkTests
         Assert.Equal("2.0'b", Raw.Exe_Version)
         Assert.Equal(Components.CLS_AES.Encrypt("eBook"), Raw.EbookDatabase)
     End Sub
+
+    <Fact>
+    Public Sub OlderEbookAndPassDatabasesComeOutCurrent()
+        Dim Project As New CLS_Project()
+        Fixture.NewDatabase("OldChkEbook")
+        Dim Old = Fixture.NewDatabase("OldChkEbookKeyless")
+        SqlHelper.ExecuteNonQuery("CREATE TABLE ProceduresDb (NAME VARCHAR(50))", Old)
+        For Each Database In {"OldChkEbook", "OldChkEbookKeyless"}
+            Assert.True(Project.EbookVerificationScript(Fixture.Server, Database, ServerFixture.Login, ServerFixture.Password))
+            Assert.True(Project.FinaleBookVerificationStruct(Fixture.Server, Database, ServerFixture.Login, ServerFixture.Password))
+        Next
+        Assert.Equal(Schema("eBook"), Schema("OldChkEbook"))
+        Assert.Equal(Schema("eBook").Append("ProceduresDb.NAME").OrderBy(Function(c) c, StringComparer.Ordinal), Schema("OldChkEbookKeyless"))
+        Assert.True(Project.FinaleBookVerificationStruct(Fixture.ConnectionString("eBook")))
+        Fixture.NewDatabase("OldChkPass")
+        Assert.True(Project.PassVerificationScript(Fixture.Server, "OldChkPass", ServerFixture.Login, ServerFixture.Password))
+        Assert.Equal(Schema("Pass"), Schema("OldChkPass"))
+        Assert.Throws(Of Exception)(Function() Project.PassVerificationScript(Fixture.Server, "NoSuchDatabase", ServerFixture.Login, ServerFixture.Password))
+    End Sub
+
+    Private Function Schema(Database As String) As IEnumerable(Of String)
+        Dim Sql = "SELECT t.name + '.' + c.name FROM sys.tables t JOIN sys.columns c ON c.object_id = t.object_id"
+        Return SqlHelper.ExecuteDatatable(Sql, Fixture.ConnectionString(Database)).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).OrderBy(Function(c) c, StringComparer.Ordinal).ToList()
+    End Function
 End Class
