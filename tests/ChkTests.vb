@@ -50,4 +50,27 @@ Public Class ChkTests
         Dim Sql = "SELECT t.name + '.' + c.name FROM sys.tables t JOIN sys.columns c ON c.object_id = t.object_id"
         Return SqlHelper.ExecuteDatatable(Sql, Fixture.ConnectionString(Database)).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).OrderBy(Function(c) c, StringComparer.Ordinal).ToList()
     End Function
+
+    <Fact>
+    Public Sub WelraviaUpgradeSavesTheDefaultLogoOnce()
+        Dim Welravia = Fixture.NewDatabase("OldChkWelravia")
+        Dim Project As New CLS_Project()
+        Assert.True(Project.WelraviaVerificationScript(Fixture.Server, "OldChkWelravia", ServerFixture.Login, ServerFixture.Password))
+        Assert.Equal(CObj(0), SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM CONFIG99", Welravia))
+        SqlHelper.ExecuteNonQuery("INSERT INTO CONFIG99 (ClientName, BackupFrecuency, OptionTypeId) VALUES ('Client', 1, 2)", Welravia)
+        [GLOBAL].CONFIG.IdProgram = "WEL"
+        Try
+            Assert.True(Project.WelraviaVerificationScript(Welravia))
+            Dim Logo = CType(SqlHelper.ExecuteScalar("SELECT LogoFileData FROM CONFIG99", Welravia), Byte())
+            Assert.Equal(File.ReadAllBytes([GLOBAL].DEFAULT_LOGO_FILE), Logo)
+            Assert.Equal({&HFF, &HD8}, Logo.Take(2).Select(Function(b) CInt(b)))
+            Dim Attached = New CLS_FileAttach().GetFileAttach("WEL", 1, True)
+            Assert.Equal({"logoprinksmall.jpeg", "image/jpeg"}, {Attached.FileName, Attached.ContentType})
+            Assert.Equal(Logo, Attached.FileData)
+            Assert.True(Project.WelraviaVerificationScript(Welravia))
+            Assert.Equal(CObj(1), SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM FileAttach WHERE ProgramSec = 'WEL'", [GLOBAL].CONFIG.SystemConnectionString))
+        Finally
+            [GLOBAL].CONFIG.IdProgram = Nothing
+        End Try
+    End Sub
 End Class

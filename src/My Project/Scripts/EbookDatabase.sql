@@ -173,3 +173,16 @@ END
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'ProceduresDb')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('ProceduresDb', 'ProceduresDb', 0, '1', 1, 'ProceduresDb');
+
+-- CHK_NET (issue 8): FileAttach (CLS_FileAttach), where WelraviaVerificationScript saves the default logo as the program's attachment.
+IF OBJECT_ID('FileAttach', 'U') IS NULL
+CREATE TABLE FileAttach (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    FileName NVARCHAR(255) NULL,
+    FileSize REAL NULL,
+    FileData VARBINARY(MAX) NULL,
+    ContentType NVARCHAR(100) NULL,
+    ProgramSec NVARCHAR(50) NULL,
+    IdSec INT NULL,
+    AttachDate DATETIME NOT NULL DEFAULT GETDATE()
+);

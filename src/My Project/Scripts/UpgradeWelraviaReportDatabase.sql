@@ -1,1 +1,42 @@
 -- UpgradeWelraviaReportDatabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.
+
+-- CHK_NET (issue 8): the configuration record CONFIG99 (Welravia CLS_CONFIG99), where WelraviaVerificationScript saves the default logo.
+IF OBJECT_ID('CONFIG99', 'U') IS NULL
+CREATE TABLE CONFIG99 (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ClientName NVARCHAR(150) NULL,
+    ClientAddress NVARCHAR(150) NULL,
+    RazonSocial NVARCHAR(150) NULL,
+    ImageName NVARCHAR(150) NULL,
+    Image VARBINARY(MAX) NULL,
+    SmtpServer NVARCHAR(100) NULL,
+    SmtpPort INT NULL,
+    SmtpLogin NVARCHAR(50) NULL,
+    SmtpPass NVARCHAR(50) NULL,
+    AdministratorEmail NVARCHAR(300) NULL,
+    BackupNotification INT NULL,
+    BackupNotificationDays INT NULL,
+    BackupDirectory NVARCHAR(100) NULL,
+    BackupFrecuency INT NULL,
+    SmtpSSL BIT NULL,
+    LogoFileName NVARCHAR(500) NULL,
+    LogoFileData VARBINARY(MAX) NULL,
+    IsProxy BIT NULL,
+    ProxyServer NVARCHAR(100) NULL,
+    ProxyPort INT NULL,
+    ProxyDomain NVARCHAR(100) NULL,
+    ProxyLogin NVARCHAR(50) NULL,
+    ProxyPass NVARCHAR(50) NULL,
+    IsTraining BIT NULL,
+    LastProductionProjectId INT NULL,
+    OptionTypeId INT NULL,
+    UserName NVARCHAR(50) NULL,
+    CultureFormat NVARCHAR(50) NULL,
+    Theme NVARCHAR(100) NULL,
+    SendStatistics BIT NULL,
+    SendingMethod NVARCHAR(50) NULL,
+    ApiKey NVARCHAR(200) NULL,
+    Sender NVARCHAR(100) NULL,
+    BitacoraDays INT NULL,
+    BitacoraStorage INT NULL
+);

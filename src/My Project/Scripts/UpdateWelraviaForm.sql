@@ -1,1 +1,0 @@
--- UpdateWelraviaForm: no objects yet; each area adds the ones its jobs use. One batch, no GO.
