@@ -457,3 +457,16 @@ CREATE TABLE tblDataGrupoDeFirmantexDocumentoDeTrabajo (Id INT IDENTITY(1,1) NOT
 -- The catalogue key of the member with these initials.
 IF OBJECT_ID('dbo.Funcion_Integrante_Grupo_Usuario', 'FN') IS NULL
 EXEC('CREATE FUNCTION dbo.Funcion_Integrante_Grupo_Usuario(@Iniciales VARCHAR(10)) RETURNS VARCHAR(50) AS BEGIN RETURN (SELECT TOP 1 Clave FROM iCatalogoDeIntegrantes WHERE Iniciales = @Iniciales) END');
+
+-- CHK_NET (issue 8): FileAttach (CLS_FileAttach), where WelraviaVerificationScript saves the default logo as the program's attachment.
+IF OBJECT_ID('FileAttach', 'U') IS NULL
+CREATE TABLE FileAttach (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    FileName NVARCHAR(255) NULL,
+    FileSize REAL NULL,
+    FileData VARBINARY(MAX) NULL,
+    ContentType NVARCHAR(100) NULL,
+    ProgramSec NVARCHAR(50) NULL,
+    IdSec INT NULL,
+    AttachDate DATETIME NOT NULL DEFAULT GETDATE()
+);

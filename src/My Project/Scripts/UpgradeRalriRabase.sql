@@ -232,3 +232,31 @@ CREATE TABLE MINETRA_ResultadoProcesosDet (
     DetData0 VARCHAR(500) NULL, DetData1 VARCHAR(500) NULL, DetData2 VARCHAR(500) NULL, DetData3 VARCHAR(500) NULL, DetData4 VARCHAR(500) NULL, DetData5 VARCHAR(500) NULL, DetData6 VARCHAR(500) NULL, DetData7 VARCHAR(500) NULL, DetData8 VARCHAR(500) NULL, DetData9 VARCHAR(500) NULL, DetData10 VARCHAR(500) NULL, DetData11 VARCHAR(500) NULL, DetData12 VARCHAR(500) NULL, DetData13 VARCHAR(500) NULL, DetData14 VARCHAR(500) NULL, DetData15 VARCHAR(500) NULL, DetData16 VARCHAR(500) NULL, DetData17 VARCHAR(500) NULL, DetData18 VARCHAR(500) NULL, DetData19 VARCHAR(500) NULL,
     ProcessId INT NULL
 );
+-- CHK_NET (issue 8): the corporate Projects table (CLS_Project); connection fields are stored encrypted.
+IF OBJECT_ID('Projects', 'U') IS NULL
+CREATE TABLE Projects (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ConfigurationName VARCHAR(100) NULL,
+    ProjectKey VARCHAR(50) NULL,
+    CreationDate DATETIME NULL DEFAULT GETDATE(),
+    EbookServer VARCHAR(255) NULL,
+    EbookDatabase VARCHAR(255) NULL,
+    EbookUser VARCHAR(255) NULL,
+    EbookPassword VARCHAR(255) NULL,
+    PasswordServer VARCHAR(255) NULL,
+    PasswordDatabase VARCHAR(255) NULL,
+    PasswordUser VARCHAR(255) NULL,
+    PasswordPassword VARCHAR(255) NULL,
+    WelraviaServer VARCHAR(255) NULL,
+    WelraviaDatabase VARCHAR(255) NULL,
+    WelraviaUser VARCHAR(255) NULL,
+    WelraviaPassword VARCHAR(255) NULL,
+    RalriRabase VARCHAR(255) NULL,
+    MinetraServer VARCHAR(255) NULL,
+    MinetraUser VARCHAR(255) NULL,
+    MinetraPassword VARCHAR(255) NULL,
+    Serial VARCHAR(50) NULL,
+    IdObjeto VARCHAR(50) NULL,
+    Version VARCHAR(20) NULL,
+    Consecutivo INT NULL
+);
