@@ -111,3 +111,73 @@ CREATE TABLE iSemaphoreConfig (
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
+
+-- Internal books, part 1 (issue 14): each book's table, registered by its book name in eBOOK_DataDictionaryBooks.
+IF OBJECT_ID('eAccountingSystem', 'U') IS NULL
+CREATE TABLE eAccountingSystem (
+    id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(500) NULL,
+    IdBookPolizas INT NULL,
+    IdBookSaldos INT NULL,
+    IdBookPresupuestos INT NULL,
+    IdCapturaContable INT NULL,
+    IdCatalogoCuentas INT NULL,
+    IdCatalogoDeptos INT NULL,
+    IdBalanzaComprobacion INT NULL,
+    IdPolizasPorFecha INT NULL,
+    IdPolizasXFechaResumen INT NULL,
+    IdAuxMensual INT NULL,
+    IdAuxAnual INT NULL,
+    BookRelacionCuentaDepto INT NULL,
+    IdBalanzaComprobacionAnual INT NULL,
+    IdAuxiliarMensualDepto INT NULL,
+    IdAuxiliarMensualDeptoNivel INT NULL,
+    IdAuxiliarAnualDepto INT NULL,
+    IdAuxiliarAnualDeptoNivel INT NULL,
+    IdPolizasXFechaResumenDepto INT NULL,
+    IdEstadoResultados INT NULL,
+    IdEstadoResultadosxDepto INT NULL,
+    IdBalanceGeneral INT NULL,
+    EsEmpresaConsolidadora BIT NULL,
+    lBloquearEditarPolizas BIT NULL
+);
+
+IF OBJECT_ID('ActiveUsers', 'U') IS NULL
+CREATE TABLE ActiveUsers (
+    FIELD_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    UsuarioActivo VARCHAR(100) NULL,
+    FechaDeInicio DATETIME NULL,
+    Seccion VARCHAR(100) NULL,
+    Id_Captura FLOAT NULL
+);
+
+IF OBJECT_ID('eAviso', 'U') IS NULL
+CREATE TABLE eAviso (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Activo BIT NULL,
+    IdProceso INT NULL,
+    Instrucciones VARCHAR(MAX) NULL,
+    Titulo VARCHAR(200) NULL,
+    Valor VARCHAR(500) NULL
+);
+
+IF OBJECT_ID('Anios', 'U') IS NULL
+CREATE TABLE Anios (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Anio INT NULL
+);
+
+IF OBJECT_ID('AyudaTablerosCrystal', 'U') IS NULL
+CREATE TABLE AyudaTablerosCrystal (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Filtro INT NULL,
+    cod_eva VARCHAR(50) NULL,
+    Clave VARCHAR(50) NULL,
+    Descripcion VARCHAR(200) NULL
+);
+
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
+SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal')) AS b (Name)
+WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);

@@ -3,12 +3,14 @@ Namespace eBOOK.DataLayer
     Public Module ModEnums
 
         ''' <summary>
-        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number.
+        ''' How the book layer sends a field: Texto, Clave, Fecha and SiNo as text, Numero as a number.
         ''' </summary>
         Public Enum FieldType
             Texto
             Numero
             Clave
+            Fecha
+            SiNo
         End Enum
 
         ''' <summary>

@@ -178,7 +178,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                         Fields.Add(New CLS_FieldValues(AlertasConfig.ptitulo, .Titulo, FieldType.Texto))
                         Fields.Add(New CLS_FieldValues(AlertasConfig.pValor, .Valor, FieldType.Texto))
 
-                        Affected = LORVAVEX.PROCNASA.Functions.InsertinBook(AlertasConfig.BookName, Fields, Nothing, Me.ConnectionString)
+                        Affected = Functions.InsertinBook(AlertasConfig.BookName, Fields, Nothing, Me.ConnectionString)
                     End With
                 Else
                     Throw New Exception("La variable 'AvisoConfig' (CLS_AvisoConfigInfo) no ha sido establecida como un objeto")
@@ -214,7 +214,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                         Fields.Add(New CLS_FieldValues(AlertasConfig.pValor, .Valor, FieldType.Texto))
 
 
-                        Affected = LORVAVEX.PROCNASA.Functions.UpdateinBook(AlertasConfig.BookName, Fields, Nothing, .Id, Me.ConnectionString)
+                        Affected = Functions.UpdateinBook(AlertasConfig.BookName, Fields, Nothing, .Id, Me.ConnectionString)
                     End With
                 Else
                     Throw New Exception("La variable 'AvisoConfig' (CLS_AvisoConfigInfo) no ha sido establecida como un objeto")

@@ -8,14 +8,14 @@ Namespace eBOOK.DataLayer.InternalBooks
         Public Const BookName As String = "Anios"
 
         ''' <summary>
-        ''' Reads the RetentionSeries book's table, not a table named after this class, and returns
+        ''' Reads the table of the book Anios and returns
         ''' its Anio column in ascending order. It needs [GLOBAL].CONFIG to be set.
         ''' </summary>
         Public Shared Function GetSimpleHelpTable() As DataTable
             Dim DT As DataTable
             Try
 
-                Dim PPfx As String = LORVAVEX.PROCNASA.Functions.GetHeaderTableName(Services.ModuleBasics.CLS_Constantes.BooksNames.RetentionSeries, [GLOBAL].CONFIG.SystemConnectionString)
+                Dim PPfx As String = Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
                 Dim sql As String = String.Format("Select {0} From {1} Order By {2} ASC", _
                                                   "Anio", _
                                                   PPfx, _
