@@ -73,4 +73,65 @@ Public Class InternalBooks1Tests
         Assert.Equal({2024, 2026}, CLS_AniosDAL.GetSimpleHelpTable().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Anio"))))
         Assert.Equal({"A"}, CLS_AyudaTableroslCrystalDAL.GetSimpleHelpTable(1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Clave"))))
     End Sub
+
+    <Fact>
+    Public Sub SpecialEventHooksAreSavedAndSearched()
+        Dim Id = CLS_BookSpecialEvent.Insert(New BookSpecialEventInfo With {.BookId = 8, .ViewId = 2, .EventTypeId = BookSpecialEventInfo.eEventType.AfterSave, .xBookDelegateName = "Post", .InParameters = "a"})
+        Dim Saved = CLS_BookSpecialEvent.GetEntityObject(Id)
+        Assert.Equal({"Post", "a"}, {Saved.xBookDelegateName, Saved.InParameters})
+        Assert.Equal(BookSpecialEventInfo.eEventType.AfterSave, Saved.EventTypeId)
+        Saved.xBookDelegateName = "Repost"
+        Assert.Equal(1L, CLS_BookSpecialEvent.Update(Saved))
+        Assert.Equal(Id, CLS_BookSpecialEvent.FindBy(New BookSpecialEventInfo With {.BookId = 8, .xBookDelegateName = "Repost"}).Single().Id)
+        Assert.Null(CLS_BookSpecialEvent.FindBy(New BookSpecialEventInfo With {.BookId = 9}))
+        Assert.Throws(Of Exception)(Function() CLS_BookSpecialEvent.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub TreeConfigurationsLoadTheirFieldsInOrder()
+        Dim Trees As New CLS_BookTreeStructCfg()
+        Dim Id = Trees.Insert(New CLS_BookTreeStructCfgInfo With {.BookId = 3, .Code = "ACC", .Title = "Accounts", .ParentFieldName = "Parent", .AllowDelete = False, .IsAccountingCatalog = True})
+        CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = Id, .FieldName = "Name", .FieldDescription = "Account", .Order = 2})
+        CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = Id, .FieldName = "Code", .FieldDescription = "Number", .Order = 1})
+        Dim Saved = Trees.GetEntityObject(Id)
+        Assert.Equal({"Code", "Name"}, Saved.FieldCfg.Select(Function(f) f.FieldName))
+        Assert.False(Saved.AllowDelete)
+        Assert.True(Saved.AllowEdit AndAlso Saved.IsAccountingCatalog)
+        Saved.Title = "Chart of accounts"
+        Assert.Equal(1L, Trees.Update(Saved))
+        Assert.Equal(Id, Trees.FindBy(New CLS_BookTreeStructCfgInfo With {.Title = "chart", .BookId = 3}).Single().Id)
+        Assert.Equal(CObj(Id), Trees.GetSimpleHelpTable().Select("Title = 'Chart of accounts'")(0)("Id"))
+        Assert.Contains(Trees.GetSimpleReport().Rows.Cast(Of DataRow), Function(r) CInt(r("Id")) = Id)
+        Assert.True(Trees.Delete(Id))
+        Assert.Null(Trees.GetEntityObject(Id))
+    End Sub
+
+    <Fact>
+    Public Sub TreeOverAUserBookIsShownAndReparented()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE Hdr_Accounts (Id INT IDENTITY(1,1) PRIMARY KEY, Parent INT, Name VARCHAR(50)); INSERT INTO Hdr_Accounts (Parent, Name) VALUES (0, 'Assets'), (0, 'Cash'), (0, 'Bank')", Cnn)
+        Dim BookId = New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Accounts", .sobrenombre = "Accounts", .HeaderTableName = "Hdr_Accounts"})
+        Dim Trees As New CLS_BookTreeStructCfg()
+        Dim Fields = New List(Of CLS_BookTreeStructFieldInfo) From {New CLS_BookTreeStructFieldInfo With {.FieldName = "Name", .FieldDescription = "Account"}}
+        Dim Tree = Trees.GetSimpleTreeView(BookId, "Parent", Fields)
+        Assert.Equal({"Assets", "Bank", "Cash"}, Tree.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Account"))))
+        Dim Moved = Tree.Select("Account <> 'Assets'")
+        For Each Row In Moved
+            Row("ParentId") = Tree.Select("Account = 'Assets'")(0)("Id")
+        Next
+        Assert.True(Trees.UpdateTreeHierarchy(BookId, "Parent", Moved))
+        Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM Hdr_Accounts WHERE Parent = 1", Cnn))
+        Assert.Throws(Of Exception)(Function() Trees.GetSimpleTreeView(BookId, "Parent", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub TreeFieldsAreSearchedUpdatedAndCleared()
+        Dim Id = CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 77, .FieldName = "Code", .FieldDescription = "O'Code", .Order = 4})
+        Dim Saved = CLS_BookTreeStructFields.GetEntityObject(Id)
+        Assert.Equal("O'Code", Saved.FieldDescription)
+        Saved.Order = 5
+        Assert.Equal(1L, CLS_BookTreeStructFields.Update(Saved))
+        Assert.Equal(Id, CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.Order = 5, .FieldDescription = "O'Code"}).Single().Id)
+        Assert.True(CLS_BookTreeStructFields.ClearPreviousFields(77))
+        Assert.Null(CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 77}))
+    End Sub
 End Class

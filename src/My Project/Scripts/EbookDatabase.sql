@@ -178,6 +178,45 @@ CREATE TABLE AyudaTablerosCrystal (
     Descripcion VARCHAR(200) NULL
 );
 
+IF OBJECT_ID('iSpecialEvent_Sist', 'U') IS NULL
+CREATE TABLE iSpecialEvent_Sist (
+    num_doc INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    BookId INT NULL,
+    ViewId INT NULL,
+    EventTypeId INT NULL,
+    xBookDelegateName VARCHAR(200) NULL,
+    InParameters VARCHAR(MAX) NULL,
+    OutParameters VARCHAR(MAX) NULL
+);
+
+IF OBJECT_ID('TreeStructCfg_Sist', 'U') IS NULL
+CREATE TABLE TreeStructCfg_Sist (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    BookId INT NULL,
+    Code VARCHAR(50) NULL,
+    Title VARCHAR(200) NULL,
+    ParentFieldName VARCHAR(128) NULL,
+    BookCategoryId INT NULL,
+    IsAccountingCatalog INT NULL,
+    AccountCaracterNumber INT NULL,
+    AllowAddNew INT NULL,
+    AllowEdit INT NULL,
+    AllowExportExcel INT NULL,
+    AllowMoveTree INT NULL,
+    AllowPrintPreview INT NULL,
+    AllowDelete INT NULL
+);
+
+IF OBJECT_ID('TreeStructFields_Sist', 'U') IS NULL
+CREATE TABLE TreeStructFields_Sist (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    TreeCfgId INT NULL,
+    FieldName VARCHAR(128) NULL,
+    FieldDescription VARCHAR(200) NULL,
+    [Order] INT NULL
+);
+
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
-SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal')) AS b (Name)
+SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal'),
+    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist')) AS b (Name)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);

@@ -284,7 +284,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     FieldListSelect = New StringBuilder()
 
                     For Each field As CLS_BookTreeStructFieldInfo In FieldCfg
-                        FieldListSelect.Append(String.Format(", {0} AS '{0}'", field.FieldName, field.FieldDescription))
+                        FieldListSelect.Append(String.Format(", {0} AS '{1}'", field.FieldName, field.FieldDescription))
                     Next
 
                     Dim objmaster As New CLS_MAESTRA() With {.ConnectionString = ConnectionString}
@@ -355,7 +355,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                     SQL.AppendLine(SQLTextVar.SELECTALL)
                     SQL.AppendLine(String.Format(SQLTextVar.FROM & " {0}", tableName))
-                    SQL.AppendLine(SQLTextVar.ORDER_BY)
+                    SQL.AppendLine(SQLTextVar.ORDER_BY & BookTreeStructCfgEntity.BookTreeStructCfgId)
                     result = SqlHelper.ExecuteDatatable(SQL.ToString(), ConnectionString)
                 Else
                     Throw New Exception(String.Format("No hay una tabla definida para el libro : {0}, revise el diccionario de datos.", BookName))
@@ -384,7 +384,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                     SQL.AppendLine(String.Format(SQLTextVar.SELECT & "{0}" & SQLTextVar.SQL_COMMA & "{1}", BookTreeStructCfgEntity.BookTreeStructCfgId, BookTreeStructCfgEntity.Title))
                     SQL.AppendLine(String.Format(SQLTextVar.FROM & " {0}", tableName))
-                    SQL.AppendLine(SQLTextVar.ORDER_BY)
+                    SQL.AppendLine(SQLTextVar.ORDER_BY & BookTreeStructCfgEntity.BookTreeStructCfgId)
                     result = SqlHelper.ExecuteDatatable(SQL.ToString(), ConnectionString)
                 Else
                     Throw New Exception(String.Format("No hay una tabla definida para el libro : {0}, revise el diccionario de datos.", BookName))

@@ -79,7 +79,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     _ListFieldValues.Add(New CLS_FieldValues("Order", .Order, ModEnums.FieldType.Numero))
                 End With
 
-                Return LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.InsertinBook(BookName, _ListFieldValues, Nothing)
+                Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(BookName, _ListFieldValues, Nothing)
             Catch ex As Exception
                 Console.WriteLine(String.Format("Insert() - Problemas al registrar la Configuracion del Arbol Estructurado : {0}", ex.Message))
                 Throw ex
@@ -99,7 +99,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End With
 
                 ' Id goes both into the column list and, as the last argument, to UpdateinBook.
-                Return CoreFoundation.Common.DataLayer.Functions.UpdateinBook(BookName, _ListFieldValues, Nothing, FieldCfgInfo.Id)
+                Return CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, _ListFieldValues, Nothing, FieldCfgInfo.Id)
             Catch ex As Exception
                 Console.WriteLine(String.Format("Update() - Problemas al actualizar la Configuracion del Arbol Estructurado : {0}", ex.Message))
                 Return -1
@@ -149,7 +149,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                                 If CmdTxt.ToString().Trim() <> String.Empty Then
                                     CmdTxt.Append(" AND ")
                                 End If
-                                CmdTxt.Append(String.Format("{0} = {1}", "Order", .Order))
+                                CmdTxt.Append(String.Format("{0} = {1}", "[Order]", .Order))
                             End If
                         End With
                         ' Id >= 0 is always appended, so the WHERE clause is never empty and rows
@@ -162,7 +162,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                         ' Rows come back sorted by Order, so callers get the fields in their
                         ' configured sequence. When nothing matches, Result stays Nothing rather
                         ' than an empty list.
-                        Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1} ORDER BY {2}", _nombreTablaDatos, CmdTxt.ToString, "Order"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                        Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1} ORDER BY {2}", _nombreTablaDatos, CmdTxt.ToString, "[Order]"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                             Dim ListaCfg As New List(Of CLS_BookTreeStructFieldInfo)
                             For Each Fila As DataRow In dt.Rows
