@@ -134,4 +134,40 @@ Public Class InternalBooks1Tests
         Assert.True(CLS_BookTreeStructFields.ClearPreviousFields(77))
         Assert.Null(CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 77}))
     End Sub
+
+    <Fact>
+    Public Sub ButtonsAreSavedFoundByPlaceAndCode()
+        Dim Id = CLS_Button.Insert(New CLS_ButtonInfo With {.Code = "B1", .Description = "Post", .ProgramName = "SALES", .ProgramSectionName = "Orders", .Prompt = "O'Post",
+                                                           .ProcessType = CLS_ButtonInfo.eType.StoredProcedure, .StoredProcedure = "sp_post", .IdConfiguracion = 2, .Order = 3, .Enabled = True})
+        Dim Saved = CLS_Button.GetEntityObject("SALES", "Orders", "O'Post")
+        Assert.Equal(Id, Saved.Id)
+        Assert.Equal({"B1", "sp_post"}, {Saved.Code, Saved.StoredProcedure})
+        Assert.Equal(CLS_ButtonInfo.eType.StoredProcedure, Saved.ProcessType)
+        Assert.True(Saved.Enabled)
+        Assert.False(Saved.UpdateAfterExecution)
+        Saved.Description = "Post order"
+        Assert.Equal(1L, CLS_Button.Update(Saved))
+        Assert.Equal("Post order", CLS_Button.GetEntityObject(Id).Description)
+        Assert.Equal(Id, CLS_Button.FindBy(New CLS_ButtonInfo With {.ProgramName = "sales", .Order = 3}).Single().Id)
+        Assert.Equal(Id, CLS_Button.GetId("B1"))
+        Assert.Equal(0, CLS_Button.FindId(Saved))
+        Assert.Equal(Id, CLS_Button.FindId(New CLS_ButtonInfo With {.IdConfiguracion = 2, .ProgramSectionName = "Orders", .Prompt = "O'Post"}))
+        Assert.True(New CLS_Button().Delete(Id))
+        Assert.Null(CLS_Button.GetEntityObject(Id))
+        Assert.Throws(Of Exception)(Function() CLS_Button.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub TheMinetraLibraryThatAProgramReferencesIsFound()
+        Dim Folder = Path.GetDirectoryName(New Uri(GetType(CLS_Button).Assembly.CodeBase).LocalPath)
+        Dim Tools = AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName("Minetra.Tools") With {.Version = New Version(2, 1)}, Reflection.Emit.AssemblyBuilderAccess.Save, Folder)
+        Dim Tool = Tools.DefineDynamicModule("Minetra.Tools.dll", "Minetra.Tools.dll").DefineType("Tool", Reflection.TypeAttributes.Public).CreateType()
+        Tools.Save("Minetra.Tools.dll")
+        Dim Program = AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName("Satellite"), Reflection.Emit.AssemblyBuilderAccess.Save, Folder)
+        Program.DefineDynamicModule("Satellite.exe", "Satellite.exe").DefineType("Program", Reflection.TypeAttributes.Public, Tool).CreateType()
+        Program.Save("Satellite.exe")
+        Assert.Equal("Minetra.Tools.dll", CLS_Button.GetReferenceVersionDll("Satellite", "Tools"))
+        Assert.Null(CLS_Button.GetReferenceVersionDll("Satellite", "Reports"))
+        Assert.Null(CLS_Button.GetReferenceVersionDll("NoSuchProgram", "Tools"))
+    End Sub
 End Class

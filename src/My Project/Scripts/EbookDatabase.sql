@@ -216,7 +216,30 @@ CREATE TABLE TreeStructFields_Sist (
     [Order] INT NULL
 );
 
+IF OBJECT_ID('iProcess', 'U') IS NULL
+CREATE TABLE iProcess (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Codigo VARCHAR(50) NULL,
+    Descripcion VARCHAR(200) NULL,
+    Orden SMALLINT NULL,
+    TipoProceso INT NULL,
+    Programa VARCHAR(100) NULL,
+    Seccion VARCHAR(100) NULL,
+    Prompt VARCHAR(200) NULL,
+    ExeFullPath VARCHAR(500) NULL,
+    ExeParameters VARCHAR(500) NULL,
+    StoreProcedure VARCHAR(200) NULL,
+    IconPath VARCHAR(500) NULL,
+    TipoOpcionMinetra INT NULL,
+    OptionId INT NULL,
+    ConfiguracionId INT NULL,
+    MinetraParameters VARCHAR(500) NULL,
+    UpdateAfterExe INT NULL,
+    Enabled INT NULL,
+    GroupKey VARCHAR(100) NULL
+);
+
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
 SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal'),
-    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist')) AS b (Name)
+    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist'), ('iProcess')) AS b (Name)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);

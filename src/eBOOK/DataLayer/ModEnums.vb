@@ -23,6 +23,18 @@ Namespace eBOOK.DataLayer
             Public Const masterInternalID_8 As String = "masterInternalID_8"
         End Class
 
+        ''' <summary>
+        ''' Column names shared by internal books (CLS_Button).
+        ''' </summary>
+        Public NotInheritable Class ConstantesTablas
+            Public Const Id As String = "Id"
+            Public Const Codigo As String = "Codigo"
+            Public Const Descripcion As String = "Descripcion"
+            Public Const Orden As String = "Orden"
+            Public Const TipoProceso As String = "TipoProceso"
+            Public Const TipoOpcionMinetra As String = "TipoOpcionMinetra"
+        End Class
+
     End Module
 
 End Namespace

@@ -6,7 +6,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.Welravia.EntityObjects
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
-Imports CFG = LORVAVEX.PROCNASA.GLOBAL.CONFIG
+Imports CFG = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.InternalBooks.CLS_ButtonCFG
 
 
 Namespace eBOOK.DataLayer.InternalBooks
@@ -393,10 +393,8 @@ Namespace eBOOK.DataLayer.InternalBooks
 
         Public Shared Function GetReferenceVersionDll(ProgramCode As String, DllName As String) As String
             Try
-                ' CodeBase is a file URI, so GetDirectoryName leaves the scheme in front of the
-                ' folder path. Removing "file:" plus the separator leaves a plain local directory.
-                Dim appDirectory As String = Path.GetDirectoryName([Assembly].GetExecutingAssembly().GetName().CodeBase)
-                appDirectory = appDirectory.Replace(String.Format("file:{0}", Path.DirectorySeparatorChar), String.Empty)
+                ' CodeBase is a file URI; its local path is this assembly's file on any platform.
+                Dim appDirectory As String = Path.GetDirectoryName(New Uri([Assembly].GetExecutingAssembly().GetName().CodeBase).LocalPath)
                 ' The program is expected as "<ProgramCode>.exe" in the same folder as this
                 ' assembly. For example, ProgramCode "ABC" maps to "<folder>\ABC.exe".
                 Dim pathFileSat As String = String.Format("{0}{1}{2}.exe", appDirectory, Path.DirectorySeparatorChar, ProgramCode)
