@@ -170,4 +170,81 @@ Public Class InternalBooks1Tests
         Assert.Null(CLS_Button.GetReferenceVersionDll("Satellite", "Reports"))
         Assert.Null(CLS_Button.GetReferenceVersionDll("NoSuchProgram", "Tools"))
     End Sub
+
+    <Fact>
+    Public Sub CatalogsAreSavedCheckedAndListed()
+        Dim Catalogs As New CLS_CatalogoConfigDAL()
+        Dim Id = Catalogs.Insert(New CLS_CatalogoConfigInfo With {.Code = "CAT'1", .Name = "Zones", .IdCatalog = 4, .IdTreeConfig = 2})
+        Dim Saved = Catalogs.GetEntityObject("CAT'1")
+        Assert.Equal({Id, 4, 2}, {Saved.Id, Saved.IdCatalog, Saved.IdTreeConfig})
+        Saved.Name = "Sales zones"
+        Assert.Equal(1, Catalogs.Update(Saved))
+        Assert.Equal("Sales zones", Catalogs.GetEntityObject(Id).Name)
+        Assert.Contains(Catalogs.GetEntityObject().Rows.Cast(Of DataRow), Function(r) CStr(r("Name")) = "Sales zones")
+        Assert.True(Catalogs.VerifyCodeField("cat'1"))
+        Assert.False(Catalogs.VerifyCodeField("CAT2"))
+        Catalogs.Delete(Id)
+        Assert.Null(Catalogs.GetEntityObject(Id))
+    End Sub
+
+    <Fact>
+    Public Sub SignatureCyclesAreSavedAndFoundByBook()
+        Dim Cycles As New CLS_CicloDeFirmasDAL()
+        Dim Id = Cycles.Insert(New CLS_CicloDeFirmasInfo With {.Clave = "CF1", .Nombre = "Purchases", .BookId = 21, .PermitirCancelar = True, .TipodeCiclo = 2, .ReporteLotes = 5})
+        Dim Saved = Cycles.GetEntityObject("CF1")
+        Assert.Equal({Id, 21, 2, 5}, {Saved.Id, Saved.BookId, Saved.TipodeCiclo, Saved.ReporteLotes})
+        Assert.True(Saved.PermitirCancelar)
+        Assert.False(Saved.UseSchedule)
+        Saved.Nombre = "Purchase orders"
+        Assert.Equal(1, Cycles.Update(Saved))
+        Assert.Equal("Purchase orders", Cycles.GetEntityObject(Id).Nombre)
+        Assert.Equal(CObj(Id), Cycles.getEntityObjectByBookId(21).Rows(0)("Id"))
+        Assert.Equal(CObj("CF1"), Cycles.GetSimpleHelpTable().Select("Id = " & Id)(0)("Clave"))
+        Assert.Contains(Cycles.GetEntityObject().Rows.Cast(Of DataRow), Function(r) CInt(r("Id")) = Id)
+        Cycles.Delete(Id)
+        Assert.Null(Cycles.GetEntityObject("CF1"))
+    End Sub
+
+    <Fact>
+    Public Sub SigningProcessesOfACycleAreListed()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO iProcesoDeFirma (Clave, Descripcion) VALUES ('P1', 'Close'), ('P2', 'Archive')", Cnn)
+        Dim Archive = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT Id FROM iProcesoDeFirma WHERE Clave = 'P2'", Cnn))
+        Dim Cycles As New CLS_CicloDeFirmasDAL()
+        Dim Id = Cycles.Insert(New CLS_CicloDeFirmasInfo With {.Clave = "CF2", .ProcesoTerminalCiclo = Archive})
+        Assert.Equal({"Archive", "Close"}, Cycles.GetProcessHelpTable().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descripcion"))))
+        Assert.Equal(CObj("P2"), Cycles.GetProcessHelpById(Id).Rows.Cast(Of DataRow).Single()("Clave"))
+    End Sub
+
+    <Fact>
+    Public Sub ACyclesTerminalProcedureRuns()
+        Dim Cycles As New CLS_CicloDeFirmasDAL()
+        Assert.Equal(7, Cycles.ExecuteProcedureTerminalCF("SELECT 7"))
+        Assert.Equal(0, Cycles.ExecuteProcedureTerminalCF("SELECT * FROM NoSuchTable"))
+    End Sub
+
+    <Fact>
+    Public Sub ContactDirectoriesAreValidatedSavedAndSearched()
+        Dim Directories As New CLS_ContactDirectoryConfigDAL()
+        Dim Config As New CLS_ContactDirectoryConfigInfo With {.Code = "DIR'1", .Name = "Suppliers", .BookId = 12, .IsPublic = True}
+        Assert.True(Directories.ConfigurationIsValid(Config))
+        Assert.Throws(Of Exception)(Function() Directories.ConfigurationIsValid(New CLS_ContactDirectoryConfigInfo With {.Name = "No code"}))
+        Config.Id = Directories.Insert(Config)
+        Assert.Throws(Of Exception)(Function() Directories.Insert(Config))
+        Assert.Equal(Config.Id, Directories.GetId("DIR'1"))
+        Assert.True(Directories.GetDirectoryConfig(Config.Id).IsPublic)
+        Config.Description = "Main suppliers"
+        Assert.Equal(1, Directories.Update(Config))
+        Assert.Equal("Main suppliers", Directories.GetDirectoryConfig("DIR'1").Description)
+        Assert.Equal(Config.Id, Directories.FindBy(New CLS_ContactDirectoryConfigInfo With {.BookId = 12, .Name = "suppliers"}).Single().Id)
+        Assert.Equal(CObj(12), Directories.GetSimpleHelpTable().Select("Code = 'DIR''1'")(0)("BookId"))
+        Assert.Equal(1, Directories.Delete(Config.Id))
+        Assert.Equal(0, Directories.GetId("DIR'1"))
+    End Sub
+
+    <Fact>
+    Public Sub ADirectorysContactsAreListed()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE Hdr_Contacts (Id INT IDENTITY(1,1) PRIMARY KEY, Name VARCHAR(50)); INSERT INTO Hdr_Contacts (Name) VALUES ('Ana'), ('Luis')", Cnn)
+        Dim BookId = New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Contacts", .sobrenombre = "Contacts", .HeaderTableName = "Hdr_Contacts"})
+        Assert.Equal({"Ana", "Luis"}, New CLS_ContactDirectoryConfigDAL().GetSimpleHelpTable(BookId).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
+    End Sub
 End Class

@@ -239,7 +239,56 @@ CREATE TABLE iProcess (
     GroupKey VARCHAR(100) NULL
 );
 
+IF OBJECT_ID('iCatalogoConfig', 'U') IS NULL
+CREATE TABLE iCatalogoConfig (
+    FIELD_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    Description VARCHAR(500) NULL,
+    idCatalog INT NULL,
+    idTreeConfig INT NULL
+);
+
+IF OBJECT_ID('iCicloDeFirmas', 'U') IS NULL
+CREATE TABLE iCicloDeFirmas (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    BookId INT NULL,
+    Descripcion VARCHAR(500) NULL,
+    Nombre VARCHAR(100) NULL,
+    TipodeCiclo INT NULL,
+    PermitirCancelar BIT NULL,
+    PermitirDescartar BIT NULL,
+    ProcesoTerminalCiclo INT NULL,
+    UseSchedule BIT NULL,
+    ScheduleId INT NULL,
+    ActivarFirmaLote BIT NULL,
+    AutoFinalizaProceso BIT NULL,
+    ReporteLotes INT NULL,
+    ActivaDevolucion BIT NULL,
+    ReporteDevolucion INT NULL,
+    CamposValidacionSustitucion VARCHAR(500) NULL
+);
+
+IF OBJECT_ID('iProcesoDeFirma', 'U') IS NULL
+CREATE TABLE iProcesoDeFirma (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    Descripcion VARCHAR(500) NULL
+);
+
+IF OBJECT_ID('iDirectoryConfig', 'U') IS NULL
+CREATE TABLE iDirectoryConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    BookId INT NULL,
+    Code VARCHAR(50) NULL,
+    Name VARCHAR(100) NULL,
+    Description VARCHAR(500) NULL,
+    IsPublic INT NULL
+);
+
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
 SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal'),
-    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist'), ('iProcess')) AS b (Name)
+    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist'), ('iProcess'),
+    ('iCatalogoConfig'), ('iCicloDeFirmas'), ('iProcesoDeFirma'), ('iDirectoryConfig')) AS b (Name)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);
