@@ -247,4 +247,132 @@ Public Class InternalBooks1Tests
         Dim BookId = New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Contacts", .sobrenombre = "Contacts", .HeaderTableName = "Hdr_Contacts"})
         Assert.Equal({"Ana", "Luis"}, New CLS_ContactDirectoryConfigDAL().GetSimpleHelpTable(BookId).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
     End Sub
+
+    <Fact>
+    Public Sub ProcessRunsAreControlledInTheirBook()
+        Dim Control As New CLS_ControlProceso_DAL()
+        Dim Id = Control.Insert(New CLS_ControlProceso_Info With {.ExecutionKey = "RUN'1", .StartDate = New Date(2026, 5, 6, 7, 8, 9), .MultiCompany = True})
+        Dim Saved = Control.GetEntityObject("RUN'1")
+        Assert.Equal(Id, Saved.Id)
+        Assert.Equal(New Date(2026, 5, 6, 7, 8, 9), Saved.StartDate)
+        Assert.True(Saved.MultiCompany)
+        Saved.Finished = True
+        Saved.EndDate = New Date(2026, 5, 6, 8, 0, 0)
+        Assert.Equal(1, Control.Update(Saved))
+        Assert.Equal(1, Control.UpdateSend(Id))
+        Saved = Control.GetEntityObject(Id)
+        Assert.True(Saved.Finished AndAlso Saved.NotificationSent)
+        Assert.Equal(New Date(2026, 5, 6, 8, 0, 0), Saved.EndDate)
+        Assert.Null(Control.GetEntityObject(""))
+        Assert.Throws(Of Exception)(Function() Control.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessRunsAreControlledInTheMinetraTables()
+        Dim Minetra = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString
+        Dim Control As New CLS_ControlProceso_DAL()
+        Assert.Throws(Of Exception)(Function() Control.Insert(New CLS_ControlProceso_Info With {.ExecutionKey = "M0"}, Minetra))
+        [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.TRUE
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Iniciales = "ADM"}
+        Try
+            Dim Id = Control.Insert(New CLS_ControlProceso_Info With {.ExecutionKey = "M1", .StartDate = New Date(2026, 1, 2, 3, 4, 5)}, Minetra)
+            Dim Saved = Control.GetEntityObject(Id, Minetra)
+            Assert.Equal("M1", Saved.ExecutionKey)
+            Assert.Equal(New Date(2026, 1, 2, 3, 4, 5), Saved.StartDate)
+            Saved.NotificationSent = True
+            Assert.Equal(1, Control.Update(Saved, Minetra))
+            Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT LastUpdatedBy FROM ControlProcesos WHERE Id = " & Id, Minetra))
+            Assert.True(Control.GetEntityObject("M1", Minetra).NotificationSent)
+            Assert.Equal(0, Control.UpdateSend("M2", Minetra))
+        Finally
+            [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.FALSE
+            [GLOBAL].gUsuario = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DashboardsAreSavedSearchedAndListed()
+        Dim Dashboards As New CLS_DashboardDAL()
+        Dim Id = Dashboards.Insert(New CLS_DashboardInfo With {.Name = "Sales", .XMLContent = "<d/>", .DashboardType = 2, .ReloadInterval = 60, .UpdateByChk = True})
+        Assert.Throws(Of Exception)(Function() Dashboards.Insert(New CLS_DashboardInfo With {.Name = "Sales"}))
+        Assert.Throws(Of Exception)(Function() Dashboards.Insert(New CLS_DashboardInfo With {.Name = " "}))
+        Dim Saved = Dashboards.GetEntityObject(Id)
+        Assert.Equal({"Sales", "<d/>"}, {Saved.Name, Saved.XMLContent})
+        Assert.Equal({2, 60}, {Saved.DashboardType, Saved.ReloadInterval})
+        Assert.True(Saved.UpdateByChk)
+        Saved.Description = "Monthly sales"
+        Assert.Equal(1L, Dashboards.Update(Saved))
+        Assert.Equal(Id, Dashboards.FindBy(New CLS_DashboardInfo With {.Description = "Monthly sales"}).Single().Id)
+        Assert.Equal(Id, New CLS_DashboardDAL(Cnn).GetId("Sales"))
+        Assert.Equal(CObj("Sales"), Dashboards.GetSimpleHelpTable().Select("idDashboard = " & Id)(0)("NAME"))
+        Assert.Contains(Dashboards.GetSimpleTable().Rows.Cast(Of DataRow), Function(r) CStr(r("Description")) = "Monthly sales")
+        Assert.True(Dashboards.Delete(Id))
+        Assert.Null(Dashboards.GetEntityObject(Id))
+    End Sub
+
+    <Fact>
+    Public Sub ExternalConnectionsAreSavedPerProgramSection()
+        Dim Info As New CLS_DatabaseConnectionInfo With {.ProgramName = "SALES", .ProgramSectionName = "O'Orders", .DatabaseType = CLS_DatabaseConnectionInfo.eDatabaseType.SQLServer,
+                                                         .Server = "127.0.0.1,1433", .Database = "Orders", .UserName = "u", .Password = "p"}
+        Info.Id = CLS_DatabaseConnection.Insert(Info)
+        Assert.Equal("Orders", CLS_DatabaseConnection.GetEntityObject(Info.Id).Database)
+        Assert.Equal(Info.Id, New CLS_DatabaseConnection().GetEntityObject("SALES", "O'Orders").Id)
+        Info.Database = "Orders2"
+        Assert.Equal(1L, CLS_DatabaseConnection.Update(Info))
+        Assert.Equal(Info.Id, CLS_DatabaseConnection.FindBy(New CLS_DatabaseConnectionInfo With {.Database = "orders2", .DatabaseType = CLS_DatabaseConnectionInfo.eDatabaseType.SQLServer}).Single().Id)
+        Assert.Null(CLS_DatabaseConnection.FindBy(New CLS_DatabaseConnectionInfo With {.ProgramName = "NONE"}))
+        Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub ASqlServerConnectionStringIsBuilt()
+        Dim Info As New CLS_DatabaseConnectionInfo With {.DatabaseType = CLS_DatabaseConnectionInfo.eDatabaseType.SQLServer, .Database = "eBook"}
+        Dim Builder As New SqlConnectionStringBuilder(Cnn)
+        Info.Server = Builder.DataSource
+        Info.UserName = Builder.UserID
+        Info.Password = Builder.Password
+        Using Connection As New SqlConnection(CLS_DatabaseConnection.GetConnectionString(Info))
+            Connection.Open()
+            Assert.Equal("eBook", Connection.Database)
+        End Using
+        Assert.Equal("", CLS_DatabaseConnection.GetConnectionString(New CLS_DatabaseConnectionInfo))
+        Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.GetConnectionString(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentSignaturesAreSavedAndLookedUp()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO iDocumento (Descripcion) VALUES ('Order 1')", Cnn)
+        Dim Doc = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT MAX(Id) FROM iDocumento", Cnn))
+        Dim Signatures As New CLS_FirmaDelDocumentoDAL()
+        Dim First = Signatures.Insert(New CLS_FirmaDelDocumentoInfo With {.DocId = Doc, .Ciclo = 3, .GrupoFirmante = 10, .GrupoOrden = 1, .Iniciales = "ADM", .FechaFirmado = New Date(2026, 2, 3), .FirmaEncriptada = "x1"})
+        Dim Second = Signatures.Insert(New CLS_FirmaDelDocumentoInfo With {.DocId = Doc, .Ciclo = 3, .GrupoFirmante = 11, .GrupoOrden = 2, .Iniciales = "SUP", .FechaFirmado = New Date(2026, 2, 4), .Cancelada = 1})
+        Dim Saved = Signatures.GetEntityObject(First)
+        Assert.Equal({"ADM", "x1"}, {Saved.Iniciales, Saved.FirmaEncriptada})
+        Assert.Equal(New Date(2026, 2, 3), Saved.FechaFirmado)
+        Saved.Devuelto = True
+        Assert.Equal(1, Signatures.Update(Saved))
+        Assert.True(Signatures.GetEntityObject(First).Devuelto)
+        Assert.Equal(CObj(First), Signatures.GetEntityObjectByGrupo(10).Rows(0)("Numero1evento"))
+        Assert.Equal({First, Second}, Signatures.getEntityObjectByCicloDocumentoDataTable(3, Doc).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Numero1evento"))))
+        Assert.Equal(Second, Signatures.getEntityObjectByCicloDocumentoCancelar(3, Doc, 2).Id)
+        Assert.Equal(1, Signatures.getEntityObjectsbyCicloGrupo(3, 11).Rows.Count)
+        Assert.Equal(2, Signatures.getEntityObjectByIdDoc(3, Doc, 0).Rows.Count)
+        Assert.Equal(CObj("Order 1"), Signatures.getEntityObjectByIdDoc(3, Doc, 1).Rows.Cast(Of DataRow).Single()("Descripcion"))
+        Assert.Contains(Signatures.GetEntityObject().Rows.Cast(Of DataRow), Function(r) CInt(r("Numero1evento")) = Second)
+        Signatures.Delete(Second)
+        Assert.Null(Signatures.getEntityObjectByCicloDocumentoCancelar(3, Doc, 2))
+    End Sub
+
+    <Fact>
+    Public Sub SigningTriggersAreFoundAndRead()
+        Dim Signatures As New CLS_FirmaDelDocumentoDAL()
+        Assert.False(Signatures.ExistsBookTrigger(1))
+        Assert.Equal("SET NOCOUNT ON;", Signatures.getTriggerData("TR_iFirmaDelDocumento_Update"))
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TRIGGER TR_iFirmaDelDocumento_Update ON iFirmaDelDocumento AFTER UPDATE" & vbCrLf & "AS" & vbCrLf & "-- signing" & vbCrLf & "-- trigger" & vbCrLf & "BEGIN" &
+                                             vbCrLf & "UPDATE iDocumento SET Descripcion = 'Signed' WHERE Id = 0;" & vbCrLf & "END", Cnn)
+        Assert.True(Signatures.ExistsDefaultTrigger_Config(1))
+        Assert.True(Signatures.ExistsBookTrigger(1))
+        Assert.False(Signatures.ExistsBookTrigger(0))
+        Assert.Equal("UPDATE iDocumento SET Descripcion = 'Signed' WHERE Id = 0;" & vbCrLf, Signatures.getTriggerData("TR_iFirmaDelDocumento_Update"))
+    End Sub
 End Class

@@ -136,5 +136,204 @@ Namespace My.Resources
                 Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("logoprinksmall"))))
             End Get
         End Property
+
+        ' Internal books, part 1 (issue 14): CLS_DatabaseConnection and CLS_FirmaDelDocumentoDAL
+        Friend ReadOnly Property SELECT_FROM_WHERE() As String
+            Get
+                Return ResourceManager.GetString("SELECT_FROM_WHERE")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SELECT_FROM_WHERE_STR() As String
+            Get
+                Return ResourceManager.GetString("SELECT_FROM_WHERE_STR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_ENTITY_WITHPARS_SQL() As String
+            Get
+                Return ResourceManager.GetString("GET_ENTITY_WITHPARS_SQL")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_ENTITY_WITHPARS_SQL_WHERECON() As String
+            Get
+                Return ResourceManager.GetString("GET_ENTITY_WITHPARS_SQL_WHERECON")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_ENTITY_WITHPARS_SQL_ANDCON() As String
+            Get
+                Return ResourceManager.GetString("GET_ENTITY_WITHPARS_SQL_ANDCON")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_AND() As String
+            Get
+                Return ResourceManager.GetString("SQL_AND")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_AND_CON() As String
+            Get
+                Return ResourceManager.GetString("SQL_AND_CON")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_AND_INT_CON() As String
+            Get
+                Return ResourceManager.GetString("SQL_AND_INT_CON")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ORDER_BY_FIELD() As String
+            Get
+                Return ResourceManager.GetString("ORDER_BY_FIELD")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_ENTITY_OBJ_MSG_ERROR_NULL() As String
+            Get
+                Return ResourceManager.GetString("GET_ENTITY_OBJ_MSG_ERROR_NULL")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_CONN_STR() As String
+            Get
+                Return ResourceManager.GetString("GET_CONN_STR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_CONN_STR_MSG_ERROR() As String
+            Get
+                Return ResourceManager.GetString("GET_CONN_STR_MSG_ERROR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property TABLE_NO_FOUND() As String
+            Get
+                Return ResourceManager.GetString("TABLE_NO_FOUND")
+            End Get
+        End Property
+
+        Friend ReadOnly Property MESSAGE_FIRST_ERROR_OBJECT_NOTINIT() As String
+            Get
+                Return ResourceManager.GetString("MESSAGE_FIRST_ERROR_OBJECT_NOTINIT")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SEARCH_ENTITY_OBJ_MSG_ERROR() As String
+            Get
+                Return ResourceManager.GetString("SEARCH_ENTITY_OBJ_MSG_ERROR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoGetEntityObjectSql() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoGetEntityObjectSql")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoGetEntityObjectId() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoGetEntityObjectId")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoDeleteSql() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoDeleteSql")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoGetEntityObjectByGrupoSql() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoGetEntityObjectByGrupoSql")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoGetEntityObjectByCicloGrupoSql() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoGetEntityObjectByCicloGrupoSql")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GetEntityObjectReadCicloDocumento() As String
+            Get
+                Return ResourceManager.GetString("GetEntityObjectReadCicloDocumento")
+            End Get
+        End Property
+
+        Friend ReadOnly Property OrderByorden() As String
+            Get
+                Return ResourceManager.GetString("OrderByorden")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GetEntityObjectReadCicloDocumentoOrden() As String
+            Get
+                Return ResourceManager.GetString("GetEntityObjectReadCicloDocumentoOrden")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoGetEntityObjectByIdDoc() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoGetEntityObjectByIdDoc")
+            End Get
+        End Property
+
+        Friend ReadOnly Property TriggerInsert() As String
+            Get
+                Return ResourceManager.GetString("TriggerInsert")
+            End Get
+        End Property
+
+        Friend ReadOnly Property TriggerUpdate() As String
+            Get
+                Return ResourceManager.GetString("TriggerUpdate")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ExistsDefaultTrigger() As String
+            Get
+                Return ResourceManager.GetString("ExistsDefaultTrigger")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ExistsBookTrigger() As String
+            Get
+                Return ResourceManager.GetString("ExistsBookTrigger")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GetTriggerDefinition() As String
+            Get
+                Return ResourceManager.GetString("GetTriggerDefinition")
+            End Get
+        End Property
+
+        Friend ReadOnly Property iFirmaDelDocumentoTriggerDef() As String
+            Get
+                Return ResourceManager.GetString("iFirmaDelDocumentoTriggerDef")
+            End Get
+        End Property
+
+        Friend ReadOnly Property GET_ENTITY_OBJ_MSG_ERROR() As String
+            Get
+                Return ResourceManager.GetString("GET_ENTITY_OBJ_MSG_ERROR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property INSERT_ENTITY_OBJ_MSG_ERROR() As String
+            Get
+                Return ResourceManager.GetString("INSERT_ENTITY_OBJ_MSG_ERROR")
+            End Get
+        End Property
+
+        Friend ReadOnly Property UPDATE_ENTITY_OBJ_MSG_ERROR() As String
+            Get
+                Return ResourceManager.GetString("UPDATE_ENTITY_OBJ_MSG_ERROR")
+            End Get
+        End Property
     End Module
 End Namespace

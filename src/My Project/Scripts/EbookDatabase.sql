@@ -287,8 +287,71 @@ CREATE TABLE iDirectoryConfig (
     IsPublic INT NULL
 );
 
+IF OBJECT_ID('ControlProcesos', 'U') IS NULL
+CREATE TABLE ControlProcesos (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ExecutionKey VARCHAR(100) NULL,
+    StartDate DATETIME NULL,
+    EndDate DATETIME NULL,
+    Finished BIT NULL,
+    NotificationSent BIT NULL,
+    MultiCompany BIT NULL,
+    LastUpdatedBy VARCHAR(20) NULL
+);
+
+IF OBJECT_ID('INT_DashboardsCfgHdr', 'U') IS NULL
+CREATE TABLE INT_DashboardsCfgHdr (
+    idDashboard INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NAME VARCHAR(100) NULL,
+    Description VARCHAR(500) NULL,
+    XMLContent VARCHAR(MAX) NULL,
+    XMLName VARCHAR(200) NULL,
+    UpdateByChk INT NULL,
+    DashboardType INT NULL,
+    ReloadInterval INT NULL
+);
+
+IF OBJECT_ID('iDBConnection', 'U') IS NULL
+CREATE TABLE iDBConnection (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ProgramName VARCHAR(100) NULL,
+    SectionName VARCHAR(100) NULL,
+    DatabaseType INT NULL,
+    ServerName VARCHAR(200) NULL,
+    DatabaseName VARCHAR(128) NULL,
+    UserName VARCHAR(128) NULL,
+    DatabasePassword VARCHAR(128) NULL
+);
+
+IF OBJECT_ID('iDocumento', 'U') IS NULL
+CREATE TABLE iDocumento (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(500) NULL
+);
+
+IF OBJECT_ID('iFirmaDelDocumento', 'U') IS NULL
+CREATE TABLE iFirmaDelDocumento (
+    Numero1evento INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NumeroLink1 INT NULL,
+    DocIdBook INT NULL,
+    Numero3 INT NULL,
+    Numero2 INT NULL,
+    Orden INT NULL,
+    Text1 VARCHAR(20) NULL,
+    DataData1 DATETIME NULL,
+    Texto1evento VARCHAR(MAX) NULL,
+    Flag1 BIT NULL,
+    DataData2 DATETIME NULL,
+    Flagevento BIT NULL,
+    DataData4 DATETIME NULL
+);
+
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
-SELECT b.Name, b.Name FROM (VALUES ('eAccountingSystem'), ('ActiveUsers'), ('eAviso'), ('Anios'), ('AyudaTablerosCrystal'),
-    ('iSpecialEvent_Sist'), ('TreeStructCfg_Sist'), ('TreeStructFields_Sist'), ('iProcess'),
-    ('iCatalogoConfig'), ('iCicloDeFirmas'), ('iProcesoDeFirma'), ('iDirectoryConfig')) AS b (Name)
+SELECT b.Name, b.TableName FROM (VALUES
+    ('eAccountingSystem', 'eAccountingSystem'), ('ActiveUsers', 'ActiveUsers'), ('eAviso', 'eAviso'),
+    ('Anios', 'Anios'), ('AyudaTablerosCrystal', 'AyudaTablerosCrystal'), ('iSpecialEvent_Sist', 'iSpecialEvent_Sist'),
+    ('TreeStructCfg_Sist', 'TreeStructCfg_Sist'), ('TreeStructFields_Sist', 'TreeStructFields_Sist'), ('iProcess', 'iProcess'),
+    ('iCatalogoConfig', 'iCatalogoConfig'), ('iCicloDeFirmas', 'iCicloDeFirmas'), ('iProcesoDeFirma', 'iProcesoDeFirma'),
+    ('iDirectoryConfig', 'iDirectoryConfig'), ('ControlProcesos', 'ControlProcesos'), ('eDashboard_Sist', 'INT_DashboardsCfgHdr'),
+    ('iDBConnection', 'iDBConnection'), ('iDocumento', 'iDocumento'), ('iFirmaDelDocumento', 'iFirmaDelDocumento')) AS b (Name, TableName)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);

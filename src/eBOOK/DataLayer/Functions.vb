@@ -13,6 +13,18 @@ Namespace eBOOK.DataLayer
         Public ReadOnly ReservedNames As String() = {"Id", "FOLIO", "Cau", "Aud", "Aux01", "Idf_AR", "NumEncDoc", "CveTab", "HEADER_ERROR"}
 
         ''' <summary>
+        ''' Columns of the connection book iDBConnection (CLS_DatabaseConnection).
+        ''' </summary>
+        Public Const ID_ As String = "Id"
+        Public Const PROGRAMNAME_ As String = "ProgramName"
+        Public Const SECTIONNAME_ As String = "SectionName"
+        Public Const DATABASETYPE_ As String = "DatabaseType"
+        Public Const SERVER_NAME_ As String = "ServerName"
+        Public Const DATABASE_NAME_ As String = "DatabaseName"
+        Public Const USER_NAME_ As String = "UserName"
+        Public Const DATABASE_PASSWORD_ As String = "DatabasePassword"
+
+        ''' <summary>
         ''' A String is a book name, anything else a book id. Empty when the book or its table is unknown.
         ''' </summary>
         Public Function GetHeaderTableName(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As String

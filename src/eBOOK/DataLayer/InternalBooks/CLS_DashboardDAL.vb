@@ -200,7 +200,7 @@ Public Class CLS_DashboardDAL
                     If sb.ToString.Trim <> String.Empty Then
                         sb.Append(" AND ")
                     End If
-                    sb.Append(String.Format(" {0}=0 ", CLS_DashboardInfo.FldId))
+                    sb.Append(String.Format(" {0}>0 ", CLS_DashboardInfo.FldId))
 
                     Dim dt As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1}",
                                                                                                     HeaderTable, sb.ToString), _ConnectionString)
