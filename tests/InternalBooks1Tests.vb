@@ -375,4 +375,59 @@ Public Class InternalBooks1Tests
         Assert.False(Signatures.ExistsBookTrigger(0))
         Assert.Equal("UPDATE iDocumento SET Descripcion = 'Signed' WHERE Id = 0;" & vbCrLf, Signatures.getTriggerData("TR_iFirmaDelDocumento_Update"))
     End Sub
+
+    <Fact>
+    Public Sub NotificationRecipientsAreKeptInTheirBook()
+        Dim Recipients As New CLS_DestinatariosNotificacion_DAL()
+        Dim Id = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ana", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.U, .ReceiverName = "Ana"})
+        Dim Saved = Recipients.GetEntityHeader(Recipients.GetDestinatarios("N'1").Rows(0))
+        Assert.Equal(Id, Saved.Id)
+        Assert.Equal(CLS_DestinatariosNotificacion_Info.eReceiverType.U, Saved.ReceiverType)
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO usuario_aplicacion (Iniciales, NombreCompuesto) VALUES ('ADM', 'Admin'); UPDATE DestinatariosNotificacion SET usuario_creador = 'ADM', usuario_modifico = 'ADM' WHERE Id = " & Id, Cnn)
+        Saved.ReceiverName = "Ana María"
+        Assert.Equal(1, Recipients.Update(Saved))
+        Assert.Equal("Ana María", Recipients.GetEntityObject(Id).ReceiverName)
+        Dim Transaction As New CLS_SqlCommandWithTransaction(Cnn)
+        Dim Second = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ops", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.R}, Transaction)
+        Saved.ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.A
+        Assert.Equal(1, Recipients.Update(Saved, Transaction))
+        Assert.Equal(2, Recipients.GetDestinatarios("N'1", Transaction).Rows.Count)
+        Assert.True(Recipients.Delete(Second, Transaction))
+        Transaction.RollBackTransaction()
+        Assert.Equal(CObj("U"), Recipients.GetDestinatarios("N'1").Rows.Cast(Of DataRow).Single()("ReceiverType"))
+        Assert.True(Recipients.Delete(Id))
+        Assert.Null(Recipients.GetEntityObject(Id))
+    End Sub
+
+    <Fact>
+    Public Sub NotificationRecipientsAreKeptInTheMinetraTables()
+        Dim Minetra = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString
+        Dim Recipients As New CLS_DestinatariosNotificacion_DAL()
+        Dim Info As New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "M1", .ReceiverCode = "ana", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.U}
+        Assert.Null(Recipients.GetDestinatarios("M1", Minetra))
+        [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.TRUE
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Iniciales = "ADM"}
+        Try
+            SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO Encabezado.DestinatariosNotificacion (NotificationCode) VALUES ('M0')", Minetra)
+            Info.Id = Recipients.Insert(Info, Minetra)
+            Assert.Equal("ana", Recipients.GetEntityObject(Info.Id, Minetra).ReceiverCode)
+            Info.ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.R
+            Assert.Equal(1, Recipients.Update(Info, Minetra))
+            Assert.Equal(CObj(Info.Id), Recipients.GetDestinatarios("M1", Minetra).Rows.Cast(Of DataRow).Single(Function(r) CStr(r("ReceiverType")) = "R")("Id"))
+            Using Connection As New SqlConnection(Minetra)
+                Connection.Open()
+                Dim Transaction = Connection.BeginTransaction()
+                Dim Second = Recipients.Insert(Info, Transaction)
+                Assert.Equal(Info.Id + 1, Second)
+                Assert.Equal(1, Recipients.Update(Info, Transaction))
+                Assert.True(Recipients.Delete(Second, Transaction))
+                Transaction.Commit()
+            End Using
+            Assert.True(Recipients.Delete(Info.Id, Minetra))
+            Assert.Equal(2, CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM Encabezado.DestinatariosNotificacion WHERE Borrado = 1 AND usuario_modifico = 'ADM'", Minetra)))
+        Finally
+            [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.FALSE
+            [GLOBAL].gUsuario = Nothing
+        End Try
+    End Sub
 End Class

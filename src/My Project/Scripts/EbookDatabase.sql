@@ -346,6 +346,25 @@ CREATE TABLE iFirmaDelDocumento (
     DataData4 DATETIME NULL
 );
 
+IF OBJECT_ID('DestinatariosNotificacion', 'U') IS NULL
+CREATE TABLE DestinatariosNotificacion (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NotificationCode VARCHAR(50) NULL,
+    ReceiverCode VARCHAR(100) NULL,
+    ReceiverType VARCHAR(2) NULL,
+    ReceiverName VARCHAR(200) NULL,
+    usuario_creador VARCHAR(20) NULL,
+    fecha_creacion DATETIME NULL,
+    usuario_modifico VARCHAR(20) NULL,
+    fecha_modificacion DATETIME NULL
+);
+
+IF OBJECT_ID('usuario_aplicacion', 'U') IS NULL
+CREATE TABLE usuario_aplicacion (
+    Iniciales VARCHAR(20) NOT NULL PRIMARY KEY,
+    NombreCompuesto VARCHAR(200) NULL
+);
+
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName)
 SELECT b.Name, b.TableName FROM (VALUES
     ('eAccountingSystem', 'eAccountingSystem'), ('ActiveUsers', 'ActiveUsers'), ('eAviso', 'eAviso'),
@@ -353,5 +372,6 @@ SELECT b.Name, b.TableName FROM (VALUES
     ('TreeStructCfg_Sist', 'TreeStructCfg_Sist'), ('TreeStructFields_Sist', 'TreeStructFields_Sist'), ('iProcess', 'iProcess'),
     ('iCatalogoConfig', 'iCatalogoConfig'), ('iCicloDeFirmas', 'iCicloDeFirmas'), ('iProcesoDeFirma', 'iProcesoDeFirma'),
     ('iDirectoryConfig', 'iDirectoryConfig'), ('ControlProcesos', 'ControlProcesos'), ('eDashboard_Sist', 'INT_DashboardsCfgHdr'),
-    ('iDBConnection', 'iDBConnection'), ('iDocumento', 'iDocumento'), ('iFirmaDelDocumento', 'iFirmaDelDocumento')) AS b (Name, TableName)
+    ('iDBConnection', 'iDBConnection'), ('iDocumento', 'iDocumento'), ('iFirmaDelDocumento', 'iFirmaDelDocumento'),
+    ('DestinatariosNotificacion', 'DestinatariosNotificacion')) AS b (Name, TableName)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);

@@ -11,6 +11,10 @@ Namespace eBOOK.DataLayer
             Return Functions.GetHeaderTableName(Book, ConnectionString)
         End Function
 
+        Public Function GetHeaderTableName(ByVal Book As Object, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As String
+            Return Functions.InTransaction(Transaction, Function(Key) Functions.GetHeaderTableName(Book, Key))
+        End Function
+
     End Class
 
 End Namespace

@@ -68,6 +68,31 @@ Namespace eBOOK.DataLayer
             End Using
         End Function
 
+        ''' <summary>
+        ''' The same calls inside the caller's transaction.
+        ''' </summary>
+        Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
+            Return InTransaction(Transaction, Function(Key) InsertinBook(Book, Fields, Details, Key))
+        End Function
+
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Id As Long, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
+            Return InTransaction(Transaction, Function(Key) UpdateinBook(Book, Fields, Details, Id, Key))
+        End Function
+
+        ''' <summary>
+        ''' Runs Work with SqlHelper joined to the transaction's connection, under a key that stands for it.
+        ''' </summary>
+        Friend Function InTransaction(Of T)(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, T)) As T
+            Dim Joined = PROCNASA.DataAccess.SqlHelper.CHKConnections
+            Dim Key As String = "Transaction " & Transaction.GetHashCode()
+            PROCNASA.DataAccess.SqlHelper.CHKConnections = New Dictionary(Of String, Tuple(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)) From {{Key, Tuple.Create(Transaction.Connection, Transaction.Transaction)}}
+            Try
+                Return Work(Key)
+            Finally
+                PROCNASA.DataAccess.SqlHelper.CHKConnections = Joined
+            End Try
+        End Function
+
         Private Function Connection(ByVal ConnectionString As String) As String
             Return If(String.IsNullOrEmpty(ConnectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
         End Function

@@ -70,7 +70,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End If
 
                 'Definimos la consulta.
-                Dim sQuery As String = String.Format("SELECT [Encabezado].[{0}].*,[Creacion].[NombreCompuesto] AS [NombreCreacion],[Modificacion].[NombreCompuesto] AS [NombreModificacion] FROM [{0}].*  INNER JOIN [usuario_aplicacion] AS [Creacion] ON [Creacion].[Iniciales]=[{0}].[usuario_creador] INNER JOIN [usuario_aplicacion] AS [Modificacion] ON [Modificacion].[Iniciales]=[{0}].[usuario_modifico] Where ID={1}", _HeaderTableName, Id)
+                Dim sQuery As String = String.Format("SELECT [{0}].*,[Creacion].[NombreCompuesto] AS [NombreCreacion],[Modificacion].[NombreCompuesto] AS [NombreModificacion] FROM [{0}]  INNER JOIN [usuario_aplicacion] AS [Creacion] ON [Creacion].[Iniciales]=[{0}].[usuario_creador] INNER JOIN [usuario_aplicacion] AS [Modificacion] ON [Modificacion].[Iniciales]=[{0}].[usuario_modifico] Where ID={1}", _HeaderTableName, Id)
 
                 Dim TableDatos As DataTable
                 TableDatos = SqlHelper.ExecuteDatatable(sQuery, ConnectionString)
@@ -206,7 +206,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ' instead of the header table looked up through CLS_MAESTRA. A blank code, or
                     ' a connection flag other than True, gives Nothing rather than an empty table,
                     ' so callers must check for Nothing.
-                    Dim sQuery As String = String.Format("SELECT * FROM [{0}] Where NotificationCode='{1}'", BookName, SqlText(NotificationCode))
+                    Dim sQuery As String = String.Format("SELECT * FROM [Encabezado].[{0}] Where NotificationCode='{1}'", BookName, SqlText(NotificationCode))
 
                     Dim dt As DataTable = SqlHelper.ExecuteDatatable(sQuery, ConnectionString)
 
@@ -328,7 +328,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     SQL.AppendLine("")
                     SQL.AppendLine("")
 
-                    Dim Result As Integer = SqlHelper.ExecuteNonQuery(SQL.ToString, ConnectionString)
+                    Dim Result As Integer = SqlHelper.ExecuteScalar(SQL.ToString, ConnectionString)
 
                     Return Result
 
@@ -397,7 +397,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     SQL.AppendLine("")
                     SQL.AppendLine("")
 
-                    Dim Result As Integer = SqlHelper.ExecuteNonQuery(SQL.ToString, Transact.Connection, Transact, 0)
+                    Dim Result As Integer = SqlHelper.ExecuteScalar(SQL.ToString, Transact.Connection, Transact)
 
                     Return Result
 
@@ -594,7 +594,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ' modifier and date on the table named by BookName, not on the header table
                     ' that Delete(Id) looks up through CLS_MAESTRA. GetDestinatarios does not
                     ' filter on Borrado, so rows marked here still come back from it.
-                    SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET [Borrado]=1,[usuario_modifico]='{1}',[fecha_modificacion]=GETDATE() WHERE [ID]={2}", BookName, SqlText([GLOBAL].gUsuario.Iniciales), Id), ConnectionString)
+                    SqlHelper.ExecuteNonQuery(String.Format("UPDATE [Encabezado].[{0}] SET [Borrado]=1,[usuario_modifico]='{1}',[fecha_modificacion]=GETDATE() WHERE [ID]={2}", BookName, SqlText([GLOBAL].gUsuario.Iniciales), Id), ConnectionString)
                     Return True
                 End If
             Catch ex As Exception
@@ -614,7 +614,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.True AndAlso Id > 0) Then
                     ' This is the same soft delete as the ConnectionString overload, but it runs
                     ' on the connection and inside the transaction given by Transact.
-                    SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET [Borrado]=1,[usuario_modifico]='{1}',[fecha_modificacion]=GETDATE() WHERE [ID]={2}", BookName, SqlText([GLOBAL].gUsuario.Iniciales), Id), Transact.Connection, Transact, 0)
+                    SqlHelper.ExecuteNonQuery(String.Format("UPDATE [Encabezado].[{0}] SET [Borrado]=1,[usuario_modifico]='{1}',[fecha_modificacion]=GETDATE() WHERE [ID]={2}", BookName, SqlText([GLOBAL].gUsuario.Iniciales), Id), Transact.Connection, Transact, 0)
                     Return True
                 End If
             Catch ex As Exception
