@@ -13,6 +13,18 @@ Namespace eBOOK.DataLayer
         Public ReadOnly ReservedNames As String() = {"Id", "FOLIO", "Cau", "Aud", "Aux01", "Idf_AR", "NumEncDoc", "CveTab", "HEADER_ERROR"}
 
         ''' <summary>
+        ''' Columns of the connection book iDBConnection (CLS_DatabaseConnection).
+        ''' </summary>
+        Public Const ID_ As String = "Id"
+        Public Const PROGRAMNAME_ As String = "ProgramName"
+        Public Const SECTIONNAME_ As String = "SectionName"
+        Public Const DATABASETYPE_ As String = "DatabaseType"
+        Public Const SERVER_NAME_ As String = "ServerName"
+        Public Const DATABASE_NAME_ As String = "DatabaseName"
+        Public Const USER_NAME_ As String = "UserName"
+        Public Const DATABASE_PASSWORD_ As String = "DatabasePassword"
+
+        ''' <summary>
         ''' A String is a book name, anything else a book id. Empty when the book or its table is unknown.
         ''' </summary>
         Public Function GetHeaderTableName(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As String
@@ -39,7 +51,7 @@ Namespace eBOOK.DataLayer
             Using Command As New SqlClient.SqlCommand
                 Dim Sql As String = InsertScript(Table, Fields, Nothing, Command) & " DECLARE @Id INT = SCOPE_IDENTITY();"
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString) & " SELECT @Id"
-                Return CInt(Scalar(Command, ConnectionString))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
             End Using
         End Function
 
@@ -59,38 +71,33 @@ Namespace eBOOK.DataLayer
                 Command.Parameters.AddWithValue("@Id", Id)
                 Dim Sql As String = String.Format("UPDATE {0} SET {1} WHERE [{2}] = @Id; DECLARE @Rows INT = @@ROWCOUNT;", Table, String.Join(", ", Sets), Key)
                 Command.CommandText = Sql & DetailScript(Book, Table, Details, Command, ConnectionString, Key) & " SELECT @Rows"
-                Return CInt(Scalar(Command, ConnectionString))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
             End Using
         End Function
 
         ''' <summary>
-        ''' InsertinBook and UpdateinBook inside the caller's transaction: the book is looked up and written
-        ''' on its connection.
+        ''' The same calls inside the caller's transaction.
         ''' </summary>
         Public Function InsertinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
-            Return InTransaction(Transaction, Function(ConnectionString) InsertinBook(Book, Fields, Details, ConnectionString))
+            Return InTransaction(Transaction, Function(Key) InsertinBook(Book, Fields, Details, Key))
         End Function
 
         Public Function UpdateinBook(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)), ByVal Id As Long, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As Integer
-            Return InTransaction(Transaction, Function(ConnectionString) UpdateinBook(Book, Fields, Details, Id, ConnectionString))
+            Return InTransaction(Transaction, Function(Key) UpdateinBook(Book, Fields, Details, Id, Key))
         End Function
 
-        <ThreadStatic> Private CurrentTransaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction
-
-        Private Function InTransaction(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, Integer)) As Integer
-            CurrentTransaction = Transaction
+        ''' <summary>
+        ''' Runs Work with SqlHelper joined to the transaction's connection, under a key that stands for it.
+        ''' </summary>
+        Friend Function InTransaction(Of T)(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, T)) As T
+            Dim Joined = PROCNASA.DataAccess.SqlHelper.CHKConnections
+            Dim Key As String = "Transaction " & Transaction.GetHashCode()
+            PROCNASA.DataAccess.SqlHelper.CHKConnections = New Dictionary(Of String, Tuple(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)) From {{Key, Tuple.Create(Transaction.Connection, Transaction.Transaction)}}
             Try
-                Return Work(Transaction.Connection.ConnectionString)
+                Return Work(Key)
             Finally
-                CurrentTransaction = Nothing
+                PROCNASA.DataAccess.SqlHelper.CHKConnections = Joined
             End Try
-        End Function
-
-        Private Function Scalar(ByVal Command As SqlClient.SqlCommand, ByVal ConnectionString As String) As Object
-            If CurrentTransaction Is Nothing Then Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString)
-            Command.Connection = CurrentTransaction.Connection
-            Command.Transaction = CurrentTransaction.Transaction
-            Return Command.ExecuteScalar()
         End Function
 
         Private Function Connection(ByVal ConnectionString As String) As String
@@ -102,7 +109,7 @@ Namespace eBOOK.DataLayer
             If TypeOf Book Is String Then Sql = String.Format("SELECT COALESCE(({0}), (SELECT TOP 1 {1} FROM eBOOK_DataDictionaryBooks WHERE DdbName = @Book))", Sql, DictionaryColumn)
             Using Command As New SqlClient.SqlCommand(Sql)
                 Command.Parameters.AddWithValue("@Book", Book)
-                Return Convert.ToString(Scalar(Command, Connection(ConnectionString))).Trim
+                Return Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, Connection(ConnectionString))).Trim
             End Using
         End Function
 
@@ -115,7 +122,7 @@ Namespace eBOOK.DataLayer
         Private Function KeyColumn(ByVal Table As String, ByVal ConnectionString As String) As String
             Using Command As New SqlClient.SqlCommand("SELECT name FROM sys.columns WHERE object_id = OBJECT_ID(@Table) AND is_identity = 1")
                 Command.Parameters.AddWithValue("@Table", Table)
-                Dim Key As String = Convert.ToString(Scalar(Command, ConnectionString))
+                Dim Key As String = Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, ConnectionString))
                 If String.IsNullOrEmpty(Key) Then Throw New Exception(String.Format("La tabla {0} no tiene columna identidad", Table))
                 Return Key
             End Using

@@ -31,6 +31,17 @@ Namespace eBOOK.DataLayer
         Public Const MsgExcepcion_6 As String = "El renglón no puede ser nulo."
         Public Const MsgExcepcion_12 As String = "El objeto a guardar no puede ser nulo."
         Public Const MsgExcepcion_13 As String = "El objeto de búsqueda no puede ser nulo."
+        ''' <summary>
+        ''' Column names shared by internal books (CLS_Button).
+        ''' </summary>
+        Public NotInheritable Class ConstantesTablas
+            Public Const Id As String = "Id"
+            Public Const Codigo As String = "Codigo"
+            Public Const Descripcion As String = "Descripcion"
+            Public Const Orden As String = "Orden"
+            Public Const TipoProceso As String = "TipoProceso"
+            Public Const TipoOpcionMinetra As String = "TipoOpcionMinetra"
+        End Class
 
     End Module
 
