@@ -433,12 +433,13 @@ Namespace SqlServerStandIn
 
         ' ---- conditions ----
 
+        ''' <summary>Strings compare as SQL Server's default collation does: without regard to case.</summary>
         Friend Function Bool(b As BooleanExpression) As String
             Select Case True
                 Case TypeOf b Is BooleanComparisonExpression
                     Dim c = CType(b, BooleanComparisonExpression)
                     Dim op = {"=", ">", "<", ">=", "<=", "<>", "<>", ">=", "<=", "*=", "=*", "IS NOT", "IS", "NOT LIKE"}(CInt(c.ComparisonType))
-                    Return Operand(c.FirstExpression, c.SecondExpression) & " " & op & " " & Operand(c.SecondExpression, c.FirstExpression)
+                    Return "(" & Operand(c.FirstExpression, c.SecondExpression) & ") COLLATE NOCASE " & op & " " & Operand(c.SecondExpression, c.FirstExpression)
                 Case TypeOf b Is BooleanBinaryExpression
                     Dim c = CType(b, BooleanBinaryExpression)
                     Return "(" & Bool(c.FirstExpression) & If(c.BinaryExpressionType = BooleanBinaryExpressionType.And, " AND ", " OR ") & Bool(c.SecondExpression) & ")"
@@ -458,7 +459,7 @@ Namespace SqlServerStandIn
                 Case TypeOf b Is InPredicate
                     Dim i = CType(b, InPredicate)
                     Dim list = If(i.Subquery IsNot Nothing, QuerySql(i.Subquery.QueryExpression), String.Join(", ", i.Values.Select(Function(v) Operand(v, i.Expression))))
-                    Return Expr(i.Expression) & If(i.NotDefined, " NOT IN (", " IN (") & list & ")"
+                    Return "(" & Expr(i.Expression) & ") COLLATE NOCASE" & If(i.NotDefined, " NOT IN (", " IN (") & list & ")"
                 Case TypeOf b Is ExistsPredicate : Return "EXISTS (" & QuerySql(CType(b, ExistsPredicate).Subquery.QueryExpression) & ")"
                 Case TypeOf b Is BooleanTernaryExpression
                     Dim t = CType(b, BooleanTernaryExpression)
