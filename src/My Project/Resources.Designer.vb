@@ -136,5 +136,64 @@ Namespace My.Resources
                 Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("logoprinksmall"))))
             End Get
         End Property
+        Friend ReadOnly Property ClsScheduleConfigDAL_ObjetoNoPoblado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_ObjetoNoPoblado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_IdDelMaestroNOValidoONoSuministrado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_IdDelMaestroNOValidoONoSuministrado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_CodigoNOValidoONoSuministrado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_CodigoNOValidoONoSuministrado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_DescripcionNOValidaONoSuministrada() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_DescripcionNOValidaONoSuministrada")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_IDAyudaNOValidoONoSuministrado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_IDAyudaNOValidoONoSuministrado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_IdNOValidoONoSuministrado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_IdNOValidoONoSuministrado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_NombreNOValidoONoSuministrado() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_NombreNOValidoONoSuministrado")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_NombreDeLaVistaNOValidaONoSuministrada() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_NombreDeLaVistaNOValidaONoSuministrada")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_Oops() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_Oops")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ClsScheduleConfigDAL_YaExisteUnaConfiguracionDeProcesosConEseCodigo() As String
+            Get
+                Return ResourceManager.GetString("ClsScheduleConfigDAL_YaExisteUnaConfiguracionDeProcesosConEseCodigo")
+            End Get
+        End Property
     End Module
 End Namespace

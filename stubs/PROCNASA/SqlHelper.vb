@@ -56,8 +56,8 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             Return Run(CommandText, ConnectionString, CommandTimeout, Function(Command) Command.ExecuteScalar())
         End Function
 
-        Public Function ExecuteScalar(ByVal CommandText As String, ByVal Connection As SqlConnection, ByVal Transaction As SqlTransaction) As Object
-            Return Run(CommandText, Connection, Transaction, 30, Function(Command) Command.ExecuteScalar())
+        Public Function ExecuteScalar(ByVal CommandText As String, ByVal Connection As SqlConnection, ByVal Transaction As SqlTransaction, Optional ByVal CommandTimeout As Integer = 30) As Object
+            Return Run(CommandText, Connection, Transaction, CommandTimeout, Function(Command) Command.ExecuteScalar())
         End Function
 
         ' The caller's command, with its parameters, run on a connection for ConnectionString.

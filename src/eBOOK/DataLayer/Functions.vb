@@ -125,6 +125,10 @@ Namespace eBOOK.DataLayer
                 Value = DBNull.Value
             ElseIf Field.FieldType = FieldType.Numero Then
                 Value = CDec(Value)
+            ElseIf Field.FieldType = FieldType.Fecha Then
+                Value = CDate(Value)
+            ElseIf Field.FieldType = FieldType.SiNo Then
+                Value = CBool(Value)
             Else
                 Value = CStr(Value)
             End If

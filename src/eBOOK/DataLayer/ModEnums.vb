@@ -3,12 +3,15 @@ Namespace eBOOK.DataLayer
     Public Module ModEnums
 
         ''' <summary>
-        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number.
+        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, Fecha as a
+        ''' date, SiNo as a bit.
         ''' </summary>
         Public Enum FieldType
             Texto
             Numero
             Clave
+            Fecha
+            SiNo
         End Enum
 
         ''' <summary>

@@ -363,7 +363,7 @@ Public Class CLS_ScheduleAppointment
                         End With
                         '--->
                         If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                        ls_sqlComplement.Append(String.Format("{0} = {1}", "Id", "ScheduleConfigCode", BookCode))
+                        ls_sqlComplement.Append(String.Format("{0} = '{1}'", "ScheduleConfigCode", BookCode))
                         Dim mi_DataTable As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from {0} where {1} ", ls_TableName, ls_sqlComplement.ToString), ConnectionString)
                         If (mi_DataTable IsNot Nothing) AndAlso (mi_DataTable.Rows.Count > 0) Then
                             MiList_CLS_Schedule = New List(Of CLS_ScheduleAppointmentInfo)
@@ -445,7 +445,7 @@ Public Class CLS_ScheduleAppointment
         '--
         Dim ls_sql As String = String.Format("Select Count(*) From {0} ", ls_TableName)
         '--> Se Adiciona el filtro
-        If ScheduleConfigInfo.IsPublic Then
+        If ScheduleConfigInfo?.IsPublic Then
             ls_sql &= String.Format(" Where StartDate < '{0}' and {1} = '{2}' ", _
                                           Format(ReferenceDate, "yyyyMMdd"), _
                                           "ScheduleConfigCode", _

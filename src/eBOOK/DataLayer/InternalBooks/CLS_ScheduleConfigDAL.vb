@@ -174,6 +174,7 @@ Namespace eBook.DataLayer.InternalBooks
                 If String.IsNullOrEmpty(ConfigurationInfo.Id) Then Throw New Exception(My.Resources.ClsScheduleConfigDAL_IdNOValidoONoSuministrado)
                 If String.IsNullOrEmpty(ConfigurationInfo.Name) Then Throw New Exception(My.Resources.ClsScheduleConfigDAL_NombreNOValidoONoSuministrado)
                 If String.IsNullOrEmpty(ConfigurationInfo.ViewName) Then Throw New Exception(My.Resources.ClsScheduleConfigDAL_NombreDeLaVistaNOValidaONoSuministrada)
+                ConfigurationIsValid = True
             Catch Ex As Exception
                 ' The exception is shown to the user and not rethrown. Callers only see the return
                 ' value.

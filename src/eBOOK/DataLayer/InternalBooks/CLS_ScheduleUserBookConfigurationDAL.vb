@@ -14,8 +14,7 @@ Namespace eBook.DataLayer.InternalBooks
     ''' <remarks></remarks>
     Public Class CLS_ScheduleUserBookConfigurationDAL
         ''' <summary>
-        ''' The queries in this class resolve the book through Known_Books.iScheduleUserConfig, not
-        ''' through this constant.
+        ''' The queries in this class resolve the book through this constant.
         ''' </summary>
         Public Const BookName As String = "iScheduleUserConfig"
 
@@ -37,7 +36,7 @@ Namespace eBook.DataLayer.InternalBooks
                 Dim clsMaestra As New DataLayer.CLS_MAESTRA
                 ' The table name is looked up from the book rather than written here, so the query
                 ' follows whatever header table the book maps to.
-                Dim Btable = clsMaestra.GetHeaderTableName(Known_Books.iScheduleUserConfig)
+                Dim Btable = clsMaestra.GetHeaderTableName(BookName)
 
                 ' SELECT * brings every column. Each Known_Fields column read below must exist, or
                 ' indexing the row throws and the whole load returns Nothing.
@@ -173,7 +172,7 @@ Namespace eBook.DataLayer.InternalBooks
                 FieldsValues.Add(New CLS_FieldValues(Known_Fields.ActiveViewType, scheduleConfig.ActiveViewType, ModEnums.FieldType.Numero))
 
                 ' The id returned by InsertinBook is passed straight back to the caller.
-                Return Functions.InsertinBook(Known_Books.iScheduleUserConfig, FieldsValues, Nothing, CONFIG.CONN_STRING_BOOK)
+                Return Functions.InsertinBook(BookName, FieldsValues, Nothing, CONFIG.CONN_STRING_BOOK)
 
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
@@ -224,7 +223,7 @@ Namespace eBook.DataLayer.InternalBooks
 
             FieldsValues.Add(New CLS_FieldValues(Known_Fields.Group_Type, scheduleConfig.GroupType, ModEnums.FieldType.Numero))
             FieldsValues.Add(New CLS_FieldValues(Known_Fields.ActiveViewType, scheduleConfig.ActiveViewType, ModEnums.FieldType.Numero))
-            Return Functions.UpdateinBook(Known_Books.iScheduleUserConfig, FieldsValues, Nothing, 1, CONFIG.CONN_STRING_BOOK)
+            Return Functions.UpdateinBook(BookName, FieldsValues, Nothing, 1, CONFIG.CONN_STRING_BOOK)
 
         End Function
 

@@ -44,7 +44,7 @@ Public Class CLS_Sender_DAL
     ''' Obtiene una entidad a partir de la llave primaría
     ''' </summary>
     ''' <param name="Id">Llave primaria</param>
-    Public Function GetEntityObject(ByVal Id As Integer) As EntityObjects.InternalBooks.CLS_ProcesoModulo_Info
+    Public Function GetEntityObject(ByVal Id As Integer) As EntityObjects.InternalBooks.CLS_Sender_Info
         Try
             Dim oDAL_CLS_MAESTRA As New CLS_MAESTRA() With {.ConnectionString = ConnectionString}
             ' The table name is looked up for this book through CLS_MAESTRA, using this instance's
@@ -75,12 +75,12 @@ Public Class CLS_Sender_DAL
     ''' </summary>
     ''' <param name="Id">Llave primaria</param>
     ''' <param name="ConnectionString">Cadena de conexión</param>
-    Public Function GetEntityObject(ByVal Id As Integer, ByVal ConnectionString As String) As EntityObjects.InternalBooks.CLS_ProcesoModulo_Info
+    Public Function GetEntityObject(ByVal Id As Integer, ByVal ConnectionString As String) As EntityObjects.InternalBooks.CLS_Sender_Info
         Try
             ' When the connection flag is not Si, the method returns Nothing without querying. A
             ' caller cannot tell this apart from "no row found".
             If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.Si) Then
-                Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM Procesos_Ejecucion_Detalle WHERE ProcesoModulo_Id={0}", Id), ConnectionString)
+                Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM Remitentes_Lote WHERE Id={0}", Id), ConnectionString)
                 If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                     Return GetEntityObjectfromDataRow(dt.Rows(0))
                 Else
@@ -163,7 +163,7 @@ Public Class CLS_Sender_DAL
         Try
             If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.Si) Then
                 If Not String.IsNullOrWhiteSpace(Code) Then
-                    Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE Code = '{1}'", BookName, SqlText(Code)), ConnectionString)
+                    Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE Code = '{1}'", "Remitentes_Lote", SqlText(Code)), ConnectionString)
 
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         Return Integer.Parse(dt.Rows(0)("Id").ToString())
@@ -189,7 +189,7 @@ Public Class CLS_Sender_DAL
                 If Not String.IsNullOrWhiteSpace(Code) Then
                     ' Transact must not be Nothing. The query runs on the transaction's own
                     ' connection so it sees uncommitted work of that transaction.
-                    Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE Code = '{1}'", BookName, SqlText(Code)), Transact.Connection, Transact)
+                    Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE Code = '{1}'", "Remitentes_Lote", SqlText(Code)), Transact.Connection, Transact)
 
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         Return Integer.Parse(dt.Rows(0)("Id").ToString())
@@ -207,19 +207,19 @@ Public Class CLS_Sender_DAL
     ''' Obtiene el objeto entidad a partir de una varible DataRow 
     ''' </summary>
     ''' <param name="dr">DataRow</param>
-    Private Function GetEntityObjectfromDataRow(ByVal dr As DataRow) As EntityObjects.InternalBooks.CLS_ProcesoModulo_Info
+    Private Function GetEntityObjectfromDataRow(ByVal dr As DataRow) As EntityObjects.InternalBooks.CLS_Sender_Info
         Try
             ' A Nothing row maps to Nothing instead of an empty entity.
             If dr Is Nothing Then Return Nothing
 
-            Dim oC_EntityObject As New EntityObjects.InternalBooks.CLS_ProcesoModulo_Info
+            Dim oC_EntityObject As New EntityObjects.InternalBooks.CLS_Sender_Info
 
             With oC_EntityObject
                 ' A DBNull column leaves the property at its default. A column missing from the
                 ' row throws ArgumentException, which is rewrapped below.
                 If Not IsDBNull(dr("Id")) Then .Id = dr("Id")
                 If Not IsDBNull(dr("Code")) Then .Code = dr("Code")
-                If Not IsDBNull(dr("Email")) Then .Name = dr("Email")
+                If Not IsDBNull(dr("Email")) Then .Email = dr("Email")
                 If Not IsDBNull(dr("Description")) Then .Description = dr("Description")
             End With
 
@@ -282,7 +282,7 @@ Public Class CLS_Sender_DAL
                 sbQuery.AppendLine("")
                 sbQuery.AppendLine("")
 
-                Return DataAccess.SqlHelper.ExecuteNonQuery(sbQuery.ToString(), ConnectionString)
+                Return DataAccess.SqlHelper.ExecuteScalar(sbQuery.ToString(), ConnectionString)
 
             End If
 
@@ -320,7 +320,7 @@ Public Class CLS_Sender_DAL
 
                 ' The statement runs inside the caller's transaction. Commit or rollback is left
                 ' to whoever owns Transact.
-                Return DataAccess.SqlHelper.ExecuteNonQuery(sbQuery.ToString(), Transact.Connection, Transact, 0)
+                Return DataAccess.SqlHelper.ExecuteScalar(sbQuery.ToString(), Transact.Connection, Transact, 0)
 
             End If
 

@@ -377,7 +377,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim cadenaOperador = String.Empty
 
             'Query para saber si existe o no el Trigger.
-            Dim QueryTrigger = SqlHelper.ExecuteDatatable("SELECT OBJECT_NAME(OBJECT_ID) AS NAME FROM sys.triggers where SUBSTRING(OBJECT_NAME(OBJECT_ID),1,4)='Cnx_'", CONFIG.CONN_STRING_BOOK).Select("Name='" & TriggersSQLInfo.Name & "' and ISNULL(id_objeto,'')='" & TableHeaderName & "'")
+            Dim QueryTrigger = SqlHelper.ExecuteDatatable("SELECT OBJECT_NAME(OBJECT_ID) AS NAME, OBJECT_NAME(parent_id) AS id_objeto FROM sys.triggers where SUBSTRING(OBJECT_NAME(OBJECT_ID),1,4)='Cnx_'", CONFIG.CONN_STRING_BOOK).Select("Name='" & TriggersSQLInfo.Name & "' and ISNULL(id_objeto,'')='" & TableHeaderName & "'")
             If QueryTrigger IsNot Nothing AndAlso QueryTrigger.Length > 0 Then
                 cadenaOperador = String.Format("ALTER TRIGGER [dbo].[{0}]", TriggersSQLInfo.Name.Trim.ToUpper.Replace("]", "]]"))
             Else
@@ -385,11 +385,9 @@ Public Class CLS_TriggersSQL_DAL
 
             End If
 
-            Dim Query = New StringBuilder("USE [LORVAVEX_Minetra_2023]")
+            Dim Query = New StringBuilder()
             Query.AppendLine()
             Query.AppendLine($"--HORA EJECUCION: {Now}")
-            Query.AppendLine("IF EXISTS (SELECT * FROM sys.objects WHERE type = 'TR') ")
-            Query.AppendLine("BEGIN")
             Query.AppendLine(cadenaOperador)
             Query.AppendLine("ON " & TableHeaderName & " AFTER ")
 

@@ -269,8 +269,8 @@ Public Class CLS_eControlLayout_DAL
   End Function
 
   ''' <summary>
-  ''' Builds the field list for insert and update. Id and Login are not included. FormName,
-  ''' LayoutName and ExtraKey are marked FieldType.Clave.
+  ''' Builds the field list for insert and update. Id is not included; Login is the session
+  ''' user's. FormName, LayoutName and ExtraKey are marked FieldType.Clave.
   ''' </summary>
   Private Function MapDBRow(ByVal EntityObject As CLS_eControlLayout_Info) As List(Of CLS_FieldValues)
     Try
@@ -287,6 +287,7 @@ Public Class CLS_eControlLayout_DAL
         values.Add(New CLS_FieldValues(CLS_eControlLayout_Info.EnumFields.LayoutXml.ToString, .LayoutXml, FieldType.Texto))
         ' The boolean is sent as the text "1" or "0".
         values.Add(New CLS_FieldValues(CLS_eControlLayout_Info.EnumFields.IsDefault.ToString, If(.IsDefault, "1", "0"), FieldType.SiNo))
+        values.Add(New CLS_FieldValues(Definitions.StandardFields.Login.ToString, [GLOBAL].gUsuario?.Login, FieldType.Texto))
       End With
 
       Return values

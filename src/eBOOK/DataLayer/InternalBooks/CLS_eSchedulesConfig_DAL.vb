@@ -420,8 +420,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End With
 
                 Dim SqlQuery As New Text.StringBuilder
-                SqlQuery.AppendFormat("Select {1} From [{0}] " &
-                                      "Group By {2} " &
+                SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
                                         SelectList.ToString,
@@ -461,8 +460,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End With
 
                 Dim SqlQuery As New Text.StringBuilder
-                SqlQuery.AppendFormat("Select {1} From [{0}] " &
-                                      "Group By {2} " &
+                SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
                                         SelectList.ToString,
@@ -506,8 +504,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End With
 
                 Dim SqlQuery As New Text.StringBuilder
-                SqlQuery.AppendFormat("Select {1} From [{0}] Where 1=1{2} " &
-                                      "Group By {3} " &
+                SqlQuery.AppendFormat("Select Distinct {1} From [{0}] Where 1=1{2} " &
                                       "Order By 1",
                                         HTN,
                                         SelectList.ToString,
@@ -551,8 +548,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 End With
 
                 Dim SqlQuery As New Text.StringBuilder
-                SqlQuery.AppendFormat("Select {1} From [{0}] " &
-                                      "Group By {2} " &
+                SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
                                         SelectList.ToString,

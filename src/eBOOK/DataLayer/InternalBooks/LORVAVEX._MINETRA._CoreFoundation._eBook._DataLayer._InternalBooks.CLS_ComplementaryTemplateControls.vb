@@ -93,8 +93,8 @@ Public Class CLS_ComplementaryTemplateControls
 
                 ' ToString turns DBNull into an empty string, so Name and Caption are never
                 ' Nothing after loading.
-                .Name = Row("ctl").ToString.Trim
-                .Caption = Row("Caption").ToString.Trim
+                .Name = Row("c_nom").ToString.Trim
+                .Caption = Row("c_cap").ToString.Trim
 
                 If Not IsDBNull(Row("coordX")) Then
                     .CoordX = Row("coordX")
@@ -314,11 +314,10 @@ Public Class CLS_ComplementaryTemplateControls
                             ' ExecuteScalar semantics its single cell is the value returned: the
                             ' number of header rows with Id = |Id| before the update.
                             strQuery = "SELECT COUNT(*) FROM " & strHeaderTableName & " WHERE Id = " & Math.Abs(.Id) & ";"
-                            ' The WHERE clause uses Math.Abs(Id), but SET Id and the rewritten
-                            ' detail rows use Id as given. With Id = -12 the UPDATE and DELETE
-                            ' target row 12, while -12 is written into Id and into the new detail
-                            ' rows.
-                            strQuery &= "UPDATE " & strHeaderTableName & " SET fCrea=GETDATE(),uCrea='" & Funciones.sqlEscape(FcrUsuario) & "',Id=" & .Id _
+                            ' The WHERE clause uses Math.Abs(Id), but the rewritten detail rows
+                            ' use Id as given. With Id = -12 the UPDATE and DELETE target row 12,
+                            ' while -12 is written into the new detail rows.
+                            strQuery &= "UPDATE " & strHeaderTableName & " SET fCrea=GETDATE(),uCrea='" & Funciones.sqlEscape(FcrUsuario) & "'" _
                                      & ",c_nom='" & Funciones.sqlEscape(.Name) & "',c_cap='" & Funciones.sqlEscape(.Caption) & "',type=" & CInt(.ControlType) & ",coordX=" & CInt(.CoordX) & ",coordY=" & CInt(.CoordY) & ",Plantilla_id=" & .TemplateId & ",sheets=" & CInt(.PageIndex) _
                                      & ",sizeY=" & CInt(.Height) & ",sizeX=" & CInt(.Width) & ",SourceType=" & CInt(.SourceType) & ",Taborder=" & .TabIndex & ",SourceId=" & .SourceId & " WHERE Id = " & Math.Abs(.Id) & " "
 

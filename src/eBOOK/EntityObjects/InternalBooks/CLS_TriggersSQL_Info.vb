@@ -1,0 +1,20 @@
+Namespace eBook.EntityObjects.InternalBooks
+
+    ''' <summary>
+    ''' A registered SQL trigger (book iTriggersSQL); the IsTrigger* flags are 1 for the actions it fires on.
+    ''' </summary>
+    Public Class CLS_TriggersSQL_Info
+
+        Public Property Id As Integer
+        Public Property Name As String = String.Empty
+        Public Property Description As String = String.Empty
+        Public Property Code As String = String.Empty
+        Public Property TriggerScript As String = String.Empty
+        Public Property BookNameTrigger As String = String.Empty
+        Public Property IsTriggerInserted As Integer
+        Public Property IsTriggerUpdated As Integer
+        Public Property IsTriggerDeleted As Integer
+
+    End Class
+
+End Namespace
