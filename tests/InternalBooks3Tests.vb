@@ -51,6 +51,7 @@ Public Class InternalBooks3Tests
         Assert.Equal(Activity.Id, Found.Single().Id)
         Assert.Equal(New Date(2026, 3, 9), Found.Single().ReprogDate)
         Assert.Null(Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "nobody"}))
+        Assert.Equal(1, Agenda.GetExpiredActivitiesNumber(Nothing, "ana", New Date(2026, 3, 3)))
         Assert.Throws(Of Exception)(Function() Agenda.FindBy(Nothing))
     End Sub
 
