@@ -288,3 +288,11 @@ CREATE TABLE Encabezado.DestinatariosNotificacion (
     fecha_modificacion DATETIME NULL,
     Borrado BIT NOT NULL DEFAULT 0
 );
+
+-- Internal books part 3 (issue 16): batch senders (CLS_Sender_DAL).
+IF OBJECT_ID('Remitentes_Lote', 'U') IS NULL
+CREATE TABLE Remitentes_Lote (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Code VARCHAR(50) NULL, Email VARCHAR(200) NULL, [Description] VARCHAR(500) NULL,
+    Creado_Nombre VARCHAR(50) NULL, Modificado_Nombre VARCHAR(50) NULL
+);

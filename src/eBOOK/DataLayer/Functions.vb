@@ -171,6 +171,8 @@ Namespace eBOOK.DataLayer
                 Value = CDec(Value)
             ElseIf Field.FieldType = FieldType.Fecha Then
                 Value = CDate(Value)
+            ElseIf Field.FieldType = FieldType.SiNo Then
+                Value = CBool(Value)
             Else
                 Value = CStr(Value)
             End If

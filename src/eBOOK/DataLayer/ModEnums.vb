@@ -3,7 +3,8 @@ Namespace eBOOK.DataLayer
     Public Module ModEnums
 
         ''' <summary>
-        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, SiNo as True or False, Fecha as a date.
+        ''' How the book layer sends a field: Texto and Clave as text, Numero as a number, Fecha as a
+        ''' date, SiNo as a bit.
         ''' </summary>
         Public Enum FieldType
             Texto
