@@ -111,15 +111,15 @@ Public Class CLS_CONF_DOC
                ")" & _
                "VALUES(" & _
                     CStr(Me.Tipo_Doc) & _
-                    "," & ModFunciones.sqlEscape(Me.Desc_Doc) & _
-                    "," & ModFunciones.sqlEscape(Me.Ult_Pasw) & _
+                    ",'" & ModFunciones.sqlEscape(Me.Desc_Doc) & "'" & _
+                    ",'" & ModFunciones.sqlEscape(Me.Ult_Pasw) & "'" & _
                     "," & Me.Alto_Pnlenc & _
-                    "," & ModFunciones.sqlEscape(Me.Reporte) & _
+                    ",'" & ModFunciones.sqlEscape(Me.Reporte) & "'" & _
                     "," & Me.PlantillaPadre & _
                     "," & Me.Cve_Bloq & _
-                    "," & CStr(Me.Estatus) & _
+                    ",'" & CStr(Me.Estatus) & "'" & _
                     "," & Me.Common_Template & _
-                    "," & ModFunciones.sqlEscape(Me.Version) & _
+                    ",'" & ModFunciones.sqlEscape(Me.Version) & "'" & _
              ")"
     End Function
 
@@ -131,7 +131,7 @@ Public Class CLS_CONF_DOC
 
     'Inserta el registro de CLS_CONF_DOC
     Public Overridable Function Insert(ByVal ConnString As String) As Integer
-        Return SqlHelper.ExecuteScalar(String.Format("{0}; SELECT last_insert_id();", GetInsertScript()), ConnString)
+        Return SqlHelper.ExecuteScalar(String.Format("{0}; SELECT SCOPE_IDENTITY();", GetInsertScript()), ConnString)
     End Function
 
     'Actualiza el registro de CLS_CONF_DOC
@@ -147,15 +147,15 @@ Public Class CLS_CONF_DOC
         Return SqlHelper.ExecuteScalar("UPDATE CONF_DOC" & _
                 " SET " & _
                       "TIPO_DOC = " & CStr(Me.Tipo_Doc) & _
-                      ",DESC_DOC = " & ModFunciones.sqlEscape(Me.Desc_Doc) & _
-                      ",ULT_PASW = " & ModFunciones.sqlEscape(Me.Ult_Pasw) & _
+                      ",DESC_DOC = '" & ModFunciones.sqlEscape(Me.Desc_Doc) & "'" & _
+                      ",ULT_PASW = '" & ModFunciones.sqlEscape(Me.Ult_Pasw) & "'" & _
                       ",ALTO_PNLENC = " & Me.Alto_Pnlenc & _
-                      ",REPORTE = " & ModFunciones.sqlEscape(Me.Reporte) & _
+                      ",REPORTE = '" & ModFunciones.sqlEscape(Me.Reporte) & "'" & _
                       ",PLANTILLA_PADRE = " & Me.PlantillaPadre & _
                       ",CVE_BLOQ = " & Me.Cve_Bloq & _
-                      ",ESTATUS = " & CStr(Me.Estatus) & _
+                      ",ESTATUS = '" & CStr(Me.Estatus) & "'" & _
                       ",COMMON_TEMPLATE = " & Me.Common_Template & _
-                      ",VERSION = " & ModFunciones.sqlEscape(Me.Version) & _
+                      ",VERSION = '" & ModFunciones.sqlEscape(Me.Version) & "'" & _
                 " WHERE " & _
                       "CVE_DOC = " & Me.m_cve_doc & "", ConnString)
     End Function
@@ -338,9 +338,9 @@ Public Class CLS_CONF_DOC
                 End If
                 If String.Compare(Template.Version, TB.Version, True) <> 0 Then
                     If strWhere.Trim() = String.Empty Then
-                        strWhere &= String.Format(" VERSION = {0}", ModFunciones.sqlEscape(Template.Version))
+                        strWhere &= String.Format(" VERSION = '{0}'", ModFunciones.sqlEscape(Template.Version))
                     Else
-                        strWhere &= String.Format(" AND VERSION = {0}", ModFunciones.sqlEscape(Template.Version))
+                        strWhere &= String.Format(" AND VERSION = '{0}'", ModFunciones.sqlEscape(Template.Version))
                     End If
                 End If
 
@@ -480,9 +480,9 @@ Public Class CLS_CONF_DOC
                 End If
                 If String.Compare(Template.Version, TB.Version, True) <> 0 Then
                     If strWhere.Trim() = String.Empty Then
-                        strWhere &= String.Format(" VERSION = {0}", ModFunciones.sqlEscape(Template.Version))
+                        strWhere &= String.Format(" VERSION = '{0}'", ModFunciones.sqlEscape(Template.Version))
                     Else
-                        strWhere &= String.Format(" AND VERSION = {0}", ModFunciones.sqlEscape(Template.Version))
+                        strWhere &= String.Format(" AND VERSION = '{0}'", ModFunciones.sqlEscape(Template.Version))
                     End If
                 End If
                 ' This prefix is always added here, because the ESTATUS condition makes strWhere

@@ -141,25 +141,25 @@ Namespace eBOOK.DataLayer
                             ' The first criterion added opens the WHERE clause and each later one
                             ' is joined with AND, so a row must match every criterion.
                             If sql.Trim = String.Empty Then
-                                sql = sql & " WHERE Col_Descri = " & sqlEscape(.Col_Descri.Trim) & ""
+                                sql = sql & " WHERE Col_Descri = '" & sqlEscape(.Col_Descri.Trim) & "'"
                             Else
-                                sql = sql & " AND    Col_Descri = " & sqlEscape(.Col_Descri.Trim) & ""
+                                sql = sql & " AND    Col_Descri = '" & sqlEscape(.Col_Descri.Trim) & "'"
                             End If
                         End If
 
                         If .Columna.Trim.ToUpper <> Cfg.Columna.Trim.ToUpper Then
                             If sql.Trim = String.Empty Then
-                                sql = sql & " WHERE Columna = " & sqlEscape(.Columna.Trim) & ""
+                                sql = sql & " WHERE Columna = '" & sqlEscape(.Columna.Trim) & "'"
                             Else
-                                sql = sql & " AND    Columna = " & sqlEscape(.Columna.Trim) & ""
+                                sql = sql & " AND    Columna = '" & sqlEscape(.Columna.Trim) & "'"
                             End If
                         End If
 
                         If .Estatus.Trim.ToUpper <> Cfg.Estatus.Trim.ToUpper Then
                             If sql.Trim = String.Empty Then
-                                sql = sql & " WHERE Estatus = " & sqlEscape(.Estatus.Trim) & ""
+                                sql = sql & " WHERE Estatus = '" & sqlEscape(.Estatus.Trim) & "'"
                             Else
-                                sql = sql & " AND    Estatus = " & sqlEscape(.Estatus.Trim) & ""
+                                sql = sql & " AND    Estatus = '" & sqlEscape(.Estatus.Trim) & "'"
                             End If
                         End If
 
@@ -189,16 +189,13 @@ Namespace eBOOK.DataLayer
 
                         If .Tipo.Trim.ToUpper <> Cfg.Tipo.Trim.ToUpper Then
                             If sql.Trim = String.Empty Then
-                                sql = sql & " WHERE Tipo = " & sqlEscape(.Tipo.Trim) & ""
+                                sql = sql & " WHERE Tipo = '" & sqlEscape(.Tipo.Trim) & "'"
                             Else
-                                sql = sql & " AND    Tipo = " & sqlEscape(.Tipo.Trim) & ""
+                                sql = sql & " AND    Tipo = '" & sqlEscape(.Tipo.Trim) & "'"
                             End If
                         End If
 
 
-                        If sql.Trim <> String.Empty Then
-                            sql = "SELECT * FROM CONF_NIVEL " & sql
-                        End If
 
                         ' Results are always ordered by Tablero, then Orden.
                         dt = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(

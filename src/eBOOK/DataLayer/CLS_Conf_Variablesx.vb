@@ -69,7 +69,7 @@ Public Class CLS_Conf_Variablesx
         Try
             ' The values are positional, so their order must match the table's column order, with
             ' Id left for the identity. The trailing select returns the new identity as an int.
-            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("insert into Conf_Variables values (" & Funciones.sqlEscape(Variable) & "," & Funciones.sqlEscape(Descripcion) & "," & Funciones.sqlEscape(Tipo_Dato) & "," & Funciones.sqlEscape(TablaDato) & "," & Funciones.sqlEscape(Campo) & "," & Funciones.sqlEscape(Comparativo) & "," & Funciones.sqlEscape(DefValue) & "," & Id_Conf & "," & HelpId & "," & EnvironmentVariable & "); select cast(@@identity as int); ", CONFIG.SystemConnectionString), Integer)
+            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("insert into Conf_Variables values ('" & Funciones.sqlEscape(Variable) & "','" & Funciones.sqlEscape(Descripcion) & "','" & Funciones.sqlEscape(Tipo_Dato) & "','" & Funciones.sqlEscape(TablaDato) & "','" & Funciones.sqlEscape(Campo) & "','" & Funciones.sqlEscape(Comparativo) & "','" & Funciones.sqlEscape(DefValue) & "'," & Id_Conf & "," & HelpId & "," & EnvironmentVariable & "); select cast(@@identity as int); ", CONFIG.SystemConnectionString), Integer)
         Catch ex As Exception
             Console.WriteLine("Error en Insert class CLS_Conf_Variables: " & ex.Message)
             Throw ex
@@ -78,7 +78,7 @@ Public Class CLS_Conf_Variablesx
 
     Public Function Update() As Integer
         Try
-            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("update Conf_Variables set Variable = " & Funciones.sqlEscape(Variable) & ", Descripcion = " & Funciones.sqlEscape(Descripcion) & ", Tipo_Dato = " & Funciones.sqlEscape(Tipo_Dato) & ", TablaDato = " & Funciones.sqlEscape(TablaDato) & ", Campo = " & Funciones.sqlEscape(Campo) & ", Comparativo = " & Funciones.sqlEscape(Comparativo) & ", DefValue = " & Funciones.sqlEscape(DefValue) & ", Id_Conf = " & Id_Conf & ", HelpId = " & HelpId & ", Tag = " & EnvironmentVariable & " where Id = " & Id, CONFIG.SystemConnectionString), Integer)
+            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("update Conf_Variables set Variable = '" & Funciones.sqlEscape(Variable) & "', Descripcion = '" & Funciones.sqlEscape(Descripcion) & "', Tipo_Dato = '" & Funciones.sqlEscape(Tipo_Dato) & "', TablaDato = '" & Funciones.sqlEscape(TablaDato) & "', Campo = '" & Funciones.sqlEscape(Campo) & "', Comparativo = '" & Funciones.sqlEscape(Comparativo) & "', DefValue = '" & Funciones.sqlEscape(DefValue) & "', Id_Conf = " & Id_Conf & ", HelpId = " & HelpId & ", Tag = " & EnvironmentVariable & " where Id = " & Id, CONFIG.SystemConnectionString), Integer)
         Catch ex As Exception
             Console.WriteLine("Error en Update class CLS_Conf_Variables: " & ex.Message)
         End Try

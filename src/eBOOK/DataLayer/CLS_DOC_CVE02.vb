@@ -108,7 +108,7 @@ Namespace eBOOK.DataLayer
                         & "CAMPO = '" & ModFunciones.sqlEscape(.FieldName) & "', " _
                         & "CAMPO_DEP = '" & ModFunciones.sqlEscape(.ParentField) & "', " _
                         & "CONDICION = '" & ModFunciones.sqlEscape(.FilterField) & "', " _
-                        & "CVE_PLANT = '" & .TemplateId & "', " _
+                        & "PLANTILLA = '" & .TemplateId & "', " _
                         & "BINDING_FIELD = '" & ModFunciones.sqlEscape(.BindingField) & "', " _
                         & "KEY_FIELD = '" & IIf(.IsKeyField, "Y", "N") & "', " _
                         & "BINDING_TABLE = '" & .BindingTable & "', " _
@@ -187,7 +187,7 @@ Namespace eBOOK.DataLayer
                         & "CAMPO = '" & ModFunciones.sqlEscape(.FieldName) & "', " _
                         & "CAMPO_DEP = '" & ModFunciones.sqlEscape(.ParentField) & "', " _
                         & "CONDICION = '" & ModFunciones.sqlEscape(.FilterField) & "', " _
-                        & "CVE_PLANT = '" & .TemplateId & "', " _
+                        & "PLANTILLA = '" & .TemplateId & "', " _
                         & "BINDING_FIELD = '" & ModFunciones.sqlEscape(.BindingField) & "', " _
                         & "KEY_FIELD = '" & IIf(.IsKeyField, "Y", "N") & "', " _
                         & "BINDING_TABLE = '" & .BindingTable & "', " _
@@ -214,7 +214,7 @@ Namespace eBOOK.DataLayer
                         & "and SECCION = '" & .SectionType & "' " _
                         & "and CAMPO = '" & ModFunciones.sqlEscape(.FieldName) & "'" _
                         & " and " _
-                        & "(TO_CHAR(cve_status) <> '1' OR TO_CHAR(cve_status) IS NULL)" _
+                        & "(cve_status <> '1' OR cve_status IS NULL)" _
                         & ";" _
                         & "update CVE02 set DESCRIP = '" & ModFunciones.sqlEscape(.Description) & "', " _
                         & "MANDATORY = " & IIf(.IsMandatory, 1, 0) & ", " _
@@ -241,7 +241,7 @@ Namespace eBOOK.DataLayer
                         & "and SECCION = '" & .SectionType & "' " _
                         & "and CAMPO = '" & ModFunciones.sqlEscape(.FieldName) & "'" _
                         & " and " _
-                        & "(TO_CHAR(cve_status) = '1'))" _
+                        & "(cve_status = '1'))" _
                         & ";"
 
                 End With
@@ -256,7 +256,7 @@ Namespace eBOOK.DataLayer
 
         Public Function Update(ByVal FieldInfo As CLS_TemplateFieldInfo) As Integer
             Try
-                Return SqlHelper.ExecuteScalar(Me.GetUpdateScript(FieldInfo) & ";End;", Me.ConnectionString)
+                Return SqlHelper.ExecuteScalar(Me.GetUpdateScript(FieldInfo), Me.ConnectionString)
             Catch ex As Exception
                 Dim sMsg = String.Format("[Update] Imposible actualizar el elemento. {0}", ex.Message)
                 Console.WriteLine(sMsg)
@@ -419,9 +419,9 @@ Namespace eBOOK.DataLayer
 
                     If (String.Compare(Clave.FilterField, oDefault.FilterField, True) <> 0) Then
                         If (sFilterString.Trim = String.Empty) Then
-                            sFilterString &= String.Format("FILTER_FIELD like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
+                            sFilterString &= String.Format("CONDICION like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
                         Else
-                            sFilterString &= String.Format(" and FILTER_FIELD like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
+                            sFilterString &= String.Format(" and CONDICION like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
                         End If
                     End If
 
@@ -629,9 +629,9 @@ Namespace eBOOK.DataLayer
 
                     If (String.Compare(Clave.FilterField, oDefault.FilterField, True) <> 0) Then
                         If (sFilterString.Trim = String.Empty) Then
-                            sFilterString &= String.Format("FILTER_FIELD like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
+                            sFilterString &= String.Format("CONDICION like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
                         Else
-                            sFilterString &= String.Format(" and FILTER_FIELD like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
+                            sFilterString &= String.Format(" and CONDICION like '%{0}%'", ModFunciones.sqlEscape(Clave.FilterField))
                         End If
                     End If
 

@@ -24,7 +24,7 @@ Public Class CLS_HELP
                     End If
                 End If
                 If CInt(SqlHelper.ExecuteScalar("Select Count ('" & .Field1 & "') as cnt from " & .TableName & _
-                                           "  where  " & .Field1 & " = " & Funciones.sqlEscape(sOption) & " " & IIf(sFilter.Trim <> String.Empty, "and " & sFilter, String.Empty) & " ", ConnectionString)) = 1 Then
+                                           "  where  " & .Field1 & " = '" & Funciones.sqlEscape(sOption) & "' " & IIf(sFilter.Trim <> String.Empty, "and " & sFilter, String.Empty) & " ", ConnectionString)) = 1 Then
                     Return True
                 Else
                     Return False
@@ -254,7 +254,7 @@ Public Class CLS_HELP
                     instruction &= " and Header1 = '" & Replace(.Header1, "'", "''") & "'"
                 End If
                 If .Status <> defaultTab.Status Then
-                    instruction &= " and Status = '" & IIf(.Status = CLS_TabEstInfo.eStatus.Active, "1", "0") & "'"
+                    instruction &= " and Status = '" & IIf(.Status = CLS_TabEstInfo.eStatus.Activo, "1", "0") & "'"
                 End If
                 If .Id <> defaultTab.Id Then
                     instruction &= " and Id = " & .Id

@@ -27,7 +27,7 @@ Public Class CLS_NOTAS
         Try
             ' Returns -1 on any exception, otherwise the scalar the statement yields. Single
             ' quotes in TabName are doubled so the name stays inside its SQL string literal.
-            Return (SqlHelper.ExecuteScalar("INSERT INTO CON_NOTAS (TabName, Num_Doc, Nota) VALUES ('" & Replace(_TabName, "'", "''") & "'," & Num_doc & ", " & sqlEscape(_Nota) & ")", CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("INSERT INTO CON_NOTAS (TabName, Num_Doc, Nota) VALUES ('" & Replace(_TabName, "'", "''") & "'," & Num_doc & ", '" & sqlEscape(_Nota) & "')", CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al insertar el documento: " + ex.TargetSite.Name + CHR(13) + ex.Message)
             Return -1
@@ -36,7 +36,7 @@ Public Class CLS_NOTAS
 
     Public Function Update() As Integer
         Try
-            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS SET Nota = " & sqlEscape(_Nota) & " WHERE TabName ='" & Replace(_TabName, "'", "''") & "' and Num_doc=" & Num_doc, CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS SET Nota = '" & sqlEscape(_Nota) & "' WHERE TabName ='" & Replace(_TabName, "'", "''") & "' and Num_doc=" & Num_doc, CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al actualizar el documento: " + ex.TargetSite.Name + CHR(13) + ex.Message)
             Return -1

@@ -30,7 +30,7 @@ Public Class CLS_NOTAS_CAMPO
 
     Public Function Insert() As Integer
         Try
-            Return (SqlHelper.ExecuteScalar("INSERT INTO CON_NOTAS_CAMPO (CVE_BLOQ, Num_Doc, Campo, Tipo_Sec, Renglon, Nota) VALUES (" & _Cve_Bloq & "," & Num_Doc & ", " & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Campo) & ", " & Tipo_sec & "," & _Renglon & ", " & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & ")", CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("INSERT INTO CON_NOTAS_CAMPO (CVE_BLOQ, Num_Doc, Campo, Tipo_Sec, Renglon, Nota) VALUES (" & _Cve_Bloq & "," & Num_Doc & ", '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Campo) & "', '" & Tipo_sec & "'," & _Renglon & ", '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & "')", CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al insertar el documento: " + ex.TargetSite.Name & CHR(13) + ex.Message)
             Return -1
@@ -41,7 +41,7 @@ Public Class CLS_NOTAS_CAMPO
         Try
             ' Only Renglon and Nota are written, matched by Id. The other columns keep their
             ' inserted values.
-            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS_CAMPO SET Renglon = " & _Renglon & ", Nota = " & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & " WHERE Id =" & _Id, CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS_CAMPO SET Renglon = " & _Renglon & ", Nota = '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & "' WHERE Id =" & _Id, CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al actualizar el documento: " + ex.TargetSite.Name & CHR(13) + ex.Message)
             Return -1

@@ -21,8 +21,8 @@ Public Class CLS_SESSVARS_DET
         Try
             result = CInt(SqlHelper.ExecuteScalar("INSERT INTO SESSVARS_DET (SESSION_ID, VAR_NAME,VAR_VALUE) VALUES(" &
                                              Session_Id & ", " &
-                                             ModFunciones.sqlEscape(Var_Name) & ", " &
-                                             ModFunciones.sqlEscape(Var_Value) & ")", [GLOBAL].CONFIG.SystemConnectionString))
+                                             "'" & ModFunciones.sqlEscape(Var_Name) & "', '" &
+                                             ModFunciones.sqlEscape(Var_Value) & "')", [GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("CLS_SESSVARS_DET." & ex.TargetSite.Name & " " & ex.Message)
             result = -1
@@ -34,7 +34,7 @@ Public Class CLS_SESSVARS_DET
         Try
             result = CInt(SqlHelper.ExecuteScalar("UPDATE SESSVARS_DET 
                                                 SET 
-                                                VAR_VALUE = " & ModFunciones.sqlEscape(Var_Value) & "
+                                                VAR_VALUE = '" & ModFunciones.sqlEscape(Var_Value) & "'
                                                     Where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("CLS_SESSVARS_DET." & ex.TargetSite.Name & " " & ex.Message)
@@ -91,9 +91,9 @@ Public Class CLS_SESSVARS_DET
                 End If
                 If Variable.Var_Value <> objectBlank.Var_Value Then
                     If filter.Trim = String.Empty Then
-                        filter += " where VAR_VALUE = '" & Replace(Variable.Var_Value, "'", "''") & "%'"
+                        filter += " where VAR_VALUE like '" & Replace(Variable.Var_Value, "'", "''") & "%'"
                     Else
-                        filter += " and VAR_VALUE = '" & Replace(Variable.Var_Value, "'", "''") & "%'"
+                        filter += " and VAR_VALUE like '" & Replace(Variable.Var_Value, "'", "''") & "%'"
                     End If
                 End If
                 If filter.Trim <> String.Empty Then

@@ -48,7 +48,7 @@ Namespace eBOOK.DataLayer
         Public Function Insert() As Integer
             Dim rows As Integer
             Try
-                rows = SqlHelper.ExecuteScalar("Insert into SESSVARS_HDR (Create_Date, Session_Status,Create_User) values(Sysdate, " & Me.Session_Status & "," & sqlEscape(Me.Create_User) & ")", CONFIG.SystemConnectionString)
+                rows = SqlHelper.ExecuteScalar("Insert into SESSVARS_HDR (Create_Date, Session_Status,Create_User) values(GETDATE(), " & Me.Session_Status & ",'" & sqlEscape(Me.Create_User) & "')", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("CLS_SESSVARS_HDR.Insert(): " & ex.TargetSite.Name & " - " & ex.Message)
                 rows = -1
@@ -61,7 +61,7 @@ Namespace eBOOK.DataLayer
             Try
                 ' Create_Date is concatenated as a Date, so its text follows the current culture's
                 ' date format.
-                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & Me.Create_Date & "', Session_Status = " & Me.Session_Status & ",Create_User=" & sqlEscape(Me.Create_User) & " where Session_Id = " & Me.Session_Id & " ", CONFIG.SystemConnectionString)
+                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & Me.Create_Date & "', Session_Status = " & Me.Session_Status & ",Create_User='" & sqlEscape(Me.Create_User) & "' where Session_Id = " & Me.Session_Id & " ", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("CLS_SESSVARS_HDR.Update(): " & ex.TargetSite.Name & " - " & ex.Message)
                 rows = -1
@@ -121,9 +121,9 @@ Namespace eBOOK.DataLayer
                     End If
                     If Not Session.Create_User.Trim.ToUpper = sqlbase.Create_User.Trim.ToUpper Then
                         If sqlwhere.Trim = String.Empty Then
-                            sqlwhere &= " Create_User = " & sqlEscape(Session.Create_User) & " "
+                            sqlwhere &= " Create_User = '" & sqlEscape(Session.Create_User) & "' "
                         Else
-                            sqlwhere &= " and Create_User = " & sqlEscape(Session.Create_User) & " "
+                            sqlwhere &= " and Create_User = '" & sqlEscape(Session.Create_User) & "' "
                         End If
                     End If
                     ' Session_Id 0 and Session_Status 0 equal the defaults, so they cannot be used

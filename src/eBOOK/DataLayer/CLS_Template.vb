@@ -273,9 +273,9 @@ Namespace eBook.DataLayer
                     End If
                     If String.Compare(Template.Version, DTO.Version, True) <> 0 Then
                         If sql.Trim = String.Empty Then
-                            sql += String.Format(" WHERE version = {0}", ModFunciones.sqlEscape(Template.Version))
+                            sql += String.Format(" WHERE version = '{0}'", ModFunciones.sqlEscape(Template.Version))
                         Else
-                            sql += String.Format(" AND version = {0}", ModFunciones.sqlEscape(Template.Version))
+                            sql += String.Format(" AND version = '{0}'", ModFunciones.sqlEscape(Template.Version))
                         End If
                     End If
                     If sql.Trim <> String.Empty Then
@@ -386,9 +386,9 @@ BAD_RETURN:
                     End If
                     If String.Compare(Template.Version, DTO.Version, True) <> 0 Then
                         If sql.Trim = String.Empty Then
-                            sql += String.Format(" WHERE version = {0}", ModFunciones.sqlEscape(Template.Version))
+                            sql += String.Format(" WHERE version = '{0}'", ModFunciones.sqlEscape(Template.Version))
                         Else
-                            sql += String.Format(" AND version = {0}", ModFunciones.sqlEscape(Template.Version))
+                            sql += String.Format(" AND version = '{0}'", ModFunciones.sqlEscape(Template.Version))
                         End If
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> DTO.Ult_Pasw.Trim.ToUpper Then

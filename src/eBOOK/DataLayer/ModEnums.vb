@@ -21,6 +21,14 @@ Namespace eBOOK.DataLayer
             Public Const masterInternalID_8 As String = "masterInternalID_8"
         End Class
 
+        ''' <summary>
+        ''' Tipo_Ayuda of Tb_IDRELACIONAL: 'M' multiple, 'U' unique.
+        ''' </summary>
+        Public Enum HelpType
+            Unique
+            Multiple
+        End Enum
+
     End Module
 
 End Namespace

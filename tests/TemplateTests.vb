@@ -1,0 +1,156 @@
+Imports LORVAVEX.PROCNASA.[GLOBAL]
+
+''' <summary>eBOOK books, templates and documents (EB-11 … EB-55): attachments, templates and their fields, helps, notes, session variables.</summary>
+<Collection("server")>
+Public Class TemplateTests
+    Private ReadOnly Cnn As String = CONFIG.SystemConnectionString
+
+    Public Sub New(fixture As ServerFixture)
+    End Sub
+
+    Private Function Scalar(Sql As String) As Object
+        Return SQLDisconectedSchema.ExecuteScalar(Sql, Cnn)
+    End Function
+
+    <Fact>
+    Public Sub AttachmentsAreStoredReadSearchedAndDeleted()
+        Dim Files As New CLS_FileAttach()
+        Dim Id = Files.Insert(New CLS_FileAttachInfo With {.FileName = "O'Brien.pdf", .FileData = {1, 2, 3}, .ContentType = "application/pdf", .ProgramSec = "INV", .IdSec = 7})
+        Dim Second = Files.Insert(New CLS_FileAttachInfo With {.FileName = "b.txt", .FileData = {9}, .ContentType = "text/plain", .ProgramSec = "INV", .IdSec = 7})
+        Dim Saved = Files.GetFileAttach(Id, True)
+        Assert.Equal({"O'Brien.pdf", "application/pdf", "INV"}, {Saved.FileName, Saved.ContentType, Saved.ProgramSec})
+        Assert.Equal(New Byte() {1, 2, 3}, Saved.FileData)
+        Assert.Equal(3.0F, Saved.FileSize)
+        Assert.Equal(Second, Files.GetFileAttach("INV", 7, False, True).Id)
+        Assert.Equal(New Byte() {9}, Files.GetFileData("INV", 7, True))
+        Assert.Equal(New Byte() {1, 2, 3}, Files.GetFileData(Id))
+
+        Saved.FileData = {4, 5}
+        Files.Update(Saved)
+        Assert.Equal(New Byte() {4, 5}, Files.GetFileData(Id))
+        Assert.Equal(Id, Files.FindBy(New CLS_FileAttachInfo With {.FileName = "O'Brien.pdf", .ProgramSec = "IN"}, False).Single().Id)
+        Assert.Equal(2, Files.SimpleHelpFindBy(New CLS_FileAttachInfo With {.IdSec = 7}).Count)
+        Assert.Contains(Files.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("ID")) = Second)
+
+        Files.Delete(Id)
+        Assert.Null(Files.GetFileAttach(Id, False))
+        Assert.Equal(0, Files.GetFileAttach("NONE", 1, False).Id)
+        Assert.Throws(Of Exception)(Function() Files.FindBy(Nothing, False))
+    End Sub
+
+    <Fact>
+    Public Sub ReportTemplateBytesAreStored()
+        Dim Id = CInt(Scalar("INSERT INTO EF_TempCrystal (filedoc) VALUES (NULL); SELECT SCOPE_IDENTITY()"))
+        Dim Files As New CLS_FileAttach()
+        Files.UpdatedbEf_TempCrystal(Id, {7, 8})
+        Assert.Equal(New Byte() {7, 8}, CType(Scalar("SELECT filedoc FROM EF_TempCrystal WHERE idEF_TempCrystal = " & Id), Byte()))
+        Files.UpdatedbEf_TempCrystal(Id, Nothing)
+        Assert.Equal(New Byte() {7, 8}, CType(Scalar("SELECT filedoc FROM EF_TempCrystal WHERE idEF_TempCrystal = " & Id), Byte()))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateMasterRowsAreSavedSearchedAndCancelled()
+        Dim Template As New CLS_CONF_DOC() With {.Desc_Doc = "Client's invoice", .Reporte = "INV", .Cve_Bloq = 31, .Version = "1.0"}
+        Dim Id = Template.Insert()
+        Template = New CLS_CONF_DOC(Id)
+        Assert.Equal({"Client's invoice", "INV", "1.0"}, {Template.Desc_Doc, Template.Reporte, Template.Version})
+        Assert.Equal("A"c, Template.Estatus)
+        Template.Ult_Pasw = "x'y"
+        Template.Update()
+        Assert.Equal("x'y", New CLS_CONF_DOC("Client's invoice").Ult_Pasw)
+        Assert.Equal(Id, CLS_CONF_DOC.FindBy(New CLS_CONF_DOC() With {.Cve_Bloq = 31, .Version = "1.0"}).Single().Cve_Doc)
+        Assert.Equal("Client's invoice", CLS_CONF_DOC.SimpleHelp_FindBy(New CLS_CONF_DOC() With {.Reporte = "INV"}).Single().Desc_Doc)
+        Assert.Contains(CLS_CONF_DOC.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("CVE_DOC")) = Id)
+
+        Template.DeleteLogic()
+        Assert.Null(CLS_CONF_DOC.FindBy(New CLS_CONF_DOC() With {.Cve_Bloq = 31}))
+        Assert.Equal(Id, CLS_CONF_DOC.FindBy(New CLS_CONF_DOC() With {.Cve_Bloq = 31, .Estatus = "C"c}).Single().Cve_Doc)
+        Template.Delete()
+        Assert.Equal(0, New CLS_CONF_DOC(Id, Cnn).Cve_Doc)
+    End Sub
+
+    <Fact>
+    Public Sub DashboardLevelColumnsAreRead()
+        Scalar("INSERT INTO CONF_NIVEL (IdTablero, Columna, Col_Descri, Tipo, Orden, Tablero, Estatus, Ocultar, ShowPercentage) VALUES (41, 'Total', 'O''Neil total', 'n', 2, 4, 'A', 1, 0), (42, 'Qty', 'Quantity', 'N', 1, 4, 'A', 0, 1)")
+        Dim Level As New CLS_CONF_NIVEL(41)
+        Assert.Equal({"Total", "O'Neil total", "N"}, {Level.Columna, Level.Col_Descri, Level.Tipo})
+        Assert.True(Level.Ocultar)
+        Assert.Equal({42, 41}, CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 4}).Select(Function(l) l.IdTablero))
+        Assert.Equal(41, CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 4, .Col_Descri = "O'Neil total"}).Single().IdTablero)
+        Assert.Throws(Of Exception)(Function() CLS_CONF_NIVEL.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub FilterVariablesAreSavedSearchedAndDeleted()
+        Dim Variable As New CLS_Conf_Variablesx With {.Variable = "@Client", .Descripcion = "Client's code", .Tipo_Dato = "TEXT", .Id_Conf = 5, .EnvironmentVariable = 2}
+        Variable.Id = Variable.Insert()
+        Dim Saved As New CLS_Conf_Variablesx(Variable.Id)
+        Assert.Equal({"@Client", "Client's code", "TEXT"}, {Saved.Variable, Saved.Descripcion, Saved.Tipo_Dato})
+        Assert.Equal(2, Saved.EnvironmentVariable)
+        Saved.DefValue = "A'1"
+        Saved.Update()
+        Assert.Equal("A'1", New CLS_Conf_Variablesx(Variable.Id).DefValue)
+        Assert.Equal(Variable.Id, CLS_Conf_Variablesx.FindBy(New CLS_Conf_Variablesx With {.Id_Conf = 5, .Variable = "Client"}).Single().Id)
+        Assert.Equal(1, Saved.Delete())
+        Assert.Null(CLS_Conf_Variablesx.FindBy(New CLS_Conf_Variablesx With {.Id_Conf = 5}))
+        Assert.Throws(Of Exception)(Function() New CLS_Conf_Variablesx(0))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentNotesAreSavedAndLoaded()
+        Dim Note As New CLS_NOTAS With {.TabName = "Hdr_Notes", .Num_Doc = 3, .Nota = "Client's call"}
+        Note.Insert()
+        Note = New CLS_NOTAS("Hdr_Notes", 3)
+        Assert.Equal("Client's call", Note.Nota)
+        Note.Nota = "Paid"
+        Note.Update()
+        Assert.Equal("Paid", New CLS_NOTAS("Hdr_Notes", 3).Nota)
+    End Sub
+
+    <Fact>
+    Public Sub FieldNotesAreSavedSearchedAndDeleted()
+        Dim Note As New CLS_NOTAS_CAMPO With {.Cve_Bloq = 9, .Num_Doc = 4, .Campo = "Total", .Tipo_Sec = "E"c, .Renglon = 1, .Nota = "It's high"}
+        Note.Insert()
+        Dim Found = CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 9, .Campo = "Total"}).Single()
+        Assert.Equal({"It's high", "E"}, {Found.Nota, CStr(Found.Tipo_Sec)})
+        Found.Nota = "Checked"
+        Found.Update()
+        Assert.Equal("Checked", New CLS_NOTAS_CAMPO(Found.Id).Nota)
+        Found.Delete()
+        Assert.Null(CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 9}))
+    End Sub
+
+    <Fact>
+    Public Sub SessionVariablesAreSavedSearchedAndCleared()
+        Dim Variable As New CLS_SESSVARS_DET With {.Session_Id = 12, .Var_Name = "CLIENT", .Var_Value = "O'Hara"}
+        Variable.Insert()
+        Call New CLS_SESSVARS_DET With {.Session_Id = 12, .Var_Name = "YEAR", .Var_Value = "2026"}.Insert()
+        Assert.Equal("O'Hara", New CLS_SESSVARS_DET(12, "CLIENT").Var_Value)
+        Variable.Var_Value = "Smith"
+        Variable.Update()
+        Assert.Equal("Smith", New CLS_SESSVARS_DET(12, "CLIENT").Var_Value)
+        Assert.Equal("CLIENT", CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = 12, .Var_Value = "Smi"}).Single().Var_Name)
+        Variable.Delete()
+        Assert.Equal("YEAR", CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = 12}).Single().Var_Name)
+        CLS_SESSVARS_DET.ClearVariables(12)
+        Assert.Null(CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = 12}))
+    End Sub
+
+    <Fact>
+    Public Sub SessionHeadersAreSavedSearchedAndDeleted()
+        gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Iniciales = "ADM"}
+        Try
+            Call New CLS_SESSVARS_HDR With {.Session_Status = 1, .Create_User = "O'K"}.Insert()
+            Dim Session = CLS_SESSVARS_HDR.findBy(New CLS_SESSVARS_HDR With {.Create_User = "O'K"}).Single()
+            Assert.Equal(CShort(1), Session.Session_Status)
+            Assert.Equal(Today, Session.Create_Date.Date)
+            Session.Session_Status = 2
+            Session.Update()
+            Assert.Equal(CShort(2), New CLS_SESSVARS_HDR(Session.Session_Id).Session_Status)
+            Session.Delete()
+            Assert.Null(CLS_SESSVARS_HDR.findBy(New CLS_SESSVARS_HDR With {.Create_User = "O'K"}))
+        Finally
+            gUsuario = Nothing
+        End Try
+    End Sub
+End Class
