@@ -153,4 +153,114 @@ Public Class TemplateTests
             gUsuario = Nothing
         End Try
     End Sub
+    Private Function NewField(TemplateId As Integer, Name As String, Description As String) As CLS_TemplateFieldInfo
+        Return New CLS_TemplateFieldInfo With {.FieldType = "GRL01", .TemplateId = TemplateId, .FieldName = Name, .Description = Description, .SectionType = "E"c,
+                                               .HelpId = 3, .IsMandatory = True, .IsKeyField = True, .FilterField = "Active = 1", .DefaultValue = "N/A"}
+    End Function
+
+    <Fact>
+    Public Sub KeyFieldsAreSavedSearchedAndSharedAcrossTemplates()
+        Dim Fields As New CLS_DOC_CVE02()
+        Fields.Insert(NewField(51, "Client", "Client's code"))
+        Fields.Insert(NewField(52, "Client", "Client"))
+        Dim Field = Fields.FindBy(New CLS_TemplateFieldInfo With {.TemplateId = 51, .FieldName = "Client"}).Single()
+        Assert.Equal({"CVE02", "Client's code", "Active = 1", "N/A"}, {Field.FieldType, Field.Description, Field.FilterField, Field.DefaultValue})
+        Assert.True(Field.IsMandatory AndAlso Field.IsKeyField)
+        Assert.Equal(Field.Id, Fields.GetEntityObject(Field.Id).Id)
+        Assert.Equal(2, Fields.FindBy(New CLS_TemplateFieldInfo With {.FilterField = "Active"}).Count)
+
+        Field.Description = "Customer"
+        Fields.Update(Field)
+        Assert.Equal({"Customer", "Customer"}, Fields.FindBy(New CLS_TemplateFieldInfo With {.FieldName = "Client"}).Select(Function(f) f.Description))
+        Field.Description = "Locked"
+        SqlHelper.ExecuteNonQuery(Fields.GetUpdateScript(Field, True), Cnn)
+        Assert.Equal({"Locked", "Customer"}, Fields.FindBy(New CLS_TemplateFieldInfo With {.FieldName = "Client"}).Select(Function(f) f.Description))
+        Assert.Equal(2, Fields.SimpleHelp_FindBy(New CLS_TemplateFieldInfo With {.HelpId = 3}).Count)
+        Fields.Delete(Field.Id)
+        Assert.Null(Fields.GetEntityObject(Field.Id))
+        Assert.Throws(Of Exception)(Function() Fields.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateFieldsAreWrittenAsOneBatch()
+        Dim Template As New CLS_Template(New CLS_CONF_DOC() With {.Desc_Doc = "Batch"}.Insert())
+        Dim Fields As New ArrayList From {NewField(Template.Cve_Doc, "Amount", "Amount"), NewField(Template.Cve_Doc, "Date", "Date"), "ignored"}
+        Template.VerifyTemplateFields(Cnn, Fields)
+        Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM CVE02 WHERE CVE_PLANT = " & Template.Cve_Doc)))
+        Template.VerifyTemplateFields(Cnn, New ArrayList From {NewField(Template.Cve_Doc, "Qty", "Qty")}, False)
+        Assert.Equal(CObj("Qty"), Scalar("SELECT DESCRIP FROM CVE02 WHERE CAMPO = 'Qty' AND CVE_PLANT = " & Template.Cve_Doc))
+        Assert.Equal(0, Template.VerifyTemplateFields(Cnn, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub RelatedBookNumberingIsRepaired()
+        Dim Template As New CLS_Template(New CLS_CONF_DOC() With {.Desc_Doc = "Numbering"}.Insert())
+        Dim Id = Template.Cve_Doc
+        Scalar(String.Format("INSERT INTO doc_numsec (cve_doc, cve_sec, tot, num_largo) VALUES ({0}, 'A', 1, 8), ({0}, 'B', 1, 9); INSERT INTO doc_cond_agrup (cve_doc, cve_agrup, cond_valor) VALUES ({0}, 4, 'A'), ({0}, 3, 'B')", Id))
+        Assert.Equal(1, Template.CheckRelatedBookStruct())
+        Assert.Equal({8, 1}, {CInt(Scalar("SELECT tot FROM doc_numsec WHERE cve_sec = 'A' AND cve_doc = " & Id)), CInt(Scalar("SELECT tot FROM doc_numsec WHERE cve_sec = 'B' AND cve_doc = " & Id))})
+    End Sub
+
+    <Fact>
+    Public Sub TemplatesAreLookedUp()
+        Dim Id = New CLS_CONF_DOC() With {.Desc_Doc = "Receipt's form", .Reporte = "RCP", .Cve_Bloq = 61}.Insert()
+        Scalar("UPDATE CONF_DOC SET LETRA_ECLESIAL = 'K' WHERE CVE_DOC = " & Id)
+        Assert.Equal("Receipt's form", New CLS_Template(Id).Desc_Doc)
+        Assert.Equal(Id, New CLS_Template("Receipt's form").Cve_Doc)
+        Assert.Equal("RCP", New CLS_Template(Id, Cnn).Reporte)
+        Assert.Equal(Id, CLS_Template.FindBy(New CLS_Template() With {.Cve_Bloq = 61, .Desc_Doc = "Receipt's form"}).Single().Cve_Doc)
+        Assert.Equal("Receipt's form", CLS_Template.SimpleHelp_FindBy(New CLS_Template() With {.Cve_Bloq = 61, .Reporte = "RCP"}).Single().Desc_Doc)
+        Assert.Null(CLS_Template.FindBy(New CLS_Template() With {.Cve_Bloq = 62}))
+        Assert.Equal("K", New CLS_Template().GetLastLetter(Id))
+    End Sub
+
+    <Fact>
+    Public Sub ViewsAreSearchedAndListed()
+        Dim Id = New CLS_CONF_DOC() With {.Desc_Doc = "Open orders", .Reporte = "V_OPEN", .Cve_Bloq = 71, .PlantillaPadre = 5}.Insert()
+        Assert.Equal(Id, New CLS_VIEW().FindBy(New CLS_VIEW() With {.Cve_Bloq = 71}).Single().Cve_Doc)
+        Assert.Equal("Open orders", CLS_VIEW.SimpleHelp_FindBy(New CLS_VIEW() With {.Desc_Doc = "Open"}).Single().Desc_Doc)
+        Assert.Equal(Id, CLS_VIEW.GetViewId("V_OPEN"))
+        Assert.Equal(1, CLS_VIEW.GetSimpleHelpTable(71).Rows.Count)
+        Assert.Equal(1, CLS_VIEW.GetSimpleHelpTableExternalBook(71).Rows.Count)
+        Assert.Contains(CLS_VIEW.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("Cve_Doc")) = Id)
+        Assert.Contains(CLS_VIEW.GetSimpleHelpTableActualizarProyectobyBiblioteca().Rows.Cast(Of DataRow), Function(r) r("NOMBRE_TEMP").ToString = "Open orders" AndAlso CInt(r("ID_TEMP_Bib")) = 5)
+        Assert.Equal(Id, New CLS_VIEW(Id).Cve_Doc)
+        Assert.Equal(0, CLS_VIEW.GetViewId("NoSuchView"))
+    End Sub
+
+    Private Function NewHelp(Code As String, Table As String) As CLS_TabEstInfo
+        Return New CLS_TabEstInfo With {.Code = Code, .Description = "Colors", .TableName = Table, .Field1 = "Code", .Field2 = "Name", .Header1 = "Key", .Header2 = "Color's name", .MultipleBookId = 81}
+    End Function
+
+    <Fact>
+    Public Sub HelpDefinitionsAreSavedSearchedAndCancelled()
+        Dim Helps As New CLS_TAB_EST()
+        Dim Id = Helps.Insert(NewHelp("COLORS", "Colors"))
+        Dim Help = Helps.GetTab_Est(Id)
+        Assert.Equal({"COLORS", "Colors", "Color's name"}, {Help.Code, Help.TableName, Help.Header2})
+        Assert.Equal(CLS_TabEstInfo.eStatus.Activo, Help.Status)
+        Assert.Equal(Id, Helps.GetTab_Est_("COLORS"))
+        Help.Header1 = "Code"
+        Assert.Equal(1, Helps.Update(Help))
+        Assert.Equal(Id, Helps.FindBy(New CLS_TabEstInfo With {.MultipleBookId = 81, .Header1 = "Code"}).Single().Id)
+        Assert.Contains(Helps.FindBy(New CLS_TabEstInfo), Function(h) h.Id = Id)
+        Assert.Equal(1, Helps.DeleteLogic(Id))
+        Assert.Equal(CLS_TabEstInfo.eStatus.InActivo, Helps.GetTab_Est(Id).Status)
+        Assert.Equal(1, Helps.Delete(Id))
+        Assert.Null(Helps.GetTab_Est(Id))
+        Assert.Equal(0, Helps.GetTab_Est_("COLORS"))
+    End Sub
+
+    <Fact>
+    Public Sub FieldHelpIsFoundOrCreated()
+        Dim Books As New CLS_Conf_Bloq()
+        Dim BookId = Books.Insert(New CLS_BookInfo With {.Name = "Sales", .sobrenombre = "Sales", .Description = "Sales", .HeaderTableName = "Hdr_Sales"})
+        Dim Helps As New CLS_TAB_EST()
+        Dim Id = Helps.GetBindingId("Sales", "Total", "Sale's total")
+        Dim Help = Helps.GetTab_Est(Id)
+        Assert.Equal({BookId & "-Total", "Hdr_Sales", "Total", "Sale's total"}, {Help.Code, Help.TableName, Help.Field1, Help.Header1})
+        Assert.Equal(Id, Helps.GetBindingId("Sales", "Total", "Sale's total"))
+        Assert.Equal(0, Helps.GetBindingId("NoSuchBook", "Total", ""))
+        Assert.Throws(Of Exception)(Function() Helps.GetBindingId("Sales", "", ""))
+    End Sub
 End Class

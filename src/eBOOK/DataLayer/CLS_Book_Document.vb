@@ -167,7 +167,7 @@ Namespace eBOOK.DataLayer
                         ' variable is declared from the TableIdField parameter name, and a final
                         ' select returns the ObjectIdField parameter, so the insert yields a
                         ' result row instead of only a count.
-                        Dim sqlQ As String = "SET NOCOUNT OFF;" & vbCr & vbLf & "declare @" & iDisc & " varchar(100);" & vbCr & vbLf & "select '" & iVal & "';" & vbCr & vbLf & A_Dta.DataAdapter.InsertCommand.CommandText & vbCr & vbLf & "select @" & iVal & ";"
+                        Dim sqlQ As String = "SET NOCOUNT OFF;" & vbCr & vbLf & "declare @" & iDisc & " varchar(100);" & vbCr & vbLf & "select '" & iVal & "';" & vbCr & vbLf & A_Dta.DataAdapter.InsertCommand.CommandText & vbCr & vbLf & "select " & iVal & ";"
 
                         Dim _iCmd As New SqlCommand
                         _iCmd.CommandText = sqlQ
@@ -209,10 +209,10 @@ Namespace eBOOK.DataLayer
         Public Function GetCve_Enc() As Integer
             Try
                 ' Returns 0 when there are no rows, the column is missing or its first-row value
-                ' is null. Otherwise that value is matched against ObjectIdField, with single
-                ' quotes doubled.
+                ' is null. Otherwise the row's ObjectIdField value is matched against that column, with
+                ' single quotes doubled.
                 If Not A_dtDoc Is Nothing AndAlso A_dtDoc.Columns.Contains(DB_CONFIG.TableIdField) AndAlso A_dtDoc.Rows.Count > 0 AndAlso Not IsDBNull(A_dtDoc.Rows(0)(DB_CONFIG.TableIdField)) Then
-                    Return CInt(SqlHelper.ExecuteScalar(String.Format("SELECT top 1 CveTab FROM {0} WHERE " & DB_CONFIG.ObjectIdField & "='{1}'", A_Dtb, A_dtDoc.Rows(0)(DB_CONFIG.TableIdField).ToString().Replace("'", "''")), A_ConnString))
+                    Return CInt(SqlHelper.ExecuteScalar(String.Format("SELECT top 1 CveTab FROM {0} WHERE " & DB_CONFIG.ObjectIdField & "='{1}'", A_Dtb, A_dtDoc.Rows(0)(DB_CONFIG.ObjectIdField).ToString().Replace("'", "''")), A_ConnString))
                 End If
             Catch ex As Exception
                 Dim msg As String = String.Format("Error al obtener la Cve del Directorio Personal. {0}", ex.Message)

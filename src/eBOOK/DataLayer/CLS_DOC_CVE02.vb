@@ -30,7 +30,7 @@ Namespace eBOOK.DataLayer
             If (FieldInfo Is Nothing) Then Throw New System.Exception("Se espera que el parámetro no sea nulo")
 
             With FieldInfo
-                sRet = "'" & .TemplateId & "'," _
+                sRet = "insert into CVE02 values('" & .TemplateId & "'," _
                     & "'" & ModFunciones.sqlEscape(.Description) & "'," _
                     & "'" & .HelpId & "'," _
                     & "'" & IIf(.IsMandatory, "1", "0") & "'," _
@@ -65,7 +65,7 @@ Namespace eBOOK.DataLayer
                     & "'" & ModFunciones.sqlEscape(.DisplayFormat) & "'," _
                     & "'" & IIf(.ActualizaChecka, "Y", "N") & "'," _
                     & "'" & ModFunciones.sqlEscape(.FunctionInParameters) & "'," _
-                    & "'" & ModFunciones.sqlEscape(.FunctionOutParameters) & "'"
+                    & "'" & ModFunciones.sqlEscape(.FunctionOutParameters) & "')"
             End With
 
             Return sRet
@@ -79,7 +79,7 @@ Namespace eBOOK.DataLayer
         ''' <remarks></remarks>
         Public Function Insert(ByVal FieldInfo As CLS_TemplateFieldInfo) As Integer
             Try
-                Return SqlHelper.ExecuteScalar(String.Format("insert into CVE02 values({0})", GetInsertScript(FieldInfo)), Me.ConnectionString)
+                Return SqlHelper.ExecuteScalar(GetInsertScript(FieldInfo), Me.ConnectionString)
             Catch ex As Exception
                 Dim sMsg = String.Format("[Insert] Imposible insertar el elemento. {0}", ex.Message)
                 Console.WriteLine(sMsg)

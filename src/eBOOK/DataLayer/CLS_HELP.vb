@@ -23,7 +23,7 @@ Public Class CLS_HELP
                         sFilter = oTemplateFilter.FilterSelection
                     End If
                 End If
-                If CInt(SqlHelper.ExecuteScalar("Select Count ('" & .Field1 & "') as cnt from " & .TableName & _
+                If CInt(SqlHelper.ExecuteScalar("Select Count ('" & .Field1 & "') as cnt from NALCPS." & .TableName & _
                                            "  where  " & .Field1 & " = '" & Funciones.sqlEscape(sOption) & "' " & IIf(sFilter.Trim <> String.Empty, "and " & sFilter, String.Empty) & " ", ConnectionString)) = 1 Then
                     Return True
                 Else
@@ -67,7 +67,7 @@ Public Class CLS_HELP
                         Else
                             sFilter = " "
                         End If
-                        oHelpTable = SqlHelper.ExecuteDatatable(String.Format("Select Distinct {0} From NALCPS.{1} WHERE {2} {3}", strFields.Trim.ToUpper, .TableName, sFilter, .Field1), ConnectionString)
+                        oHelpTable = SqlHelper.ExecuteDatatable(String.Format("Select Distinct {0} From NALCPS.{1} WHERE {2} 1=1 ORDER BY {3}", strFields.Trim.ToUpper, .TableName, sFilter, .Field1), ConnectionString)
                     Else
                     End If
                 End With
@@ -94,7 +94,7 @@ Public Class CLS_HELP
                         Else
                             sFilter = " "
                         End If
-                        Return CInt(SqlHelper.ExecuteScalar("Select " & strFields & " From NALCPS." & .TableName & " WHERE " & sFilter, ConnectionString))
+                        Return CInt(SqlHelper.ExecuteScalar("Select " & strFields & " From NALCPS." & .TableName & " WHERE " & sFilter & "1=1", ConnectionString))
                     Else
                     End If
                 Else
@@ -216,6 +216,7 @@ Public Class CLS_HELP
         sbInstruction.AppendLine("SELECT Distinct(TemplateId),SubBookId FROM TEMPLATE_QUESTION question ")
         sbInstruction.AppendLine(" union all ")
         sbInstruction.AppendLine("SELECT Distinct(MasterBookId),0 FROM TEMPLATE_RELATIONS )")
+        sbInstruction.AppendLine("SELECT * FROM BookRelations")
         Dim oDt As DataTable = SqlHelper.ExecuteDatatable(sbInstruction.ToString, ConnectionString)
         Return oDt
     End Function
@@ -239,28 +240,28 @@ Public Class CLS_HELP
             instruction = " 1=1"
             With Help
                 If .MultipleBookId <> defaultTab.MultipleBookId Then
-                    instruction &= " and MultipleBookId = " & .MultipleBookId
+                    instruction &= " and BOOKID = " & .MultipleBookId
                 End If
                 If String.Compare(.Field1, defaultTab.Field1, True) <> 0 Then
                     instruction &= " and Field1 = '" & Replace(.Field1, "'", "''") & "'"
                 End If
                 If String.Compare(.Code, defaultTab.Code, True) <> 0 Then
-                    instruction &= " and Code = '" & Replace(.Code, "'", "''") & "'"
+                    instruction &= " and CODIGO = '" & Replace(.Code, "'", "''") & "'"
                 End If
                 If String.Compare(.Description, defaultTab.Description, True) <> 0 Then
-                    instruction &= " and Description = '" & Replace(.Description, "'", "''") & "'"
+                    instruction &= " and DESCRIPCION = '" & Replace(.Description, "'", "''") & "'"
                 End If
                 If String.Compare(.Header1, defaultTab.Header1, True) <> 0 Then
-                    instruction &= " and Header1 = '" & Replace(.Header1, "'", "''") & "'"
+                    instruction &= " and TAB_HEADER1 = '" & Replace(.Header1, "'", "''") & "'"
                 End If
                 If .Status <> defaultTab.Status Then
-                    instruction &= " and Status = '" & IIf(.Status = CLS_TabEstInfo.eStatus.Activo, "1", "0") & "'"
+                    instruction &= " and TAB_STATUS = '" & IIf(.Status = CLS_TabEstInfo.eStatus.Activo, "1", "0") & "'"
                 End If
                 If .Id <> defaultTab.Id Then
                     instruction &= " and Id = " & .Id
                 End If
                 If String.Compare(.TableName, defaultTab.TableName, True) <> 0 Then
-                    instruction &= " and TableName = '" & Replace(.TableName, "'", "''") & "'"
+                    instruction &= " and TABLA = '" & Replace(.TableName, "'", "''") & "'"
                 End If
 
             End With
@@ -280,7 +281,7 @@ Public Class CLS_HELP
     End Function
     Public Function GetSimpleHelpTable() As DataTable
 
-        Return SqlHelper.ExecuteDatatable("SELECT Id as help_id, Description as PlantillasCOnsorcio FROM TAB_EST", ConnectionString)
+        Return SqlHelper.ExecuteDatatable("SELECT Id as help_id, DESCRIPCION as PlantillasCOnsorcio FROM TAB_EST", ConnectionString)
     End Function
     Public Function GetAllHelpTable(ByVal HelpInfo As CLS_TabEstInfo) As DataTable
         Dim oHelpTable As DataTable = Nothing

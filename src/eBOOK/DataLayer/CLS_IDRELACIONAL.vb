@@ -268,7 +268,7 @@ Namespace eBOOK.DataLayer
             Try
                 If HeaderTablename IsNot Nothing AndAlso HeaderTablename.Trim <> String.Empty AndAlso Enc_Det > 0 Then
                     Dim mNumDoc As Integer
-                    mNumDoc = CInt(SqlHelper.ExecuteScalar($"SELECT DISTINCT ENC_DET FROM {HeaderTablename}_Det WHERE ENC_DET = " & Enc_Det & " ", CONFIG.SystemConnectionString))
+                    mNumDoc = CInt(SqlHelper.ExecuteScalar($"SELECT COUNT(DISTINCT ENC_DET) FROM {HeaderTablename}_Det WHERE ENC_DET = " & Enc_Det & " ", CONFIG.SystemConnectionString))
                     If mNumDoc = 1 Then
                         Return True
                     End If

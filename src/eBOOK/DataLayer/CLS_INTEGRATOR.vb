@@ -73,11 +73,11 @@ Namespace eBOOK.DataLayer
                 If String.IsNullOrWhiteSpace(tbname) Then Return
 
                 Dim sql As New StringBuilder()
-                sql.AppendFormat("INSERT INTO [{0}]D (", tbname) ' Tabla
+                sql.AppendFormat("INSERT INTO [{0}] (", tbname) ' Tabla
                 Dim sql_Into As New StringBuilder(String.Empty)
                 sql_Into.AppendLine()
 
-                Dim sql_Select As New StringBuilder("SELECT '1'") ' Valor de primer pk en Detalle "encabezado"
+                Dim sql_Select As New StringBuilder("SELECT ")
                 sql_Select.AppendLine()
                 ' Build Secuences
                 Dim IsFirst As Boolean = True
@@ -87,7 +87,7 @@ Namespace eBOOK.DataLayer
                         sql_Select.Append(",")
                     End If
                     sql_Into.AppendFormat("[{0}]", r("Field").ToString().Trim(), r("Type").ToString().Trim())
-                    sql_Select.AppendFormat("[{0}]", r("Field").ToString().Trim(), r("Value").ToString().Trim())
+                    sql_Select.AppendFormat("'{1}'", r("Field").ToString().Trim(), r("Value").ToString().Trim().Replace("'", "''"))
                     IsFirst = False
                 Next
                 sql.AppendFormat("{0}) {1}", sql_Into.ToString(), sql_Select.ToString())

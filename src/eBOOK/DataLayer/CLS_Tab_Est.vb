@@ -168,9 +168,7 @@ Public Class CLS_TAB_EST
         dt = SqlHelper.ExecuteDatatable("SELECT ID, CODIGO FROM TAB_EST " &
                                         "WHERE CODIGO = '" & sqlEscape(descripcion) & "'", ConnectionString)
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-            ' The returned number is read from the CODIGO column and converted to Integer. A value
-            ' that is not numeric fails that conversion.
-            Id = dt.Rows(0)("CODIGO")
+            Id = dt.Rows(0)("ID")
         End If
         Return Id
     End Function
@@ -308,8 +306,8 @@ Public Class CLS_TAB_EST
                 End If
             End If
 
-            ' WHERE is prepended after all conditions are collected.
-            Sql = " WHERE" & Sql
+            ' WHERE is prepended after all conditions are collected, when there is one.
+            If Sql <> "" Then Sql = " WHERE" & Sql
 
             dt = SqlHelper.ExecuteDatatable("SELECT TAB_EST.* FROM TAB_EST" & Sql, ConnectionString)
 

@@ -226,15 +226,15 @@ Namespace eBook.DataLayer
                     End If
                     If Template.Desc_Doc.Trim.ToUpper <> DTO.Desc_Doc.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE desc_doc like " & Template.Desc_Doc.Replace("'", "''") & "'"
+                            sql += " WHERE desc_doc like '" & Template.Desc_Doc.Replace("'", "''") & "'"
                         Else
-                            sql += " AND desc_doc like " & Template.Desc_Doc.Replace("'", "''") & "'"
+                            sql += " AND desc_doc like '" & Template.Desc_Doc.Replace("'", "''") & "'"
                         End If
                     End If
                     If sql.Trim = String.Empty Then
-                        sql += " WHERE estatus = " & Template.Estatus & "'"
+                        sql += " WHERE estatus = '" & Template.Estatus & "'"
                     Else
-                        sql += " AND estatus = " & Template.Estatus & "'"
+                        sql += " AND estatus = '" & Template.Estatus & "'"
                     End If
                     If Template.PlantillaPadre <> DTO.PlantillaPadre Then
                         If sql.Trim = String.Empty Then
@@ -245,9 +245,9 @@ Namespace eBook.DataLayer
                     End If
                     If Template.Reporte.Trim.ToUpper <> DTO.Reporte.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE reporte like " & Template.Reporte.Replace("'", "''") & "'"
+                            sql += " WHERE reporte like '" & Template.Reporte.Replace("'", "''") & "'"
                         Else
-                            sql += " AND reporte like " & Template.Reporte.Replace("'", "''") & "'"
+                            sql += " AND reporte like '" & Template.Reporte.Replace("'", "''") & "'"
                         End If
                     End If
                     If Template.Tipo_Doc <> DTO.Tipo_Doc Then
@@ -259,16 +259,16 @@ Namespace eBook.DataLayer
                     End If
                     If Template.Ult_Acc <> DTO.Ult_Acc Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE ult_acc = " & Template.Ult_Acc & "'"
+                            sql += " WHERE ult_acc = '" & Template.Ult_Acc & "'"
                         Else
-                            sql += " AND ult_acc = " & Template.Ult_Acc & "'"
+                            sql += " AND ult_acc = '" & Template.Ult_Acc & "'"
                         End If
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> DTO.Ult_Pasw.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE ult_pasw = " & Template.Ult_Pasw.Replace("'", "''") & "'"
+                            sql += " WHERE ult_pasw = '" & Template.Ult_Pasw.Replace("'", "''") & "'"
                         Else
-                            sql += " AND ult_pasw = " & Template.Ult_Pasw.Replace("'", "''") & "'"
+                            sql += " AND ult_pasw = '" & Template.Ult_Pasw.Replace("'", "''") & "'"
                         End If
                     End If
                     If String.Compare(Template.Version, DTO.Version, True) <> 0 Then
@@ -279,7 +279,7 @@ Namespace eBook.DataLayer
                         End If
                     End If
                     If sql.Trim <> String.Empty Then
-                        sql = String.Format(" WHERE {0}", sql)
+                        sql = String.Format(" {0}", sql)
                     Else
                         sql = " "
                     End If
@@ -346,15 +346,15 @@ BAD_RETURN:
                     End If
                     If Template.Desc_Doc.Trim.ToUpper <> DTO.Desc_Doc.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE desc_doc like " & Template.Desc_Doc.Replace("'", "''") & "'"
+                            sql += " WHERE desc_doc like '" & Template.Desc_Doc.Replace("'", "''") & "'"
                         Else
-                            sql += " AND desc_doc like " & Template.Desc_Doc.Replace("'", "''") & "'"
+                            sql += " AND desc_doc like '" & Template.Desc_Doc.Replace("'", "''") & "'"
                         End If
                     End If
                     If sql.Trim = String.Empty Then
-                        sql += " WHERE estatus = " & Template.Estatus & "'"
+                        sql += " WHERE estatus = '" & Template.Estatus & "'"
                     Else
-                        sql += " AND estatus = " & Template.Estatus & "'"
+                        sql += " AND estatus = '" & Template.Estatus & "'"
                     End If
                     If Template.PlantillaPadre <> DTO.PlantillaPadre Then
                         If sql.Trim = String.Empty Then
@@ -365,9 +365,9 @@ BAD_RETURN:
                     End If
                     If Template.Reporte.Trim.ToUpper <> DTO.Reporte.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE reporte like " & Template.Reporte.Replace("'", "''") & "'"
+                            sql += " WHERE reporte like '" & Template.Reporte.Replace("'", "''") & "'"
                         Else
-                            sql += " AND reporte like " & Template.Reporte.Replace("'", "''") & "'"
+                            sql += " AND reporte like '" & Template.Reporte.Replace("'", "''") & "'"
                         End If
                     End If
                     If Template.Tipo_Doc <> DTO.Tipo_Doc Then
@@ -379,9 +379,9 @@ BAD_RETURN:
                     End If
                     If Template.Ult_Acc <> DTO.Ult_Acc Then
                         If sql.Trim = String.Empty Then
-                            sql += String.Format(" WHERE ult_acc = {0}", Template.Ult_Acc)
+                            sql += String.Format(" WHERE ult_acc = '{0}'", Template.Ult_Acc)
                         Else
-                            sql += String.Format(" AND ult_acc = {0}", Template.Ult_Acc)
+                            sql += String.Format(" AND ult_acc = '{0}'", Template.Ult_Acc)
                         End If
                     End If
                     If String.Compare(Template.Version, DTO.Version, True) <> 0 Then
@@ -393,13 +393,13 @@ BAD_RETURN:
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> DTO.Ult_Pasw.Trim.ToUpper Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE ult_pasw = " & Template.Ult_Pasw.Replace("'", "''") & "'"
+                            sql += " WHERE ult_pasw = '" & Template.Ult_Pasw.Replace("'", "''") & "'"
                         Else
-                            sql += " AND ult_pasw = " & Template.Ult_Pasw.Replace("'", "''") & "'"
+                            sql += " AND ult_pasw = '" & Template.Ult_Pasw.Replace("'", "''") & "'"
                         End If
                     End If
                     If sql.Trim <> String.Empty Then
-                        sql = " WHERE (" & sql & ")"
+                        sql = " " & sql
                     Else
                         sql = " "
                     End If

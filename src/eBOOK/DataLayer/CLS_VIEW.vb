@@ -86,9 +86,9 @@ Namespace eBOOK.DataLayer
                     ' Estatus is added with no default check, so every FindBy query filters on it,
                     ' even when it holds its default.
                     If sb_Condiciones.Trim = String.Empty Then
-                        sb_Condiciones &= "  WHERE Estatus = " & View.Estatus & ""
+                        sb_Condiciones &= "  WHERE Estatus = '" & View.Estatus & "'"
                     Else
-                        sb_Condiciones &= " AND Estatus = " & View.Estatus & ""
+                        sb_Condiciones &= " AND Estatus = '" & View.Estatus & "'"
                     End If
 
                     If View.PlantillaPadre <> NewView.PlantillaPadre Then
@@ -119,9 +119,9 @@ Namespace eBOOK.DataLayer
 
                     If View.Ult_Acc <> NewView.Ult_Acc Then
                         If sb_Condiciones.Trim = String.Empty Then
-                            sb_Condiciones &= "  WHERE Ult_Acc = " & View.Ult_Acc & ""
+                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc & "'"
                         Else
-                            sb_Condiciones &= " AND Ult_Acc = " & View.Ult_Acc & ""
+                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc & "'"
                         End If
                     End If
 
@@ -136,7 +136,7 @@ Namespace eBOOK.DataLayer
                     ' Because the Estatus step always runs, the condition text is never empty at
                     ' this point.
                     If sb_Condiciones.Trim <> String.Empty Then
-                        sb_Condiciones = "WHERE " & sb_Condiciones & " ORDER BY Common_Template"
+                        sb_Condiciones = sb_Condiciones & " ORDER BY Common_Template"
                     Else
                         sb_Condiciones = " ORDER BY Common_Template"
                     End If
@@ -230,9 +230,9 @@ Namespace eBOOK.DataLayer
                     End If
 
                     If sb_Condiciones.Trim = String.Empty Then
-                        sb_Condiciones &= "  WHERE Estatus = " & View.Estatus & ""
+                        sb_Condiciones &= "  WHERE Estatus = '" & View.Estatus & "'"
                     Else
-                        sb_Condiciones &= " AND Estatus = " & View.Estatus & ""
+                        sb_Condiciones &= " AND Estatus = '" & View.Estatus & "'"
                     End If
 
                     If View.PlantillaPadre <> NewView.PlantillaPadre Then
@@ -263,9 +263,9 @@ Namespace eBOOK.DataLayer
 
                     If View.Ult_Acc <> NewView.Ult_Acc Then
                         If sb_Condiciones.Trim = String.Empty Then
-                            sb_Condiciones &= "  WHERE Ult_Acc = " & View.Ult_Acc & ""
+                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc & "'"
                         Else
-                            sb_Condiciones &= " AND Ult_Acc = " & View.Ult_Acc & ""
+                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc & "'"
                         End If
                     End If
 
@@ -278,7 +278,7 @@ Namespace eBOOK.DataLayer
                     End If
 
                     If sb_Condiciones.Trim <> String.Empty Then
-                        sb_Condiciones = "WHERE " & sb_Condiciones & " ORDER BY Desc_Doc"
+                        sb_Condiciones = sb_Condiciones & " ORDER BY Desc_Doc"
                     Else
                         sb_Condiciones = " ORDER BY Desc_Doc"
                     End If
