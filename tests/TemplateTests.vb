@@ -263,4 +263,116 @@ Public Class TemplateTests
         Assert.Equal(0, Helps.GetBindingId("NoSuchBook", "Total", ""))
         Assert.Throws(Of Exception)(Function() Helps.GetBindingId("Sales", "", ""))
     End Sub
+    ''' <summary>Makes the help table NALCPS.Colors, which the caller drops: the schema test compares this database with a new one.</summary>
+    Private Function NewColors(Code As String) As CLS_TabEstInfo
+        Dim Helps As New CLS_HELP()
+        If CInt(Scalar("SELECT COUNT(*) FROM sys.schemas WHERE name = 'NALCPS'")) = 0 Then Scalar("EXEC('CREATE SCHEMA NALCPS')")
+        Scalar("CREATE TABLE NALCPS.Colors (Code VARCHAR(10), Name VARCHAR(50)); INSERT INTO NALCPS.Colors VALUES ('R', 'Red'), ('G', 'Green'), ('B', 'Blue'), ('B', 'Blue')")
+        Return Helps.GetHelp(Helps.Insert(NewHelp(Code, "Colors")))
+    End Function
+
+    <Fact>
+    Public Sub HelpDefinitionsAreLookedUp()
+        Try
+            Dim Helps As New CLS_HELP()
+            Dim Help = NewColors("HLP_COLORS")
+            Assert.Equal("Color's name", Help.Header2)
+            Assert.Equal(Help.Id, Helps.GetHelpId("HLP_COLORS"))
+            Assert.Equal(Help.Id, Helps.FindBy(New CLS_TabEstInfo With {.Code = "HLP_COLORS", .MultipleBookId = 81, .TableName = "Colors"}).Single().Id)
+            Assert.Empty(Helps.FindBy(New CLS_TabEstInfo With {.Code = "HLP_COLORS", .Status = CLS_TabEstInfo.eStatus.InActivo}))
+            Assert.Contains(Helps.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("help_id")) = Help.Id AndAlso r("PlantillasCOnsorcio").ToString = "Colors")
+            Assert.Throws(Of Exception)(Function() Helps.FindBy(Nothing))
+        Finally
+            Scalar("DROP TABLE NALCPS.Colors")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HelpDataIsRead()
+        Try
+            Dim Helps As New CLS_HELP()
+            Dim Help = NewColors("HLP_DATA")
+            Scalar("CREATE TABLE NALCPS.Sizes (Code VARCHAR(10), Name VARCHAR(50)); INSERT INTO NALCPS.Sizes VALUES ('S', 'Small'), ('L', 'Large')")
+            Assert.Equal({"B", "G", "R"}, Helps.GetHelpTable(Help, "").Rows.Cast(Of DataRow).Select(Function(r) r("CODE").ToString))
+            Assert.Equal(1, Helps.GetHelpTable(Help, "Name LIKE 'G%'").Rows.Count)
+            Assert.Equal(3, Helps.GetHelpTableLength(Help, ""))
+            Assert.Equal(1, Helps.GetHelpTableLength(Help, "Code = 'B'"))
+            Dim Schema = Helps.GetHelpTableSchema(Help)
+            Assert.Equal({"Code", "Name"}, Schema.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+            Assert.Equal(0, Schema.Rows.Count)
+            Assert.Equal(3, Helps.GetTop10HelpTable(Help).Rows.Count)
+            Assert.Equal({"Key", "Color's name"}, Helps.GetTop10HelpTableWithDisplayName(Help).Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+            Assert.Equal(4, Helps.GetAllHelpTable(Help).Rows.Count)
+            Assert.True(Helps.ChkifExistsinHelp(Help, "R"))
+            Assert.False(Helps.ChkifExistsinHelp(Help, "B"))
+            Assert.False(Helps.ChkifExistsinHelp(Help, "X'"))
+            Help.TableName = "Sizes"
+            Assert.Equal(2, Helps.GetHelpTableLength(Help, Nothing))
+            Assert.Throws(Of Exception)(Function() Helps.GetHelpTable(Nothing, ""))
+        Finally
+            Scalar("DROP TABLE NALCPS.Colors; DROP TABLE NALCPS.Sizes")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BookRelationsAreListed()
+        Scalar("INSERT INTO TEMPLATE_RELATIONS (MasterBookId, SubBookId) VALUES (91, 92), (91, 93); INSERT INTO TEMPLATE_QUESTION (TemplateId, SubBookId) VALUES (91, 94)")
+        Dim Helps As New CLS_HELP()
+        Assert.Equal({0, 92, 93, 94}, Helps.GetBookRelations(91).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("SubBookId"))).Distinct().OrderBy(Function(i) i))
+        Assert.Contains(Helps.GetBookRelations().Rows.Cast(Of DataRow), Function(r) CInt(r("MasterBookId")) = 91 AndAlso CInt(r("SubBookId")) = 94)
+        Assert.Empty(Helps.GetBookRelations(95).Rows)
+    End Sub
+
+    <Fact>
+    Public Sub RelatedKeyConfigurationsAreRead()
+        Dim Id = CInt(Scalar("INSERT INTO Tb_IDRELACIONAL (TAB_Ayuda, Cpo_Ayuda, Enc_DetAyuda, Tipo_Ayuda, Cve_Bloq, Tab_Bloq, Num_Doc, TipoSec, Enc_Det, Campo, DATO) VALUES ('Hdr_Clients', 'Code', 1, 'M', 101, 'Hdr_Orders', 5, 'E', 2, 'Client', 7); SELECT SCOPE_IDENTITY()"))
+        Scalar("INSERT INTO Tb_IDRELACIONAL (Tipo_Ayuda, Cve_Bloq, Campo) VALUES ('U', 101, 'Other')")
+        Dim Relation As New CLS_IDRELACIONAL(Id)
+        Assert.Equal({"Hdr_Clients", "Code", "Hdr_Orders", "Client"}, {Relation.Tab_Ayuda, Relation.Campo_Ayuda, Relation.Tab_Bloq, Relation.Campo})
+        Assert.Equal(ModEnums.HelpType.Multiple, Relation.Tipo_Ayuda)
+        Assert.Equal(Id, CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = 101, .Tipo_Ayuda = ModEnums.HelpType.Multiple}).Single().Id)
+        Assert.Equal(2, CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = 101}).Count)
+        Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub BlockingDocumentsAreRegisteredAndUpdated()
+        CLS_IDRELACIONAL.GUARDAR_(111, 6)
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM Tb_IDBLOQUEADOR WHERE CVE_BLOQ = 111 AND NUM_DOC = 6 AND CVE_ENC IS NULL")))
+        CLS_IDRELACIONAL.ACTUALIZAR_(111, 6, 33)
+        Assert.Equal(CObj(33), Scalar("SELECT CVE_ENC FROM Tb_IDBLOQUEADOR WHERE CVE_BLOQ = 111 AND NUM_DOC = 6"))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentUseInAHelpIsChecked()
+        Try
+            Scalar("CREATE TABLE Hdr_Blocks_Det (Id INT IDENTITY(1,1), ENC_DET INT); INSERT INTO Hdr_Blocks_Det (ENC_DET) VALUES (4), (4), (1)")
+            Assert.True(CLS_IDRELACIONAL.DocumentisUsedinHelp("Hdr_Blocks", 4))
+            Assert.False(CLS_IDRELACIONAL.DocumentisUsedinHelp("Hdr_Blocks", 5))
+            Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.DocumentisUsedinHelp("", 4))
+        Finally
+            Scalar("DROP TABLE Hdr_Blocks_Det")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IntegratorFindsDocumentsAndSavesFieldValues()
+        Try
+            Scalar("CREATE TABLE Hdr_Integrator (nid INT IDENTITY(1,1) PRIMARY KEY, Client VARCHAR(50), Total INT); INSERT INTO Hdr_Integrator (Client, Total) VALUES ('Acme', 10), ('Beta', 20)")
+            Call New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Integrator", .sobrenombre = "Integrator", .HeaderTableName = "Hdr_Integrator"})
+            Dim Integrator As New CLS_INTEGRATOR()
+            Assert.Equal(2, Integrator.GetDocumentId("Integrator", "Client = 'Beta'"))
+            Assert.Equal(0, Integrator.GetDocumentId("Integrator", ""))
+            Assert.Throws(Of Exception)(Function() Integrator.GetDocumentId("NoSuchBook", "nid = 1"))
+
+            Dim Values As New DataTable()
+            Values.Columns.Add("Field") : Values.Columns.Add("Type") : Values.Columns.Add("Value")
+            Values.Rows.Add("Client", "Texto", "O'Brien")
+            Values.Rows.Add("Total", "Numero", "30")
+            Integrator.SaveRelationalFieldValue("Integrator", Values)
+            Assert.Equal(CObj(30), Scalar("SELECT Total FROM Hdr_Integrator WHERE Client = 'O''Brien'"))
+        Finally
+            Scalar("DROP TABLE Hdr_Integrator")
+        End Try
+    End Sub
 End Class
