@@ -269,11 +269,12 @@ Namespace SqlServerStandIn
             Dim types = columns.Select(Function(c) TdsType.FromSqlType(c.SqlType)).ToArray()
             _w.U8(&H81) : _w.Num(types.Length, 2)
             For i = 0 To types.Length - 1
-                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8), 2) ' user type; flags: nullable, updatable unknown
+                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8) Or If(columns(i).IsIdentity, &H10, 0), 2) ' user type; flags: nullable, updatable unknown, identity
                 types(i).WriteInfo(_w)
                 Dim name = If(columns(i).Name, "")
                 _w.BVarChar(name.Substring(0, Math.Min(name.Length, 128)))
             Next
+            BrowseInfo(columns)
             Dim n = 0L
             For Each row In If(rows, Enumerable.Empty(Of Object()))
                 _w.U8(&HD1)
@@ -281,6 +282,26 @@ Namespace SqlServerStandIn
                 n += 1
             Next
             _pending = True : _pendingFromRows = True : _pendingSelect = True : _pendingCount = n
+        End Sub
+
+        ''' <summary>Browse mode: TABNAME (0xA4) and COLINFO (0xA5) say which table and column each result column comes from, and which are keys.</summary>
+        Private Sub BrowseInfo(columns As IList(Of ResultColumn))
+            Dim tables = columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct().ToList()
+            If tables.Count = 0 Then Return
+            _w.U8(&HA4) : _w.Num(tables.Sum(Function(t) 3 + t.Length * 2), 2)
+            For Each t In tables : _w.U8(1) : _w.UsVarChar(t) : Next
+            _w.U8(&HA5) : _w.Num(columns.Sum(Function(c) 3 + If(c.BaseTable IsNot Nothing AndAlso c.BaseColumn <> c.Name, 1 + c.BaseColumn.Length * 2, 0)), 2)
+            For i = 0 To columns.Count - 1
+                Dim c = columns(i)
+                _w.U8(CByte(i + 1)) : _w.U8(CByte(If(c.BaseTable Is Nothing, 0, tables.IndexOf(c.BaseTable) + 1)))
+                If c.BaseTable Is Nothing Then
+                    _w.U8(&H4)
+                ElseIf c.BaseColumn <> c.Name Then
+                    _w.U8(CByte(&H20 Or If(c.IsKey, &H8, 0))) : _w.BVarChar(c.BaseColumn)
+                Else
+                    _w.U8(CByte(If(c.IsKey, &H8, 0)))
+                End If
+            Next
         End Sub
 
         Public Sub StatementDone(rowCount As Long?) Implements IResultSink.StatementDone
