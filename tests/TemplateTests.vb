@@ -375,4 +375,33 @@ Public Class TemplateTests
             Scalar("DROP TABLE Hdr_Integrator")
         End Try
     End Sub
+    <Fact>
+    Public Sub DocumentRowsAreLoadedAndSaved()
+        Scalar("CREATE TABLE Doc_Lines (UID UNIQUEIDENTIFIER NOT NULL PRIMARY KEY, CVETAB INT NULL, NumEncDoc INT NULL, Item VARCHAR(50) NULL); " &
+               "INSERT INTO Doc_Lines VALUES (NEWID(), 1, 5, 'Pen'), (NEWID(), 1, 5, 'skip'), (NEWID(), 2, 6, 'Ink')")
+        Try
+            Dim Document As New CLS_Book_Document("Doc_Lines")
+            Assert.Equal(4, Document.dtDocument.Columns.Count)
+            Document.PredefinedFilter = "Item <> 'skip'"
+            Document.Num_Doc = 5
+            Assert.Equal("Pen", Document.dtDocument.Rows.Cast(Of DataRow).Single()("Item"))
+            Document.dtDocument.Rows(0)("Item") = "Pencil"
+            Document.Update(False)
+            Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM Doc_Lines WHERE Item = 'Pencil' AND NumEncDoc = 5"))
+
+            Dim Header As New CLS_Book_Document("Doc_Lines", Cnn)
+            Header.Num_Doc = 7
+            Header.dtDocument.Rows.Add(Header.dtDocument.NewRow())
+            Header.dtDocument.Rows(0)("CVETAB") = 9
+            Header.dtDocument.Rows(0)("NumEncDoc") = 7
+            Header.dtDocument.Rows(0)("Item") = "Paper"
+            Header.Update(True)
+            Assert.Equal(CObj("Paper"), Scalar("SELECT Item FROM Doc_Lines WHERE NumEncDoc = 7"))
+            Assert.Equal(9, Header.GetCve_Enc())
+            Assert.Equal(0, New CLS_Book_Document("Doc_Lines").GetCve_Enc())
+            Assert.Throws(Of Exception)(Function() New CLS_Book_Document("NoSuchTable"))
+        Finally
+            Scalar("DROP TABLE Doc_Lines")
+        End Try
+    End Sub
 End Class
