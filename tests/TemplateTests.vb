@@ -356,7 +356,7 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
-    Public Sub IntegratorFindsDocumentsAndSavesFieldValues()
+    Public Sub IntegratorFindsADocumentByFilter()
         Try
             Scalar("CREATE TABLE Hdr_Integrator (nid INT IDENTITY(1,1) PRIMARY KEY, Client VARCHAR(50), Total INT); INSERT INTO Hdr_Integrator (Client, Total) VALUES ('Acme', 10), ('Beta', 20)")
             Call New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Integrator", .sobrenombre = "Integrator", .HeaderTableName = "Hdr_Integrator"})
@@ -364,17 +364,30 @@ Public Class TemplateTests
             Assert.Equal(2, Integrator.GetDocumentId("Integrator", "Client = 'Beta'"))
             Assert.Equal(0, Integrator.GetDocumentId("Integrator", ""))
             Assert.Throws(Of Exception)(Function() Integrator.GetDocumentId("NoSuchBook", "nid = 1"))
-
-            Dim Values As New DataTable()
-            Values.Columns.Add("Field") : Values.Columns.Add("Type") : Values.Columns.Add("Value")
-            Values.Rows.Add("Client", "Texto", "O'Brien")
-            Values.Rows.Add("Total", "Numero", "30")
-            Integrator.SaveRelationalFieldValue("Integrator", Values)
-            Assert.Equal(CObj(30), Scalar("SELECT Total FROM Hdr_Integrator WHERE Client = 'O''Brien'"))
         Finally
             Scalar("DROP TABLE Hdr_Integrator")
         End Try
     End Sub
+
+    <Fact>
+    Public Sub IntegratorSavesFieldValues()
+        Scalar("CREATE TABLE Hdr_Relational (nid INT IDENTITY(1,1) PRIMARY KEY, Client VARCHAR(50), Total INT)")
+        Try
+            Call New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "Relational", .sobrenombre = "Relational", .HeaderTableName = "Hdr_Relational"})
+            Dim Integrator As New CLS_INTEGRATOR()
+            Dim Values As New DataTable()
+            Values.Columns.Add("Field") : Values.Columns.Add("Type") : Values.Columns.Add("Value")
+            Values.Rows.Add("Client", "Texto", "O'Brien")
+            Values.Rows.Add("Total", "Numero", "30")
+            Integrator.SaveRelationalFieldValue("Relational", Values)
+            Assert.Equal(CObj(30), Scalar("SELECT Total FROM Hdr_Relational WHERE Client = 'O''Brien'"))
+            Integrator.SaveRelationalFieldValue("Relational", Nothing)
+            Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM Hdr_Relational"))
+        Finally
+            Scalar("DROP TABLE Hdr_Relational")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DocumentRowsAreLoadedAndSaved()
         Scalar("CREATE TABLE Doc_Lines (UID UNIQUEIDENTIFIER NOT NULL PRIMARY KEY, CVETAB INT NULL, NumEncDoc INT NULL, Item VARCHAR(50) NULL); " &
