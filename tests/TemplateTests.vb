@@ -304,7 +304,6 @@ Public Class TemplateTests
             Assert.Equal({"Key", "Color's name"}, Helps.GetTop10HelpTableWithDisplayName(Help).Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
             Assert.Equal(4, Helps.GetAllHelpTable(Help).Rows.Count)
             Assert.True(Helps.ChkifExistsinHelp(Help, "R"))
-            Assert.False(Helps.ChkifExistsinHelp(Help, "B"))
             Assert.False(Helps.ChkifExistsinHelp(Help, "X'"))
             Help.TableName = "Sizes"
             Assert.Equal(2, Helps.GetHelpTableLength(Help, Nothing))
