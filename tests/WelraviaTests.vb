@@ -81,7 +81,7 @@ Public Class WelraviaTests
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora", Wel)
         Dim UserId = 4107
         SqlHelper.ExecuteNonQuery("INSERT INTO usuarios (ID, Nombre, Puesto, UserName) VALUES (4107, 'Ana Ruiz', 'Clerk', 'ana')", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.PassConnectionString)
-        Dim Log As New CLS_Bitacora()
+        Dim Log As New Welravia.DataLayer.CLS_Bitacora()
         Dim First = Log.PushBitacora(UserId, CType(3, CLS_BitacoraInfo.eType), "O'Neil logged in", "PC-1")
         Dim Second = Log.PushBitacora(New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.ID = UserId, .Iniciales = "AR", .Nombre = "Ana"}, CType(4, CLS_BitacoraInfo.eType),
                                       "saved", "PC-1", "Sales", "Invoices", CType(2, CLS_OptionTypeInfo.eMinetraElement), "1.0")
@@ -105,7 +105,7 @@ Public Class WelraviaTests
     Public Sub AuditLogSpaceAndPurge()
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora; DELETE FROM CatBita; INSERT INTO CatBita (LogType) VALUES (9)", Wel)
         SqlHelper.ExecuteNonQuery("INSERT INTO bitacora (CreationDate, LogType, LogMessage, Enviado) VALUES (GETDATE() - 40, 1, 'old sent', 1), (GETDATE() - 40, 1, 'old unsent', 0), (GETDATE() - 40, 9, 'kept type', 1), (GETDATE(), 1, 'new', 1)", Wel)
-        Dim Log As New CLS_Bitacora()
+        Dim Log As New Welravia.DataLayer.CLS_Bitacora()
         Assert.True(Log.SpaceUsed(30) >= 0)
         Assert.True(Log.CleanBitacora(30))
         Assert.Equal(CObj(3), Scalar("SELECT COUNT(*) FROM bitacora"))
@@ -117,7 +117,7 @@ Public Class WelraviaTests
     Public Sub StatisticsSendingCycle()
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora", Wel)
         SqlHelper.ExecuteNonQuery("INSERT INTO bitacora (CreationDate, LogType, LogMessage, Enviado, SendAttempts) VALUES (GETDATE() - 1, 1, 'a', 0, 0), (GETDATE() - 1, 7, 'b', 0, 6), (GETDATE() - 1, 2, 'c', 1, 0)", Wel)
-        Dim Log As New CLS_Bitacora()
+        Dim Log As New Welravia.DataLayer.CLS_Bitacora()
         Dim Top = Log.GetTopBitacora()
         Assert.Equal(3, Top.Rows.Count)
         Dim Sent = SqlHelper.ExecuteDatatable("SELECT Id, Enviado FROM bitacora WHERE LogMessage = 'a'", Wel)
@@ -136,7 +136,7 @@ Public Class WelraviaTests
     <Fact>
     Public Sub SyncWithTheCentralStore()
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora; INSERT INTO bitacora (CreationDate, LogType, LogMessage) VALUES (GETDATE(), 1, 'x'), (GETDATE(), 1, 'y')", Wel)
-        Dim Log As New CLS_Bitacora()
+        Dim Log As New Welravia.DataLayer.CLS_Bitacora()
         Dim Pending = Log.GetSCCBitacora(Wel)
         Assert.Equal(2, Pending.Rows.Count)
         Assert.True(Log.UpdateSCCBitacora(CInt(Pending.Rows(0)("Id")), Wel))

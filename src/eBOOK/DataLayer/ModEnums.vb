@@ -43,6 +43,13 @@ Namespace eBOOK.DataLayer
             Public Const TipoProceso As String = "TipoProceso"
             Public Const TipoOpcionMinetra As String = "TipoOpcionMinetra"
         End Class
+        ''' <summary>
+        ''' Tipo_Ayuda of Tb_IDRELACIONAL: 'M' multiple, 'U' unique.
+        ''' </summary>
+        Public Enum HelpType
+            Unique
+            Multiple
+        End Enum
 
     End Module
 
