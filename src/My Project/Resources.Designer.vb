@@ -136,5 +136,480 @@ Namespace My.Resources
                 Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("logoprinksmall"))))
             End Get
         End Property
+
+        ' eBOOK reports (issue 12): the SQL and texts of CLS_Conf_ReportesDAL.
+        Friend ReadOnly Property ValidaDato_ReporteNombre() As String
+            Get
+                Return ResourceManager.GetString("ValidaDato_ReporteNombre")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLExistsNombre_ReportesB() As String
+            Get
+                Return ResourceManager.GetString("SQLExistsNombre_ReportesB")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ValidaDato_ReporteExisteNombre() As String
+            Get
+                Return ResourceManager.GetString("ValidaDato_ReporteExisteNombre")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Clear_Questions() As String
+            Get
+                Return ResourceManager.GetString("SQL_Clear_Questions")
+            End Get
+        End Property
+
+        Friend ReadOnly Property Get_Report_Questions() As String
+            Get
+                Return ResourceManager.GetString("Get_Report_Questions")
+            End Get
+        End Property
+
+        Friend ReadOnly Property TypeField() As String
+            Get
+                Return ResourceManager.GetString("TypeField")
+            End Get
+        End Property
+
+        Friend ReadOnly Property NameField() As String
+            Get
+                Return ResourceManager.GetString("NameField")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CheckBoxLabel() As String
+            Get
+                Return ResourceManager.GetString("CheckBoxLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property DropListLabel() As String
+            Get
+                Return ResourceManager.GetString("DropListLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property TextLabel() As String
+            Get
+                Return ResourceManager.GetString("TextLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property DateLabel() As String
+            Get
+                Return ResourceManager.GetString("DateLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ParameterLabel() As String
+            Get
+                Return ResourceManager.GetString("ParameterLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ParameterDL() As String
+            Get
+                Return ResourceManager.GetString("ParameterDL")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ParameterT() As String
+            Get
+                Return ResourceManager.GetString("ParameterT")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ParameterD() As String
+            Get
+                Return ResourceManager.GetString("ParameterD")
+            End Get
+        End Property
+
+        Friend ReadOnly Property Separator() As String
+            Get
+                Return ResourceManager.GetString("Separator")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLExistFormat() As String
+            Get
+                Return ResourceManager.GetString("SQLExistFormat")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLTypeProcedure() As String
+            Get
+                Return ResourceManager.GetString("SQLTypeProcedure")
+            End Get
+        End Property
+
+        Friend ReadOnly Property AlterCreate() As String
+            Get
+                Return ResourceManager.GetString("AlterCreate")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CreateProcedureFormat() As String
+            Get
+                Return ResourceManager.GetString("CreateProcedureFormat")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SPFormatName() As String
+            Get
+                Return ResourceManager.GetString("SPFormatName")
+            End Get
+        End Property
+
+        Friend ReadOnly Property UseLorvavexReportes() As String
+            Get
+                Return ResourceManager.GetString("UseLorvavexReportes")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SPDefinitionFormatComment() As String
+            Get
+                Return ResourceManager.GetString("SPDefinitionFormatComment")
+            End Get
+        End Property
+
+        Friend ReadOnly Property PermissionsGrant() As String
+            Get
+                Return ResourceManager.GetString("PermissionsGrant")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SetAnsiNull() As String
+            Get
+                Return ResourceManager.GetString("SetAnsiNull")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BeginStatement() As String
+            Get
+                Return ResourceManager.GetString("BeginStatement")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SqlStatement() As String
+            Get
+                Return ResourceManager.GetString("SqlStatement")
+            End Get
+        End Property
+
+        Friend ReadOnly Property EndStatement() As String
+            Get
+                Return ResourceManager.GetString("EndStatement")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLExistLanguage() As String
+            Get
+                Return ResourceManager.GetString("SQLExistLanguage")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SPFormat() As String
+            Get
+                Return ResourceManager.GetString("SPFormat")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLFindBy() As String
+            Get
+                Return ResourceManager.GetString("SQLFindBy")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BySpace() As String
+            Get
+                Return ResourceManager.GetString("BySpace")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByCommillas() As String
+            Get
+                Return ResourceManager.GetString("ByCommillas")
+            End Get
+        End Property
+
+        Friend ReadOnly Property AndClause() As String
+            Get
+                Return ResourceManager.GetString("AndClause")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByDescripcion() As String
+            Get
+                Return ResourceManager.GetString("ByDescripcion")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByReportType() As String
+            Get
+                Return ResourceManager.GetString("ByReportType")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByReporteX() As String
+            Get
+                Return ResourceManager.GetString("ByReporteX")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByProcedimiento() As String
+            Get
+                Return ResourceManager.GetString("ByProcedimiento")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLWhereReporte() As String
+            Get
+                Return ResourceManager.GetString("SQLWhereReporte")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CriterioVacio_Find() As String
+            Get
+                Return ResourceManager.GetString("CriterioVacio_Find")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByIdReportesw() As String
+            Get
+                Return ResourceManager.GetString("ByIdReportesw")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByReporte() As String
+            Get
+                Return ResourceManager.GetString("ByReporte")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByReporteXw() As String
+            Get
+                Return ResourceManager.GetString("ByReporteXw")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ByReporteStored() As String
+            Get
+                Return ResourceManager.GetString("ByReporteStored")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLWhereAnd() As String
+            Get
+                Return ResourceManager.GetString("SQLWhereAnd")
+            End Get
+        End Property
+
+        Friend ReadOnly Property OrderByClause() As String
+            Get
+                Return ResourceManager.GetString("OrderByClause")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLWhereSinCriterio() As String
+            Get
+                Return ResourceManager.GetString("SQLWhereSinCriterio")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLSimpleFindBy() As String
+            Get
+                Return ResourceManager.GetString("SQLSimpleFindBy")
+            End Get
+        End Property
+
+        Friend ReadOnly Property IDLabel() As String
+            Get
+                Return ResourceManager.GetString("IDLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property NameLabel() As String
+            Get
+                Return ResourceManager.GetString("NameLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SWFindBy() As String
+            Get
+                Return ResourceManager.GetString("SWFindBy")
+            End Get
+        End Property
+
+        Friend ReadOnly Property MSGException() As String
+            Get
+                Return ResourceManager.GetString("MSGException")
+            End Get
+        End Property
+
+        Friend ReadOnly Property IniciaProgramador() As String
+            Get
+                Return ResourceManager.GetString("IniciaProgramador")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ListlabelTypeNameExistsSP() As String
+            Get
+                Return ResourceManager.GetString("ListlabelTypeNameExistsSP")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLProcedureTypeFilter() As String
+            Get
+                Return ResourceManager.GetString("SQLProcedureTypeFilter")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLOrderObjNam() As String
+            Get
+                Return ResourceManager.GetString("SQLOrderObjNam")
+            End Get
+        End Property
+
+        Friend ReadOnly Property AlterLabel() As String
+            Get
+                Return ResourceManager.GetString("AlterLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CreateLabel() As String
+            Get
+                Return ResourceManager.GetString("CreateLabel")
+            End Get
+        End Property
+
+        Friend ReadOnly Property StarProcede() As String
+            Get
+                Return ResourceManager.GetString("StarProcede")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SqlUsePermissions() As String
+            Get
+                Return ResourceManager.GetString("SqlUsePermissions")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_create_aSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_create_aSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property LineBreak() As String
+            Get
+                Return ResourceManager.GetString("LineBreak")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_create_bSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_create_bSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_GrantSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_GrantSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SetAnsiNullSP2() As String
+            Get
+                Return ResourceManager.GetString("SetAnsiNullSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_AsSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_AsSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_BeginSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_BeginSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_Header_create_cSP2() As String
+            Get
+                Return ResourceManager.GetString("SQL_Header_create_cSP2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ExceptionMessage() As String
+            Get
+                Return ResourceManager.GetString("ExceptionMessage")
+            End Get
+        End Property
+
+        Friend ReadOnly Property Messgeannotation() As String
+            Get
+                Return ResourceManager.GetString("Messgeannotation")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQLFindAdvanced() As String
+            Get
+                Return ResourceManager.GetString("SQLFindAdvanced")
+            End Get
+        End Property
+
+        Friend ReadOnly Property DeleteReportJasper() As String
+            Get
+                Return ResourceManager.GetString("DeleteReportJasper")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica2() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica2")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica6() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica6")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica1() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica1")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica9() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica9")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica4() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica4")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica5() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica5")
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuscaAvanzGenerica3() As String
+            Get
+                Return ResourceManager.GetString("BuscaAvanzGenerica3")
+            End Get
+        End Property
     End Module
 End Namespace

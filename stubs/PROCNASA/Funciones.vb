@@ -17,6 +17,11 @@ Namespace LORVAVEX.PROCNASA
             Return Encoding.UTF8.GetString(Convert.FromBase64String(Text))
         End Function
 
+        ' The activity log: one line for what the user ran, in the event log file of CLS_EventLog.
+        Public Sub Push_Bitacora_(ByVal User As Classes.CLS_USUARIO, ByVal Text As String, ByVal Kind As Integer, ByVal Program As String, ByVal Id As Integer)
+            BusinessLayer.CLS_EventLog.WriteToEventLog(Text, If(User Is Nothing, String.Empty, User.Login), Diagnostics.EventLogEntryType.Information, CStr(Kind))
+        End Sub
+
     End Module
 
 End Namespace

@@ -111,3 +111,152 @@ CREATE TABLE iSemaphoreConfig (
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
+
+-- eBOOK reports, workspaces and imports (issue 12): report definitions (CLS_BaseConf_ReportesDAL, CLS_CONF_REPORTES), report questions, subsets, saved workspaces.
+IF OBJECT_ID('REPORTES', 'U') IS NULL
+CREATE TABLE REPORTES (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NOMBRE VARCHAR(100) NULL,
+    DESCRIPCION VARCHAR(500) NULL,
+    TIPO_REPORTE INT NULL,
+    CONFIGURACION VARCHAR(MAX) NULL,
+    ES_BASICO BIT NULL,
+    SQL_STATEMENT VARCHAR(MAX) NULL,
+    REPORTE_EX BIT NULL,
+    BOOK_WORKSPACE_ID INT NULL,
+    STORED_PROCEDURE VARCHAR(128) NULL,
+    ACTIVO BIT NULL,
+    TEMPLATE_COMUN BIT NULL,
+    XLS BIT NULL,
+    XML BIT NULL,
+    MAIL_HELP_ID INT NULL,
+    ACTUALIZAR_PORCHK BIT NULL
+);
+
+IF OBJECT_ID('REPT_REPORTES', 'U') IS NULL
+CREATE TABLE REPT_REPORTES (
+    Rept_Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Rept_Nombre VARCHAR(100) NULL,
+    Rept_Cadena VARCHAR(4000) NULL,
+    Rept_Cadena2 VARCHAR(4000) NULL,
+    Rept_Cadena3 VARCHAR(4000) NULL,
+    Rept_Basico BIT NULL,
+    Rept_Sql VARCHAR(4000) NULL,
+    Rept_Sql2 VARCHAR(4000) NULL,
+    Rept_Sql3 VARCHAR(4000) NULL,
+    Rept_ReporteX BIT NULL,
+    Rept_Tablero INT NULL,
+    Rept_StoredProc VARCHAR(128) NULL,
+    Rept_Estatus VARCHAR(10) NULL,
+    Rept_Common_Template BIT NULL,
+    Rept_GenerateXLS BIT NULL,
+    Rept_GenerateXML BIT NULL,
+    Rept_IdHelpMail INT NULL
+);
+
+IF OBJECT_ID('TIPOP_TIPO_PREGUNTAS', 'U') IS NULL
+CREATE TABLE TIPOP_TIPO_PREGUNTAS (
+    TIPOP_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    TIPOP_REPORTE INT NULL
+);
+
+IF OBJECT_ID('PREG_PREGUNTAS', 'U') IS NULL
+CREATE TABLE PREG_PREGUNTAS (
+    Preg_Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Preg_TipoPreg_Id INT NULL
+);
+
+IF OBJECT_ID('TRP_REPORTS_QUESTIONS', 'U') IS NULL
+CREATE TABLE TRP_REPORTS_QUESTIONS (
+    PROMPT_INDEX INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    REPORT_ID INT NULL,
+    FIELD_NAME VARCHAR(100) NULL,
+    FILTER_PROMPT VARCHAR(255) NULL,
+    FIELD_TYPE VARCHAR(50) NULL,
+    FIELD_TABLE VARCHAR(128) NULL,
+    LABEL VARCHAR(100) NULL,
+    PANEL_ID VARCHAR(50) NULL,
+    DEFAULT_VALUE VARCHAR(255) NULL,
+    FIELD_ORDER INT NULL,
+    ENVIRONMENT_VARIABLE INT NULL,
+    OBLIGATORY BIT NULL,
+    [ReadOnly] BIT NULL,
+    FILTRO_PADRE VARCHAR(255) NULL,
+    MULTIPLE BIT NULL,
+    LISTCOLUMN VARCHAR(100) NULL
+);
+
+IF OBJECT_ID('FileAttach', 'U') IS NULL
+CREATE TABLE FileAttach (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    FileName VARCHAR(255) NULL,
+    FileSize REAL NULL,
+    FileData VARBINARY(MAX) NULL,
+    ContentType VARCHAR(100) NULL,
+    ProgramSec VARCHAR(50) NULL,
+    IdSec INT NULL,
+    AttachDate DATETIME NULL
+);
+
+IF OBJECT_ID('WS_Repository', 'U') IS NULL
+CREATE TABLE WS_Repository (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    WsReport_Id INT NULL,
+    User_Ini VARCHAR(10) NULL,
+    Chain1 VARCHAR(2000) NULL,
+    Chain2 VARCHAR(2000) NULL,
+    Chain3 VARCHAR(2000) NULL,
+    SqlStatement1 VARCHAR(2000) NULL,
+    SqlStatement2 VARCHAR(2000) NULL,
+    SqlStatement3 VARCHAR(2000) NULL,
+    Actual_Prompts VARCHAR(2000) NULL,
+    Filter_Selection VARCHAR(2000) NULL,
+    Aditional_Info1 VARCHAR(2000) NULL,
+    Aditional_Info2 VARCHAR(2000) NULL,
+    Aditional_Info3 VARCHAR(2000) NULL
+);
+
+-- Internal book SubSet_Sist (CLS_Subset): a subset per header row, its processes in the detail.
+IF OBJECT_ID('iSubSet', 'U') IS NULL
+CREATE TABLE iSubSet (
+    Id_Subset INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Cod_Subset VARCHAR(50) NULL,
+    Nam_Subset VARCHAR(100) NULL,
+    Tit_Subset VARCHAR(255) NULL,
+    Tip_Fuente INT NULL,
+    Id_Fuente INT NULL,
+    Id_Filtro INT NULL,
+    Per_Nuevo INT NULL,
+    Per_Editar INT NULL,
+    Per_Borrar INT NULL,
+    Per_Editar_Grid INT NULL,
+    Btn_Excel INT NULL,
+    Btn_Email INT NULL,
+    Btn_Vista INT NULL,
+    Sel_Multiple INT NULL,
+    Plantilla_Email INT NULL,
+    Solo_Lectura INT NULL,
+    Id_Ciclo_Firmas INT NULL,
+    Permiso_Adm INT NULL,
+    Genera_Archivo INT NULL,
+    Tip_Fuente_Det INT NULL,
+    Id_Fuente_Det INT NULL,
+    Fuente_Det INT NULL,
+    Cpo_Rel_Det VARCHAR(100) NULL,
+    Cpo_Rel_Enc VARCHAR(100) NULL,
+    Erased INT NOT NULL DEFAULT 0
+);
+
+IF OBJECT_ID('iSubSet_Det', 'U') IS NULL
+CREATE TABLE iSubSet_Det (
+    Id_Subset_Proceso INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Id_Subset INT NULL,
+    Nom_Proceso VARCHAR(100) NULL,
+    Ruta_Proceso VARCHAR(500) NULL,
+    Par_Proceso VARCHAR(500) NULL,
+    Act_Despues INT NULL,
+    Visible INT NULL
+);
+
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'SubSet_Sist')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('SubSet_Sist', 'iSubSet', 'iSubSet_Det');

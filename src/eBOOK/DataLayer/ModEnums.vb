@@ -12,6 +12,13 @@ Namespace eBOOK.DataLayer
         End Enum
 
         ''' <summary>
+        ''' Connectors written between the conditions of a filter.
+        ''' </summary>
+        Public Enum SqlConector
+            [And]
+        End Enum
+
+        ''' <summary>
         ''' Generic column names of the master books; each value is the member's own name.
         ''' </summary>
         Public NotInheritable Class MasterFieldName
