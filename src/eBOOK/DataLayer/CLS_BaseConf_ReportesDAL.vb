@@ -33,7 +33,7 @@ Public Class CLS_BaseConf_ReportesDAL
         & IIf(ReportInfo.GenerateXls, 1, 0) & "," _
         & IIf(ReportInfo.GenerateXml, 1, 0) & "," _
         & ReportInfo.IdMailHelp & "," _
-        & IIf(ReportInfo.ActualizarPorChk, 1, 0) & ")" _
+        & IIf(ReportInfo.ActualizarPorChk, 1, 0) & ") SELECT SCOPE_IDENTITY()" _
         , Me.ConnectionString))
 
     End Function
@@ -226,7 +226,7 @@ Public Class CLS_BaseConf_ReportesDAL
 
 
         If Report IsNot Nothing Then
-            Dim StControls As String = "SELECT * FROM REPORTES WHERE ACTIVO = 1 "
+            Dim StControls As String = ""
             Dim NullR As New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo
 
             With Report

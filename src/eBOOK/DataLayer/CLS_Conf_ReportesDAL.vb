@@ -111,6 +111,7 @@ Public Class CLS_Conf_ReportesDAL
             sqlStatement = String.Format(My.Resources.SQLExistLanguage, My.Resources.SPFormatName, PROCNASA.Funciones.sqlEscape(ReportInfo.Name), ReportInfo.Id)
             Using cmdExists As New SqlClient.SqlCommand(sqlStatement, sqlcnx, sqlts)
                 count = CInt(cmdExists.ExecuteScalar)
+                Result = count = 1
             End Using
 
             ReportInfo.StoredProcedure = String.Format(My.Resources.SPFormat, My.Resources.SPFormatName, ReportInfo.Name.Trim.ToUpper)

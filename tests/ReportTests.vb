@@ -1,0 +1,99 @@
+''' <summary>eBOOK reports (EB-2, EB-14, EB-18 … EB-20, EB-45), subsets (EB-48), workspaces (EB-49, EB-56 … EB-58), virtual-book settings (EB-21, EB-27, EB-30), files (EB-25, EB-26) and imports (EB-31, EB-32).</summary>
+<Collection("server")>
+Public Class ReportTests
+    Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+
+    Public Sub New(fixture As ServerFixture)
+    End Sub
+
+    Private Function NewReport(Name As String) As CLS_ReportInfo
+        Return New CLS_ReportInfo With {.Name = Name, .Description = "O'Brien's sales", .ReportType = CLS_ReportInfo.eReportType.Jasper, .Configuration = "cfg",
+                                        .SQLStatement = "SELECT 1 AS One", .BookWorkSpaceId = 3, .StoredProcedure = "usp_RPT_" & Name, .GenerateXls = True, .IdMailHelp = 4}
+    End Function
+
+    <Fact>
+    Public Sub ReportDefinitionsAreSavedSearchedAndDeactivated()
+        Dim Reports As New CLS_BaseConf_ReportesDAL()
+        Dim Id = Reports.Insert(NewReport("Sales"))
+        Dim Report = Reports.GetReport(Id)
+        Assert.Equal({"Sales", "O'Brien's sales", "cfg", "SELECT 1 AS One"}, {Report.Name, Report.Description, Report.Configuration, Report.SQLStatement})
+        Assert.Equal({3, 4}, {Report.BookWorkSpaceId, Report.IdMailHelp})
+        Assert.True(Report.IsActive AndAlso Report.GenerateXls AndAlso Not Report.GenerateXml)
+        Assert.Equal(CLS_ReportInfo.eReportType.Jasper, Report.ReportType)
+
+        Report.Description = "Monthly sales"
+        Reports.Update(Report)
+        Assert.Equal("Monthly sales", Reports.GetReport("Sales").Description)
+        Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sal", .BookWorkSpaceId = 3}).Single().Id)
+        Assert.Equal("Sales", Reports.SimpleHelpFindBy(New CLS_ReportInfo With {.Id = Id}).Single().Name)
+        Assert.Equal(Id, Reports.GetId("Sales"))
+        Assert.True(Reports.HasQuestion(Id))
+
+        Reports.DeleteLogic(Id)
+        Assert.False(Reports.GetReport(Id).IsActive)
+        Assert.Empty(Reports.FindBy(New CLS_ReportInfo With {.Id = Id}))
+        Reports.Delete(Id)
+        Assert.Null(Reports.GetReport(Id))
+        Assert.Throws(Of Exception)(Function() Reports.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub ValidatedReportsGetTheirProcedureAndLoseTheirDependents()
+        Dim Reports As New CLS_Conf_ReportesDAL()
+        Dim Id = Reports.Insert(NewReport("Stock"))
+        Assert.Throws(Of Exception)(Function() Reports.Insert(NewReport("Stock")))
+        Assert.Throws(Of Exception)(Function() Reports.Insert(New CLS_ReportInfo With {.Name = " "}))
+        Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sto", .Description = "O'Brien"}).Single().Id)
+        Assert.Equal("Stock", Reports.SimpleHelp_findBy(New CLS_ReportInfo With {.Description = "O'Brien's", .Name = "Stock"}).Single().Name)
+        Assert.Contains(Reports.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("ID")) = Id)
+
+        SQLDisconectedSchema.ExecuteNonQuery(String.Format("INSERT INTO TRP_REPORTS_QUESTIONS (REPORT_ID, FIELD_NAME, FIELD_TYPE, FIELD_TABLE) VALUES ({0}, 'Since', 'date', ''), ({0}, 'Store', 'DropList', 'Stores')", Id), Cnn)
+        Dim Report = Reports.GetReport(Id)
+        Report.SQLStatement = "SELECT @Store AS Store, @Since AS Since"
+        Assert.True(Reports.UpdateBaseStoredProcedure(Report))
+        Assert.Equal("usp_RPT_STOCK", Report.StoredProcedure)
+        Dim Row = SQLDisconectedSchema.ExecuteDatatable("EXEC usp_RPT_STOCK @Store = 'North'", Cnn).Rows(0)
+        Assert.Equal({CObj("North"), DBNull.Value}, {Row("Store"), Row("Since")})
+        Report.SQLStatement = "SELECT @Store + '!' AS Store"
+        Assert.True(Reports.UpdateBaseStoredProcedure(Report))
+        Assert.Equal(CObj("North!"), SQLDisconectedSchema.ExecuteScalar("EXEC usp_RPT_STOCK @Store = 'North'", Cnn))
+
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "adm", .Iniciales = "ADM"}
+        Assert.Equal("usp_RPT_STOCK_ADM", Reports.CreateStoredProcedure("Stock", "SELECT 7 AS Seven"))
+        Assert.Equal(CObj(7), SQLDisconectedSchema.ExecuteScalar("EXEC usp_RPT_STOCK_ADM", Cnn))
+
+        Dim Relationships = Reports.LoadRelationships(Nothing, Nothing, Nothing, Nothing)
+        Assert.Equal(3, Relationships.Tables.Count)
+        Assert.Equal(1, Relationships.Tables(2).Select("REPORT_ID = " & Id).Length)
+
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO FileAttach (FileName, ProgramSec, IdSec) VALUES ('stock.jrxml', 'REPORTES', " & Id & ")", Cnn)
+        Assert.Equal(1, Reports.CleanReportFileAttach(Id))
+        Assert.Equal(2, Reports.ClearQuestions(Report))
+        Assert.Equal(0, Reports.ClearQuestions(Report))
+    End Sub
+
+    <Fact>
+    Public Sub OldStackReportsKeepLongTextAndTheirQuestions()
+        Dim Report As New CLS_CONF_REPORTES With {.Nombre = "Old stock", .Cadena = New String("c"c, 4500), .SentenciaSql = "SELECT 'x'", .Tablero = 2, .StoredProc = "usp_RPT_OLD", .GenerateXLS = True}
+        Dim Id = Report.Insert()
+        Dim Loaded As New CLS_CONF_REPORTES(Id)
+        Assert.Equal({"Old stock", "SELECT 'x'", "usp_RPT_OLD", "ACTIVO"}, {Loaded.Nombre, Loaded.SentenciaSql, Loaded.StoredProc, Loaded.Estatus})
+        Assert.Equal(4500, Loaded.Cadena.Length)
+        Assert.True(Loaded.GenerateXLS)
+        Assert.Equal(Id, CLS_CONF_REPORTES.GetId("Old stock"))
+
+        Loaded.Tablero = 5
+        Loaded.Update()
+        Assert.Equal(Id, CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Nombre = "ld sto", .Tablero = 5}).Single().Id)
+        Assert.Equal("Old stock", CLS_CONF_REPORTES.SimpleHelp_findBy(New CLS_CONF_REPORTES With {.StoredProc = "OLD"}).Single().Nombre)
+
+        Assert.False(Loaded.HasQuestion())
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO TIPOP_TIPO_PREGUNTAS (TIPOP_REPORTE) VALUES (" & Id & "); INSERT INTO PREG_PREGUNTAS (Preg_TipoPreg_Id) VALUES (SCOPE_IDENTITY())", Cnn)
+        Assert.True(Loaded.HasQuestion())
+
+        Loaded.DeleteLogic()
+        Assert.Equal(0, New CLS_CONF_REPORTES(Id).Id)
+        Loaded.Delete()
+        Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Id = Id, .Estatus = "INACTIVO"}))
+    End Sub
+End Class
