@@ -96,4 +96,65 @@ Public Class ReportTests
         Loaded.Delete()
         Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Id = Id, .Estatus = "INACTIVO"}))
     End Sub
+
+    <Fact>
+    Public Sub ReportQuestionsAreSavedFoundAndDeleted()
+        Dim Questions As New CLS_ReportQuestionDAL()
+        Questions.Insert(New CLS_ReportQuestionInfo With {.ReportId = 41, .FilterName = "Store", .FieldName = "Store's label", .FieldType = "DROPLIST",
+                                                          .FieldTable = "Stores", .DefaultValue = "North", .HelpId = 2, .Obligatorio = True})
+        Dim Question = Questions.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 41}).Single()
+        Assert.Equal({"Store", "Store's label", "DROPLIST", "Stores", "North"}, {Question.FilterName, Question.FieldName, Question.FieldType, Question.FieldTable, Question.DefaultValue})
+        Assert.Equal({41, 2}, {Question.ReportId, Question.HelpId})
+        Assert.True(Question.Obligatorio)
+
+        Question.DefaultValue = "South"
+        Question.AyudaMultiple = True
+        Questions.Update(Question)
+        Assert.Equal("South", Questions.GetVariable(Question.Id).DefaultValue)
+        Assert.DoesNotContain(Questions.GetSimpleHelpQuestionTable().Rows.Cast(Of DataRow), Function(r) CInt(r("PROMPT_INDEX")) = Question.Id)
+        Questions.Delete(Question.Id)
+        Assert.Throws(Of Exception)(Function() Questions.GetVariable(Question.Id))
+        Assert.Throws(Of Exception)(Function() Questions.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub SubsetsKeepTheirProcessesInTheirInternalBook()
+        Dim Subsets As New LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer.CLS_Subset()
+        Dim Subset As New CLS_SubsetInfo With {.Code = "SS1", .Title = "Late invoices", .SourceId = 7, .FilterId = 3, .AllowNew = True, .GenerateFile = 1,
+                                               .Processes = New List(Of CLS_SubsetProcessInfo) From {New CLS_SubsetProcessInfo With {.ProcessName = "Mail", .FullPath = "C:\p\mail.exe", .Parameters = "all", .Visible = True}}}
+        Dim Id = Subsets.Insert(Subset)
+        Dim Loaded = Subsets.GetSubSetConfiguration("SS1")
+        Assert.Equal({Id, 7, 3, 1}, {Loaded.Id, Loaded.SourceId, Loaded.FilterId, Loaded.GenerateFile})
+        Assert.True(Loaded.AllowNew AndAlso Not Loaded.AllowEdit)
+        Assert.Equal({"Mail", "ALL"}, {Loaded.Processes.Single().ProcessName, Loaded.Processes.Single().Parameters})
+
+        Loaded.Title = "Very late invoices"
+        Loaded.Processes.Add(New CLS_SubsetProcessInfo With {.ProcessName = "Print"})
+        Subsets.Update(Loaded)
+        Loaded = Subsets.GetSubSetConfiguration(Id)
+        Assert.Equal("Very late invoices", Loaded.Title)
+        Assert.Equal(2, Loaded.Processes.Count)
+        Assert.Equal(Id, Subsets.FindBy(New CLS_SubsetInfo With {.EmailTemplate = 0, .Code = "SS1"}).Single().Id)
+        Assert.Contains(Subsets.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("Id_Subset")) = Id)
+
+        Subsets.DeleteProcess(CInt(SQLDisconectedSchema.ExecuteScalar("SELECT MIN(Id_Subset_Proceso) FROM iSubSet_Det WHERE Id_Subset = " & Id, Cnn)))
+        Assert.Equal("Print", Subsets.GetSubsetProcessList(Id).Single().ProcessName)
+        Subsets.Delete(Id)
+        Assert.Equal(CObj(1), SQLDisconectedSchema.ExecuteScalar("SELECT Erased FROM iSubSet WHERE Id_Subset = " & Id, Cnn))
+        Assert.Null(Subsets.GetSubSetConfiguration(-1))
+    End Sub
+
+    <Fact>
+    Public Sub SavedWorkspacesSplitTheirTextAndComeBack()
+        Dim Workspace As New CLS_SessWorkSpace With {.WsReport_Id = 9, .User_Ini = "ADM", .Chain = New String("a"c, 2500), .SqlStatement = "SELECT 'x' FROM T", .Filter_Selection = "Store = 'N'"}
+        Dim Id = Workspace.Insert()
+        Dim Loaded As New CLS_SessWorkSpace(Id)
+        Assert.Equal({"ADM", "SELECT 'x' FROM T", "Store = 'N'"}, {Loaded.User_Ini, Loaded.SqlStatement, Loaded.Filter_Selection})
+        Assert.Equal(2500, Loaded.Chain.Length)
+
+        Loaded.Aditional_Info1 = "kept"
+        Assert.Equal(1, Loaded.Update())
+        Assert.Equal(Id, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "ADM", .Aditional_Info1 = "kept"}).Single().Id)
+        Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(-1))
+    End Sub
 End Class

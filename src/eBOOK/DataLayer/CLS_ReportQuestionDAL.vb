@@ -20,7 +20,7 @@ Public Class CLS_ReportQuestionDAL
         Dim t As DataTable
         Dim vr As CLS_ReportQuestionInfo = Nothing
         If Id > 0 Then
-            t = SqlHelper.ExecuteDatatable("SELECT * FROM TRP_REPORTS_QUESTIONS WHERE Id = " & Id, Me.ConnectionString)
+            t = SqlHelper.ExecuteDatatable("SELECT * FROM TRP_REPORTS_QUESTIONS WHERE PROMPT_INDEX = " & Id, Me.ConnectionString)
             If Not t Is Nothing AndAlso t.Rows.Count > 0 Then
                 vr = GetVariable(t.Rows(0))
             Else
@@ -35,9 +35,9 @@ Public Class CLS_ReportQuestionDAL
             .FieldName = Row("LABEL").ToString.Trim
             .CompareOperator = Row("PANEL_ID").ToString.Trim
             .FilterPrompt = Row("FILTER_PROMPT").ToString.Trim
-            .DefaultValue = Row("FILTRO_PADRE").ToString.Trim
+            .DefaultValue = Row("DEFAULT_VALUE").ToString.Trim
             If Not IsDBNull(Row("PROMPT_INDEX")) Then .Id = CInt(Row("PROMPT_INDEX"))
-            If Not IsDBNull(Row("DEFAULT_VALUE")) Then .ReportId = CInt(Row("DEFAULT_VALUE"))
+            If Not IsDBNull(Row("REPORT_ID")) Then .ReportId = CInt(Row("REPORT_ID"))
             If Not IsDBNull(Row("FIELD_ORDER")) Then .HelpId = CInt(Row("FIELD_ORDER"))
             .FieldTable = Row("FIELD_TABLE")
             .FieldType = Row("FIELD_TYPE")
@@ -59,7 +59,7 @@ Public Class CLS_ReportQuestionDAL
                                             LABEL,
                                             PANEL_ID,
                                             DEFAULT_VALUE, 
-                                            DEFAULT_VALUE, 
+                                            REPORT_ID, 
                                             FIELD_ORDER, 
                                             ENVIRONMENT_VARIABLE, 
                                             OBLIGATORY, 
@@ -67,44 +67,44 @@ Public Class CLS_ReportQuestionDAL
                                             FILTRO_PADRE, 
                                             MULTIPLE, 
                                             LISTCOLUMN
-                                        ) values (" & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.FieldType) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.FieldName) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & ", " &
+                                        ) values ('" & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.FieldType) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.FieldName) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & "', " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & "', " &
                        ReportQuestionInfo.ReportId & ", " &
                        ReportQuestionInfo.HelpId & ", " &
                        ReportQuestionInfo.EnvironmentVariable & ", " &
                        IIf(ReportQuestionInfo.Obligatorio, 1, 0) & ", " &
                        IIf(ReportQuestionInfo.SoloLectura, 1, 0) & ", " &
-                       Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & ", " &
+                       "'" & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "', " &
                        IIf(ReportQuestionInfo.AyudaMultiple, 1, 0) & ", " &
                        "null )", Me.ConnectionString))
     End Function
     Public Function Update(ByVal ReportQuestionInfo As CLS_ReportQuestionInfo) As Integer
         Return CInt(SQL.SQLDisconectedSchema.ExecuteScalar("Update TRP_REPORTS_QUESTIONS 
                                                 SET 
-                                                    FIELD_NAME = " & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & ", 
-                                                    FILTER_PROMPT = " & Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & ", 
-                                                    FIELD_TYPE = " & Funciones.sqlEscape(ReportQuestionInfo.FieldType) & ", 
-                                                    FIELD_TABLE = " & Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & ", 
-                                                    LABEL = " & Funciones.sqlEscape(ReportQuestionInfo.FieldName) & ", 
-                                                    PANEL_ID = " & Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & ", 
-                                                    DEFAULT_VALUE = " & Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & ", 
-                                                    DEFAULT_VALUE = " & ReportQuestionInfo.ReportId & ", 
+                                                    FIELD_NAME = '" & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & "', 
+                                                    FILTER_PROMPT = '" & Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & "', 
+                                                    FIELD_TYPE = '" & Funciones.sqlEscape(ReportQuestionInfo.FieldType) & "', 
+                                                    FIELD_TABLE = '" & Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & "', 
+                                                    LABEL = '" & Funciones.sqlEscape(ReportQuestionInfo.FieldName) & "', 
+                                                    PANEL_ID = '" & Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & "', 
+                                                    DEFAULT_VALUE = '" & Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & "', 
+                                                    REPORT_ID = " & ReportQuestionInfo.ReportId & ", 
                                                     FIELD_ORDER = " & ReportQuestionInfo.HelpId & ", 
                                                     ENVIRONMENT_VARIABLE = " & ReportQuestionInfo.EnvironmentVariable & ", 
                                                     OBLIGATORY = " & IIf(ReportQuestionInfo.Obligatorio, 1, 0) & ", 
                                                     ReadOnly = " & IIf(ReportQuestionInfo.SoloLectura, 1, 0) & ", 
-                                                    FILTRO_PADRE = " & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & ", 
+                                                    FILTRO_PADRE = '" & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "', 
                                                     MULTIPLE = " & IIf(ReportQuestionInfo.AyudaMultiple, "1", "0") & ", 
                                                     LISTCOLUMN = null 
                                                 Where PROMPT_INDEX = " & ReportQuestionInfo.Id & " ", Me.ConnectionString))
     End Function
     Public Function GetSimpleHelpQuestionTable() As DataTable
-        Return SqlHelper.ExecuteDatatable("SELECT * FROM tsa_app.TRP_REPORTS_QUESTIONS WHERE MULTIPLE = 0", Me.ConnectionString)
+        Return SqlHelper.ExecuteDatatable("SELECT * FROM TRP_REPORTS_QUESTIONS WHERE MULTIPLE = 0", Me.ConnectionString)
 
     End Function
     Public Function Delete(ByVal Id As Integer) As Integer
@@ -164,9 +164,9 @@ Public Class CLS_ReportQuestionDAL
                     End If
                     If .ReportId <> newobj.ReportId Then
                         If str.Trim = String.Empty Then
-                            str += " where DEFAULT_VALUE = " & .ReportId
+                            str += " where REPORT_ID = " & .ReportId
                         Else
-                            str += " and DEFAULT_VALUE = " & .ReportId
+                            str += " and REPORT_ID = " & .ReportId
                         End If
                     End If
                     If String.Compare(.FieldTable, newobj.FieldTable, True) <> 0 Then
@@ -197,7 +197,7 @@ Public Class CLS_ReportQuestionDAL
                         If Not t Is Nothing Then
                             If t.Rows.Count > 0 Then
                                 For Each dr As DataRow In t.Rows
-                                    If Not IsDBNull(dr("Id_Menu_Item")) Then l.Add(GetVariable(dr))
+                                    If Not IsDBNull(dr("PROMPT_INDEX")) Then l.Add(GetVariable(dr))
                                 Next
                             End If
                         End If

@@ -631,12 +631,12 @@ Namespace eBook.DataLayer
                         '*******************************************************************************************************
                         '** Crear el Where 
                         '*******************************************************************************************************
-                        Filtro = "WHERE"
+                        Filtro = "WHERE 1 = 1"
                         With SubSet
 
                             'Por Plantilla de Correo 
                             If .EmailTemplate <> Comparativo.EmailTemplate Then
-                                Filtro = Filtro & String.Format(" [{0}] = {1}", CLS_SubsetInfo.Columnas.EmailTemplate, CType(.EmailTemplate, String))
+                                Filtro = Filtro & String.Format(" And [{0}] = {1}", CLS_SubsetInfo.Columnas.EmailTemplate, CType(.EmailTemplate, String))
                             End If
 
                             'Por Filtro 

@@ -49,7 +49,7 @@ Namespace eBOOK.DataLayer
         Private Sub Load(ByVal Id As Integer)
 
             Try
-                Dim dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from  CORE_FND.WS_Repository  where Id = {0}", Id), CONFIG.SystemConnectionString)
+                Dim dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from  WS_Repository  where Id = {0}", Id), CONFIG.SystemConnectionString)
 
                 If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                     Dim dr As DataRow = dt.Rows(0)
@@ -90,18 +90,18 @@ Namespace eBOOK.DataLayer
                 Return "INSERT INTO WS_Repository(WsReport_Id,User_Ini,Chain1,Chain2,Chain3,SqlStatement1,SqlStatement2,SqlStatement3," &
                                 "Actual_Prompts,Filter_Selection,Aditional_Info1,Aditional_Info2,Aditional_Info3) Values(" &
                                 Me.WsReport_Id & "," &
-                                Funciones.sqlEscape(Me.User_Ini.Trim()) & "," &
-                                Funciones.sqlEscape(Mid(Me.Chain.Trim(), 1, 2000)) & "," &
-                                Funciones.sqlEscape(Mid(Me.Chain.Trim(), 2001, 2000)) & "," &
-                                Funciones.sqlEscape(Mid(Me.Chain.Trim(), 4001, 2000)) & "," &
-                                Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 1, 2000)) & "," &
-                                Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 2001, 2000)) & "," &
-                                Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 4001, 2000)) & "," &
-                                Funciones.sqlEscape(Me.Actual_Prompts.Trim()) & "," &
-                                Funciones.sqlEscape(Me.Filter_Selection.Trim()) & "," &
-                                Funciones.sqlEscape(Me.Aditional_Info1.Trim()) & "," &
-                                Funciones.sqlEscape(Me.Aditional_Info2.Trim()) & "," &
-                                Funciones.sqlEscape(Me.Aditional_Info3.Trim()) & ")"
+                                "'" & Funciones.sqlEscape(Me.User_Ini.Trim()) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.Chain.Trim(), 1, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.Chain.Trim(), 2001, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.Chain.Trim(), 4001, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 1, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 2001, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Mid(Me.SqlStatement.Trim(), 4001, 2000)) & "'," &
+                                "'" & Funciones.sqlEscape(Me.Actual_Prompts.Trim()) & "'," &
+                                "'" & Funciones.sqlEscape(Me.Filter_Selection.Trim()) & "'," &
+                                "'" & Funciones.sqlEscape(Me.Aditional_Info1.Trim()) & "'," &
+                                "'" & Funciones.sqlEscape(Me.Aditional_Info2.Trim()) & "'," &
+                                "'" & Funciones.sqlEscape(Me.Aditional_Info3.Trim()) & "')"
             Catch ex As Exception
                 Dim errMsg As String = "Session_WorkSpace.insert04ss() : " & ex.Message
                 Console.WriteLine(errMsg)
@@ -126,18 +126,18 @@ Namespace eBOOK.DataLayer
             Try
                 Return "Update  WS_Repository  set " &
                  "WsReport_Id = " & Me.WsReport_Id & "," &
-                 "User_Ini = " & Funciones.sqlEscape(Me.User_Ini) & "," &
-                 "Chain1 = " & Funciones.sqlEscape(Mid(Me.Chain, 1, 2000)) & "," &
-                 "Chain2 = " & Funciones.sqlEscape(Mid(Me.Chain, 2001, 2000)) & "," &
-                 "Chain3 =  " & Funciones.sqlEscape(Mid(Me.Chain, 4001, 2000)) & "," &
-                 "SqlStatement1 = " & Funciones.sqlEscape(Mid(Me.SqlStatement, 1, 2000)) & "," &
-                 "SqlStatement2 = " & Funciones.sqlEscape(Mid(Me.SqlStatement, 2001, 2000)) & "," &
-                 "SqlStatement3 = " & Funciones.sqlEscape(Mid(Me.SqlStatement, 4001, 2000)) & "," &
-                 "Actual_Prompts = " & Funciones.sqlEscape(Me.Actual_Prompts) & "," &
-                 "Filter_Selection = " & Funciones.sqlEscape(Me.Filter_Selection) & "," &
-                 "Aditional_Info1 = " & Funciones.sqlEscape(Me.Aditional_Info1) & "," &
-                 "Aditional_Info2 = " & Funciones.sqlEscape(Me.Aditional_Info2) & "," &
-                 "Aditional_Info3 = " & Funciones.sqlEscape(Me.Aditional_Info3) & "  where Id = " & Me.Id & " "
+                 "User_Ini = '" & Funciones.sqlEscape(Me.User_Ini) & "'," &
+                 "Chain1 = '" & Funciones.sqlEscape(Mid(Me.Chain, 1, 2000)) & "'," &
+                 "Chain2 = '" & Funciones.sqlEscape(Mid(Me.Chain, 2001, 2000)) & "'," &
+                 "Chain3 =  '" & Funciones.sqlEscape(Mid(Me.Chain, 4001, 2000)) & "'," &
+                 "SqlStatement1 = '" & Funciones.sqlEscape(Mid(Me.SqlStatement, 1, 2000)) & "'," &
+                 "SqlStatement2 = '" & Funciones.sqlEscape(Mid(Me.SqlStatement, 2001, 2000)) & "'," &
+                 "SqlStatement3 = '" & Funciones.sqlEscape(Mid(Me.SqlStatement, 4001, 2000)) & "'," &
+                 "Actual_Prompts = '" & Funciones.sqlEscape(Me.Actual_Prompts) & "'," &
+                 "Filter_Selection = '" & Funciones.sqlEscape(Me.Filter_Selection) & "'," &
+                 "Aditional_Info1 = '" & Funciones.sqlEscape(Me.Aditional_Info1) & "'," &
+                 "Aditional_Info2 = '" & Funciones.sqlEscape(Me.Aditional_Info2) & "'," &
+                 "Aditional_Info3 = '" & Funciones.sqlEscape(Me.Aditional_Info3) & "'  where Id = " & Me.Id & " "
 
             Catch ex As Exception
                 Dim errMsg As String = "Session_WorkSpace.update(): " & ex.Message
@@ -173,23 +173,23 @@ Namespace eBOOK.DataLayer
                         ' The condition itself uses the value as given.
                         If Not .Actual_Prompts.Trim.ToUpper = sqlbase.Actual_Prompts.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" Actual_Prompts = {0} ", Funciones.sqlEscape(.Actual_Prompts))
+                            sqlwhere.AppendFormat(" Actual_Prompts = '{0}' ", Funciones.sqlEscape(.Actual_Prompts))
                         End If
                         If Not .Aditional_Info1.Trim.ToUpper = sqlbase.Aditional_Info1.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" Aditional_Info1 = {0} ", Funciones.sqlEscape(.Aditional_Info1))
+                            sqlwhere.AppendFormat(" Aditional_Info1 = '{0}' ", Funciones.sqlEscape(.Aditional_Info1))
                         End If
                         If Not .Aditional_Info2.Trim.ToUpper = sqlbase.Aditional_Info2.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" Aditional_Info2 = {0} ", Funciones.sqlEscape(.Aditional_Info2))
+                            sqlwhere.AppendFormat(" Aditional_Info2 = '{0}' ", Funciones.sqlEscape(.Aditional_Info2))
                         End If
                         If Not .Aditional_Info3.Trim.ToUpper = sqlbase.Aditional_Info3.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" Aditional_Info3 = {0} ", Funciones.sqlEscape(.Aditional_Info3))
+                            sqlwhere.AppendFormat(" Aditional_Info3 = '{0}' ", Funciones.sqlEscape(.Aditional_Info3))
                         End If
                         If Not .Filter_Selection.Trim.ToUpper = sqlbase.Filter_Selection.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" Filter_Selection = {0} ", Funciones.sqlEscape(.Filter_Selection))
+                            sqlwhere.AppendFormat(" Filter_Selection = '{0}' ", Funciones.sqlEscape(.Filter_Selection))
                         End If
                         If Not .Id = sqlbase.Id Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
@@ -197,7 +197,7 @@ Namespace eBOOK.DataLayer
                         End If
                         If Not .User_Ini.Trim.ToUpper = sqlbase.User_Ini.Trim.ToUpper Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
-                            sqlwhere.AppendFormat(" User_Ini = {0} ", Funciones.sqlEscape(.User_Ini))
+                            sqlwhere.AppendFormat(" User_Ini = '{0}' ", Funciones.sqlEscape(.User_Ini))
                         End If
                         If Not .WsReport_Id = sqlbase.WsReport_Id Then
                             If Not sqlwhere.ToString.Trim() = String.Empty Then sqlwhere.Append(" and ")
