@@ -157,4 +157,21 @@ Public Class ReportTests
         Assert.Equal(Id, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "ADM", .Aditional_Info1 = "kept"}).Single().Id)
         Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(-1))
     End Sub
+
+    <Fact>
+    Public Sub ImportFilesAreCheckedBeforeTheyAreRead()
+        Dim Workbook = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "Stores.xls"))
+        Dim NotAWorkbook = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xls")
+        File.WriteAllText(NotAWorkbook, "Code,Name")
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(Workbook))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(NotAWorkbook))
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile("stores.dbf"))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile("stores.csv"))
+
+        Dim Length As Long
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(Workbook, Length))
+        Assert.Equal(New FileInfo(Workbook).Length, Length)
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(NotAWorkbook & ".gone", Length))
+        Assert.Equal("O''Brien''s", CLS_EXCEL_SUPPORT_DATA.sqlEscape("O'Brien's"))
+    End Sub
 End Class
