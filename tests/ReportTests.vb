@@ -174,4 +174,45 @@ Public Class ReportTests
         Assert.False(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(NotAWorkbook & ".gone", Length))
         Assert.Equal("O''Brien''s", CLS_EXCEL_SUPPORT_DATA.sqlEscape("O'Brien's"))
     End Sub
+
+    <Fact>
+    Public Sub WorkspaceDetailRowsGoToTheTableAfuserNames()
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "adm", .Iniciales = "ADM"}
+        Assert.Equal("iWSMaxDetail", CLS_WSMAXDETAIL.getEncTableName())
+        Assert.Equal(CInt(SQLDisconectedSchema.ExecuteScalar("SELECT Id FROM tBOOK WHERE Nombre = 'WSMaxDetail_Sist'", Cnn)), CLS_WSMAXDETAIL.getInternalBookId())
+        Dim Detail As New CLS_WSMAXDETAIL With {.WS_Id = 77, .DetailBookId = 5, .DetailViewId = 6, .NumDocColumn = "Folio"}
+        Detail.Id = Detail.insert()
+        Dim Loaded As New CLS_WSMAXDETAIL(77)
+        Assert.Equal({Detail.Id, 5, 6}, {Loaded.Id, Loaded.DetailBookId, Loaded.DetailViewId})
+        Assert.Equal("Folio", Loaded.NumDocColumn)
+
+        Loaded.NumDocColumn = "Doc's number"
+        Loaded.DetailViewId = 8
+        Assert.Equal(1, Loaded.update())
+        Dim Row = CLS_WSMAXDETAIL.getWSMaxDetailEnc(77).Rows(0)
+        Assert.Equal({CObj("Doc's number"), CObj(8), CObj("ADM")}, {Row("NumDocColumn"), Row("DetailViewId"), Row("UserU")})
+    End Sub
+
+    <Fact>
+    Public Sub WorkspaceTablesAreBuiltFromTheirSql()
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "adm", .Iniciales = "ADM"}
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE WsSales (Store VARCHAR(10), Total INT); INSERT INTO WsSales VALUES ('n', 10), ('s', 20);" &
+                                             "INSERT INTO tBOOKM (TableName, Nombre, Estado) VALUES ('WS_SALES', 'Sales', 3); INSERT INTO tREPM (MaxIndexFolder) VALUES ('WS_SALES')", Cnn)
+        Try
+            CLS_WorkSpace.BuildTable("select Store, Total from WsSales where Total > 15", "WS_SALES")
+            Dim Built = SQLDisconectedSchema.ExecuteDatatable("SELECT Id, Store, Total FROM WS_SALES", Cnn)
+            Assert.Equal({CObj(1), CObj("s"), CObj(20)}, Built.Rows.Cast(Of DataRow).Single().ItemArray)
+            Assert.Contains(CLS_WorkSpace.GetWorkSpacesAvailable().Rows.Cast(Of DataRow), Function(r) r("NWorkSpace").ToString = "WS_SALES - Sales")
+
+            CLS_WorkSpace.ReBuildTable("select Store from WsSales", "WS_SALES")
+            Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM WS_SALES", Cnn))
+            Assert.Equal(CObj(1), SQLDisconectedSchema.ExecuteScalar("SELECT Estado FROM tBOOKM WHERE TableName = 'WS_SALES'", Cnn))
+            Assert.Equal(CObj("ADM"), SQLDisconectedSchema.ExecuteScalar("SELECT MaxIndexUser FROM tREPM WHERE MaxIndexFolder = 'WS_SALES'", Cnn))
+            Assert.Empty(CLS_WorkSpace.GetWorkSpacesAvailable().Rows)
+            SQLDisconectedSchema.ExecuteNonQuery("UPDATE tBOOK SET MaxIndFolder = 'WS_SALES' WHERE Nombre = 'WSMaxDetail_Sist'", Cnn)
+            Assert.Equal(1, CLS_WorkSpace.GetSimpleHelpTable().Rows.Count)
+        Finally
+            SQLDisconectedSchema.ExecuteNonQuery("DROP TABLE WsSales; DROP TABLE WS_SALES", Cnn)
+        End Try
+    End Sub
 End Class

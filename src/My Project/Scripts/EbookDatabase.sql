@@ -260,3 +260,54 @@ CREATE TABLE iSubSet_Det (
 
 IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'SubSet_Sist')
 INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('SubSet_Sist', 'iSubSet', 'iSubSet_Det');
+
+-- Workspaces (CLS_WSMAXDETAIL, CLS_WorkSpace): the max-detail rows sit in the table that Afuser_L names; tBOOK, tBOOKM and tREPM describe the workspace tables.
+IF OBJECT_ID('Afuser_L', 'U') IS NULL
+CREATE TABLE Afuser_L (
+    EncTabName VARCHAR(128) NULL,
+    EncFldTab VARCHAR(128) NULL
+);
+
+IF OBJECT_ID('iWSMaxDetail', 'U') IS NULL
+CREATE TABLE iWSMaxDetail (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    DateI DATETIME NULL,
+    UserI VARCHAR(10) NULL,
+    DateU DATETIME NULL,
+    UserU VARCHAR(10) NULL,
+    WS_Id INT NULL,
+    DetailBookId INT NULL,
+    DetailViewId INT NULL,
+    NumDocColumn VARCHAR(128) NULL
+);
+
+IF NOT EXISTS (SELECT * FROM Afuser_L)
+INSERT INTO Afuser_L (EncTabName, EncFldTab) VALUES ('iWSMaxDetail', 'WS_Id');
+
+IF OBJECT_ID('tBOOK', 'U') IS NULL
+CREATE TABLE tBOOK (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(100) NULL,
+    TableNameM VARCHAR(128) NULL,
+    MaxIndPerDoc INT NULL,
+    MaxIndFolder VARCHAR(128) NULL
+);
+
+IF NOT EXISTS (SELECT * FROM tBOOK WHERE Nombre = 'WSMaxDetail_Sist')
+INSERT INTO tBOOK (Nombre) VALUES ('WSMaxDetail_Sist');
+
+IF OBJECT_ID('tBOOKM', 'U') IS NULL
+CREATE TABLE tBOOKM (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    TableName VARCHAR(128) NULL,
+    Nombre VARCHAR(100) NULL,
+    Estado INT NULL,
+    MaxAllowedLevels INT NULL
+);
+
+IF OBJECT_ID('tREPM', 'U') IS NULL
+CREATE TABLE tREPM (
+    MaxIndexFolder VARCHAR(128) NULL,
+    MaxIndexUser VARCHAR(10) NULL,
+    MaxIndexLevels INT NULL
+);

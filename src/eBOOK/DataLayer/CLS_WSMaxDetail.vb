@@ -132,7 +132,7 @@ Public Class CLS_WSMAXDETAIL
                         sqlStatement = "INSERT INTO"
                         sqlStatement &= " " & EncTabName & "(DateI,UserI,WS_Id,DetailBookId,DetailViewId,NumDocColumn)  VALUES (GETDATE(),'" & _
                             UserInits & "'," & _WS_Id & "," & _DetailBookId & "," & _DetailViewId & "," & _
-                            Funciones.sqlEscape(_NumDocColumn) & ");"
+                            "'" & Funciones.sqlEscape(_NumDocColumn) & "');"
                         sqlStatement &= " Select Cast(SCOPE_IDENTITY() as Integer)"
                         sqlStatement &= "; "
 
@@ -183,11 +183,11 @@ Public Class CLS_WSMAXDETAIL
 
                     If EncTabName.Trim <> String.Empty AndAlso EncFldTab.Trim <> String.Empty Then
 
-                        sqlStatement = "DECLARE @CADU1 VARCHAR(5), @CadV1 VARCHAR(5) SELECT @CADU1='" & EncTabName & "', @CadV1='WS" & _Id & "' "
+                        sqlStatement = "DECLARE @CADU1 VARCHAR(128), @CadV1 VARCHAR(5) SELECT @CADU1='" & EncTabName & "', @CadV1='WS" & _Id & "' "
                         sqlStatement &= "SET @CADU1 = (ISNULL(Replace('" & EncTabName & "',@CadV1,''),@CADU1)) " & _
                             "EXEC(' UPDATE ' + @CADU1 + ' SET DateU = GETDATE(), UserU = ''" & UserInits & "'' WHERE Id = " & _Id & _
                             "; UPDATE ' + @CADU1 + ' SET WS_Id=" & _WS_Id & ",DetailBookId=" & _DetailBookId & ",DetailViewId=" & _DetailViewId & _
-                            ",NumDocColumn=" & Funciones.sqlEscape(_NumDocColumn) & " WHERE Id = " & Math.Abs(_Id) & "')"
+                            ",NumDocColumn=''" & Funciones.sqlEscape(Funciones.sqlEscape(_NumDocColumn)) & "'' WHERE Id = " & Math.Abs(_Id) & "')"
                         sqlStatement &= " SELECT @@ROWCOUNT"
                         sqlStatement = "BEGIN " & sqlStatement & " END"
                         id = SqlHelper.ExecuteScalar(sqlStatement, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
@@ -362,7 +362,6 @@ Public Class CLS_WorkSpace
             'First try to drop the table.
             sqlCommand = New StringBuilder()
             sqlCommand.AppendLine("DROP TABLE IF EXISTS " & TableName & ";")
-            sqlCommand.AppendLine("SELECT Id AS Folder INTO " & TableName & " ")
             sqlCommand.AppendLine(Mid(SqlStatement.Trim.ToUpper, 1, InStr(SqlStatement.Trim.ToUpper, " FROM") - 1) & " INTO " & TableName & _
                                   " " & Mid(SqlStatement.Trim.ToUpper, InStr(SqlStatement.Trim.ToUpper, " FROM")) & " ")
             SqlHelper.ExecuteNonQuery(sqlCommand.ToString, PROCNASA.GLOBAL.CONFIG.SystemConnectionString, 90)
