@@ -269,11 +269,25 @@ Namespace SqlServerStandIn
             Dim types = columns.Select(Function(c) TdsType.FromSqlType(c.SqlType)).ToArray()
             _w.U8(&H81) : _w.Num(types.Length, 2)
             For i = 0 To types.Length - 1
-                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8), 2) ' user type; flags: nullable, updatable unknown
+                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8) Or If(columns(i).IsIdentity, &H10, 0), 2) ' user type; flags: nullable, updatable unknown, identity
                 types(i).WriteInfo(_w)
                 Dim name = If(columns(i).Name, "")
                 _w.BVarChar(name.Substring(0, Math.Min(name.Length, 128)))
             Next
+            ' Browse mode: the tables (TABNAME) and where each column comes from (COLINFO: table, key, expression, other name).
+            Dim tables = columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
+            If tables.Count > 0 Then
+                Dim renamed = Function(c As ResultColumn) c.BaseTable IsNot Nothing AndAlso c.BaseColumn <> c.Name
+                _w.U8(&HA4) : _w.Num(tables.Sum(Function(t) 3 + 2 * t.Length), 2)
+                For Each t In tables : _w.U8(1) : _w.UsVarChar(t) : Next
+                _w.U8(&HA5) : _w.Num(columns.Sum(Function(c) 3 + If(renamed(c), 1 + 2 * c.BaseColumn.Length, 0)), 2)
+                For i = 0 To columns.Count - 1
+                    Dim c = columns(i)
+                    _w.U8(CByte(i + 1)) : _w.U8(CByte(If(c.BaseTable Is Nothing, 0, tables.FindIndex(Function(t) String.Equals(t, c.BaseTable, StringComparison.OrdinalIgnoreCase)) + 1)))
+                    _w.U8(CByte(If(c.BaseTable Is Nothing, 4, 0) Or If(c.IsKey, 8, 0) Or If(renamed(c), &H20, 0)))
+                    If renamed(c) Then _w.BVarChar(c.BaseColumn)
+                Next
+            End If
             Dim n = 0L
             For Each row In If(rows, Enumerable.Empty(Of Object()))
                 _w.U8(&HD1)
