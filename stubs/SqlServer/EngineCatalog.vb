@@ -6,6 +6,8 @@ Namespace SqlServerStandIn
         Public Name As String
         Public SqlType As String
         Public Identity As Boolean
+        ''' <summary>The column's default as SQLite holds it; Nothing when it has none.</summary>
+        Public DefaultSql As String
     End Class
 
     Partial Friend Class Session
@@ -65,7 +67,8 @@ Namespace SqlServerStandIn
             Return rows.Select(Function(r) New ColumnInfo With {
                 .Name = CStr(r(1)),
                 .Identity = CStr(r(2)) = "INTEGER" AndAlso CLng(r(5)) <> 0,
-                .SqlType = Canonical(CStr(r(2)))}).ToList()
+                .SqlType = Canonical(CStr(r(2))),
+                .DefaultSql = If(r(4) Is DBNull.Value, Nothing, CStr(r(4)))}).ToList()
         End Function
 
         Friend Function ColumnTypes(name As String, db As String) As Dictionary(Of String, String)

@@ -312,7 +312,7 @@ Namespace SqlServerStandIn
                     Else
                         source = "VALUES " & String.Join(", ", v.RowValues.Select(Function(r)
                                                                                        If r.ColumnValues.Count <> names.Count Then Throw New SqlServerError(213, "Column name or number of supplied values does not match table definition.")
-                                                                                       Return "(" & String.Join(", ", r.ColumnValues.Select(Function(e, i) Store(tr.Expr(e), types(i)))) & ")"
+                                                                                       Return "(" & String.Join(", ", r.ColumnValues.Select(Function(e, i) Store(If(TypeOf e Is DefaultLiteral, If(cols.First(Function(c) c.Name.Equals(names(i), StringComparison.OrdinalIgnoreCase)).DefaultSql, "NULL"), tr.Expr(e)), types(i)))) & ")"
                                                                                    End Function))
                     End If
                 Case TypeOf ins.InsertSource Is SelectInsertSource
