@@ -215,4 +215,68 @@ Public Class ReportTests
             SQLDisconectedSchema.ExecuteNonQuery("DROP TABLE WsSales; DROP TABLE WS_SALES", Cnn)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub VirtualBookSourcesAreKeptPerBook()
+        Dim Source As New CLS_Conf_TransfVirtual With {.UCve_bloq = 31, .UServidor = "127.0.0.2", .UUsuario = "reader", .UPassword = "p'w", .UDatabase = "Sales",
+                                                       .UTable = "Orders", .UKeyCol = "OrderId", .UStoredProcedure = "spUpdateTable_Orders", .Puerto = 1433}
+        Source.Insert()
+        Dim Loaded = CLS_Conf_TransfVirtual.getObjectFromBookId(31)
+        Assert.Equal({"127.0.0.2", "p'w", "Orders", "OrderId"}, {Loaded.UServidor, Loaded.UPassword, Loaded.UTable, Loaded.UKeyCol})
+        Assert.Equal(1433, Loaded.Puerto)
+
+        Loaded.UTable = "Orders2"
+        Loaded.Update()
+        Assert.Equal("Orders2", New CLS_Conf_TransfVirtual(Loaded.UId).UTable)
+        Assert.Equal(Loaded.UId, CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 31, .UDatabase = "Sales"}).Single().UId)
+        Assert.Equal(1, Loaded.getConf_VirtualFromProcedure("spUpdateTable_Orders").Rows.Count)
+
+        Loaded.GetInsertScriptOracle("db.example", "scott", "tiger", "ORCL", "spUpdateTable_Ora", "ORCLPDB", "TCP", "1521", "1")
+        Dim Oracle = Loaded.getConf_VirtualFromProcedure("spUpdateTable_Ora").Rows(0)
+        Assert.Equal({CObj("ORCLPDB"), CObj(1521), CObj(1)}, {Oracle("Service_Name"), Oracle("Puerto"), Oracle("ProveedorBD")})
+        Loaded.GetUpdateScriptOracle("db.example", "scott", "lion", "ORCL", "spUpdateTable_Ora", "ORCLPDB", "TCP", "1522", "1", CInt(Oracle("Id_")))
+        Assert.Equal(1522, New CLS_Conf_TransfVirtual(CInt(Oracle("Id_"))).Puerto)
+        Assert.Throws(Of Exception)(Sub() Loaded.GetInsertScriptOracle("db", "u", "p", "d", "sp", "s", "TCP", "port", "1"))
+
+        Loaded.Delete(Loaded.UId)
+        Assert.Equal(0, CLS_Conf_TransfVirtual.getObjectFromBookId(31).UId)
+    End Sub
+
+    <Fact>
+    Public Sub VirtualBookColumnsAreSetUpInTheBookDatabase()
+        Dim Setup As New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = 52, .templateCode = 8, .BookName = "Stores", .WorkSheetName = "Stores", .lastFileImported = "Stores.xls",
+                                                         .IncludeColumn = {"Y", "N"}, .ColumnName = {"Code", "Name"}, .ColumnType = {"Texto", "Texto"}, .KeyColumn = {"S", "N"}, .OriginalName = {"Code", "Name"}}
+        Setup.saveConf()
+        Dim Loaded As New CLS_FILE_VIRTUAL_CNF_DATA(52, 8, "Stores")
+        Assert.Equal({"Code", "Name"}, Loaded.ColumnName)
+        Assert.Equal({"Y", "N"}, Loaded.IncludeColumn)
+        Assert.Equal("Stores.xls", Loaded.lastFileImported)
+        Dim ByBook As New CLS_FILE_VIRTUAL_CNF_DATA(52)
+        Assert.Equal(52, ByBook.bookCode)
+        Assert.Equal({0}, ByBook.ColumnCode)
+        Assert.Equal(CObj("Code"), CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(8).Rows.Cast(Of DataRow).Single()("COLUMN_NAME"))
+
+        Dim Columns = CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(8).Clone()
+        Columns.Columns.Add("WORKSHEET_NAME") : Columns.Columns.Add("LAST_FILE_IMPORTED") : Columns.Columns.Add("INCLUIDO")
+        Columns.Rows.Add("Total", Nothing, "Numero", "Sheet1", "Other.xls", "Y")
+        Assert.Equal(0, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(8, Columns))
+        Assert.Equal(CObj("Total"), CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(8).Rows.Cast(Of DataRow).Single()("COLUMN_NAME"))
+        Assert.Equal(-1, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(8, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub VirtualBookColumnRowsAreSavedInConfbloq()
+        Dim Column As New CLS_FileVirtualConf With {.Cve_Bloq = 61, .Id_Doc = 4, .Hoja_Trabajo = "Stores", .Des_Bloq = "O'Brien's stores", .Ult_Archivo = "Stores.xls",
+                                                    .Inc_Col = "Y", .Nom_Col = "Code", .Tip_Col = "Texto", .Key_Col = "S", .Org_Col = "Code", .Ult_Import = New Date(2026, 5, 1)}
+        Dim Id = Column.Insert()
+        Dim Loaded As New CLS_FileVirtualConf(Id)
+        Assert.Equal({"O'Brien's stores", "Code", "Y"}, {Loaded.Des_Bloq, Loaded.Nom_Col, Loaded.Inc_Col})
+        Assert.Equal(New Date(2026, 5, 1), Loaded.Ult_Import)
+
+        Loaded.Nom_Col = "StoreCode"
+        Loaded.Update()
+        Assert.Equal(Id, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 61, .Nom_Col = "StoreCode"}).Single().Id)
+        Assert.Null(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 61, .Nom_Col = "Code"}))
+        Assert.Throws(Of Exception)(Function() CLS_FileVirtualConf.FindBy(Nothing))
+    End Sub
 End Class

@@ -311,3 +311,60 @@ CREATE TABLE tREPM (
     MaxIndexUser VARCHAR(10) NULL,
     MaxIndexLevels INT NULL
 );
+
+-- Virtual books (CLS_Conf_TransfVirtual, CLS_FileVirtualConf, CLS_FILE_VIRTUAL_CNF_DATA): external-source settings and the column setup of imported files.
+IF OBJECT_ID('Conf_TransfVirtual', 'U') IS NULL
+CREATE TABLE Conf_TransfVirtual (
+    Id_ INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    cve_Bloq INT NULL,
+    Servidor VARCHAR(255) NULL,
+    Usuario VARCHAR(100) NULL,
+    Pass VARCHAR(100) NULL,
+    [DataBase] VARCHAR(128) NULL,
+    Tbl_Schema VARCHAR(128) NULL,
+    Tbl VARCHAR(128) NULL,
+    Key_Col VARCHAR(128) NULL,
+    Tbl_Equiv VARCHAR(128) NULL,
+    Stor_Proc VARCHAR(128) NULL,
+    AvanceAct INT NULL,
+    Replicar INT NULL,
+    UseFile INT NULL,
+    FileName VARCHAR(500) NULL,
+    WorkSheet VARCHAR(128) NULL,
+    Service_Name VARCHAR(128) NULL,
+    Protocolo VARCHAR(20) NULL,
+    Puerto INT NULL,
+    ProveedorBD INT NULL
+);
+
+IF OBJECT_ID('confbloq', 'U') IS NULL
+CREATE TABLE confbloq (
+    id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Cve_Bloq INT NULL,
+    Id_Doc INT NULL,
+    Hoja_Trabajo VARCHAR(128) NULL,
+    Des_Bloq VARCHAR(255) NULL,
+    Ult_Import DATETIME NULL,
+    Ult_Archivo VARCHAR(500) NULL,
+    Inc_Col VARCHAR(2) NULL,
+    Nom_Col VARCHAR(128) NULL,
+    Tip_Col VARCHAR(50) NULL,
+    Key_Col VARCHAR(2) NULL,
+    Org_Col VARCHAR(128) NULL
+);
+
+IF OBJECT_ID('BOOK_VIRTUAL_COLUMN_CONF', 'U') IS NULL
+CREATE TABLE BOOK_VIRTUAL_COLUMN_CONF (
+    COLUMN_CODE INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    BOOK_CODE INT NULL DEFAULT -1,
+    TEMPLATE_CODE INT NULL,
+    BOOK_NAME VARCHAR(100) NULL,
+    WORKSHEET_NAME VARCHAR(128) NULL,
+    LAST_IMPORT_DATE DATETIME NULL,
+    LAST_FILE_IMPORTED VARCHAR(500) NULL,
+    INCLUIDO VARCHAR(2) NULL,
+    COLUMN_NAME VARCHAR(128) NULL,
+    COLUMN_TYPE VARCHAR(50) NULL,
+    COLUMN_KEY VARCHAR(2) NULL DEFAULT 'N',
+    ORIGINAL_NAME VARCHAR(128) NULL
+);

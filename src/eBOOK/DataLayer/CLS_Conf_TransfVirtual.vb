@@ -260,7 +260,7 @@ Public Class CLS_Conf_TransfVirtual
             StrFields.Append("Servidor, ")
             StrFields.Append("Usuario, ")
             StrFields.Append("Pass, ")
-            StrFields.Append("DataBase, ")
+            StrFields.Append("[DataBase], ")
             StrFields.Append("Tbl_Schema, ")
             StrFields.Append("Tbl, ")
             StrFields.Append("Key_Col, ")
@@ -357,7 +357,7 @@ Public Class CLS_Conf_TransfVirtual
             strFields.Append(sqlEscape(m_uuser))
             strFields.Append("', Pass='")
             strFields.Append(sqlEscape(m_upass))
-            strFields.Append("', DataBase='")
+            strFields.Append("', [DataBase]='")
             strFields.Append(sqlEscape(m_udatabase))
             strFields.Append("', Tbl_Schema='")
             strFields.Append(sqlEscape(m_utsch))
@@ -385,7 +385,7 @@ Public Class CLS_Conf_TransfVirtual
             strFields.Append(sqlEscape(m_puerto))
             strFields.Append("', ProveedorBD='")
             strFields.Append(sqlEscape(m_ProveedorBD))
-            strFields.Append(";"c)
+            strFields.Append("' WHERE Id_ = " & m_uId & ";")
 
             strUpdate = strFields.ToString
 
@@ -430,11 +430,11 @@ Public Class CLS_Conf_TransfVirtual
     End Sub
 
     ''' <summary>
-    ''' Filters on Id_, the same column that LoadProperties(id) uses.
+    ''' Filters on Cve_Bloq, the book of the settings.
     ''' </summary>
     Private Sub LoadPropertiesbyBook(id As Integer)
 
-        Dim sql = "SELECT * FROM Conf_TransfVirtual WHERE Id_ = " + CStr(id)
+        Dim sql = "SELECT * FROM Conf_TransfVirtual WHERE Cve_Bloq = " + CStr(id)
 
         LoadProperties(id, sql)
 
@@ -537,7 +537,7 @@ Public Class CLS_Conf_TransfVirtual
         Sql += "Servidor, "
         Sql += "Usuario, "
         Sql += "Pass, "
-        Sql += "DataBase, "
+        Sql += "[DataBase], "
         Sql += "Tbl_Schema, "
         Sql += "Tbl, "
         Sql += "Key_Col, "
@@ -581,7 +581,7 @@ Public Class CLS_Conf_TransfVirtual
             StrFields.Append("Servidor, ")
             StrFields.Append("Usuario, ")
             StrFields.Append("Pass, ")
-            StrFields.Append("DataBase, ")
+            StrFields.Append("[DataBase], ")
             StrFields.Append("Stor_Proc, ")
             StrFields.Append("Service_Name, ")
             StrFields.Append("Protocolo, ")
@@ -631,7 +631,7 @@ Public Class CLS_Conf_TransfVirtual
             strFields.Append(sqlEscape(m_uusuario))
             strFields.Append("', Pass='")
             strFields.Append(sqlEscape(m_upassword))
-            strFields.Append("', DataBase='")
+            strFields.Append("', [DataBase]='")
             strFields.Append(sqlEscape(m_udatabase))
             strFields.Append("', Stor_Proc='")
             strFields.Append(sqlEscape(m_ustoredprocedure))
@@ -726,9 +726,9 @@ Public Class CLS_Conf_TransfVirtual
                 End If
                 If Conf.UDatabase <> tmp.UDatabase Then
                     If filters.Trim = String.Empty Then
-                        filters += " DataBase = " + "'" + sqlEscape(Conf.UDatabase) + "'"
+                        filters += " [DataBase] = " + "'" + sqlEscape(Conf.UDatabase) + "'"
                     Else
-                        filters += " AND DataBase = " + "'" + sqlEscape(Conf.UDatabase) + "'"
+                        filters += " AND [DataBase] = " + "'" + sqlEscape(Conf.UDatabase) + "'"
                     End If
                 End If
                 If Conf.UId <> tmp.UId Then

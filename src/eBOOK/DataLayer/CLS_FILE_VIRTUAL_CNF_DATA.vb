@@ -144,7 +144,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
             If Tot_Rows > 0 Then
                 Me.WorkSheetName = dataSet.Tables("Table").Rows(0)("WORKSHEET_NAME").ToString().Trim()
                 Me.BookName = dataSet.Tables("Table").Rows(0)("BOOK_NAME").ToString().Trim()
-                Me.bookCode = bookCode
+                Me.bookCode = BookId
                 Me.templateCode = templateCode
 
                 Me.lastImportDate = CDate(dataSet.Tables("Table").Rows(0)("LAST_IMPORT_DATE"))
@@ -310,7 +310,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
     ''' <summary>
     ''' Deletes the stored rows for this book, template and name, then inserts one row per entry.
     ''' Both statements are sent in a single ExecuteNonQuery call. LAST_IMPORT_DATE is set to
-    ''' SYSDATE by the database.
+    ''' GETDATE() by the database.
     ''' </summary>
     Public Sub saveConf()
         Dim sqlcmd As String
@@ -327,7 +327,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
                 + CStr(Me._BookCode) + "," _
                 + CStr(Me._TemplateCode) + ",'" _
                 + Replace(Me._WorkSheetName, "'", "''") + "','" _
-                + Replace(Me._BookName, "'", "''") + "',SYSDATE,'" _
+                + Replace(Me._BookName, "'", "''") + "',GETDATE(),'" _
                 + Replace(_lastFileImported, "'", "''") + "','" _
                 + Replace(_IncludeColumn(i - 1), "'", "''") + "','" _
                 + Replace(_ColumnName(i - 1), "'", "''") + "','" _

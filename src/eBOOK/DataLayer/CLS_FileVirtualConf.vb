@@ -93,7 +93,7 @@ Public Class CLS_FileVirtualConf
             ' Ult_Import is written with SqlHelper.DateFormat inside quotes, so it must be a
             ' format the database can read as a date. GetInsertScript is public so the statement
             ' can be used in other batches.
-            Return "insert into confbloq([Cve_Bloq], [Id_Doc], [Hoja_Trabajo], [Des_Bloq], [Ult_Import],[Ult_Archivo], [Inc_Col], [Nom_Col], [Tip_Col], [Key_Col], [Org_Col]) values(" & Me.Cve_Bloq & ", " & Id_Doc & ", " & sqlEscape(Hoja_Trabajo) & ", " & sqlEscape(Des_Bloq) & ", '" & Format(Ult_Import, SqlHelper.DateFormat) & "', " & sqlEscape(Ult_Archivo) & ", " & sqlEscape(Inc_Col) & ", " & sqlEscape(Nom_Col) & ", " & sqlEscape(Tip_Col) & ", " & sqlEscape(Key_Col) & ", " & sqlEscape(Org_Col) & ")"
+            Return "insert into confbloq([Cve_Bloq], [Id_Doc], [Hoja_Trabajo], [Des_Bloq], [Ult_Import],[Ult_Archivo], [Inc_Col], [Nom_Col], [Tip_Col], [Key_Col], [Org_Col]) values(" & Me.Cve_Bloq & ", " & Id_Doc & ", '" & sqlEscape(Hoja_Trabajo) & "', '" & sqlEscape(Des_Bloq) & "', '" & Format(Ult_Import, SqlHelper.DateFormat) & "', '" & sqlEscape(Ult_Archivo) & "', '" & sqlEscape(Inc_Col) & "', '" & sqlEscape(Nom_Col) & "', '" & sqlEscape(Tip_Col) & "', '" & sqlEscape(Key_Col) & "', '" & sqlEscape(Org_Col) & "')"
         Catch ex As Exception
             Dim msg As String = "Error al obtener la consulta de insertado : " & ex.Message
             Console.WriteLine(msg)
@@ -107,7 +107,7 @@ Public Class CLS_FileVirtualConf
     Public Function GetUpdateScript() As String
         Try
             ' Math.Abs means an Id of -5 updates the row with id 5.
-            Return "update confbloq set Cve_Bloq = " & Me.Cve_Bloq & ", " & "Id_Doc = " & Id_Doc & ", " & "Hoja_Trabajo = " & sqlEscape(Hoja_Trabajo) & ", " & "Des_Bloq = " & sqlEscape(Des_Bloq) & ", " & "Ult_Import = '" & Format(Ult_Import, SqlHelper.DateFormat) & "', " & "Ult_Archivo = " & sqlEscape(Ult_Archivo) & ", " & "Inc_Col = " & sqlEscape(Inc_Col) & ", " & "Nom_Col = " & sqlEscape(Nom_Col) & ", " & "Tip_Col = " & sqlEscape(Tip_Col) & ", " & "Key_Col = " & sqlEscape(Key_Col) & ", " & "Org_Col = " & sqlEscape(Org_Col) & " Where id = " & Math.Abs(Me.Id)
+            Return "update confbloq set Cve_Bloq = " & Me.Cve_Bloq & ", " & "Id_Doc = " & Id_Doc & ", " & "Hoja_Trabajo = '" & sqlEscape(Hoja_Trabajo) & "', " & "Des_Bloq = '" & sqlEscape(Des_Bloq) & "', " & "Ult_Import = '" & Format(Ult_Import, SqlHelper.DateFormat) & "', " & "Ult_Archivo = '" & sqlEscape(Ult_Archivo) & "', " & "Inc_Col = '" & sqlEscape(Inc_Col) & "', " & "Nom_Col = '" & sqlEscape(Nom_Col) & "', " & "Tip_Col = '" & sqlEscape(Tip_Col) & "', " & "Key_Col = '" & sqlEscape(Key_Col) & "', " & "Org_Col = '" & sqlEscape(Org_Col) & "' Where id = " & Math.Abs(Me.Id)
         Catch ex As Exception
             Dim msg As String = "Error al obtener la consulta de actualización : " & ex.Message
             Console.WriteLine(msg)
@@ -159,17 +159,17 @@ Public Class CLS_FileVirtualConf
                     ' below are written as given.
                     If .Des_Bloq.Trim.ToUpper <> FileVirtualConfDefault.Des_Bloq.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " des_bloq = " & sqlEscape(.Des_Bloq.Trim) & " "
+                            sqlWhere &= " des_bloq = '" & sqlEscape(.Des_Bloq.Trim) & "' "
                         Else
-                            sqlWhere &= "and des_bloq = " & sqlEscape(.Des_Bloq.Trim) & " "
+                            sqlWhere &= "and des_bloq = '" & sqlEscape(.Des_Bloq.Trim) & "' "
                         End If
                     End If
 
                     If .Hoja_Trabajo.Trim.ToUpper <> FileVirtualConfDefault.Hoja_Trabajo.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Hoja_Trabajo = " & sqlEscape(.Hoja_Trabajo.Trim) & " "
+                            sqlWhere &= " Hoja_Trabajo = '" & sqlEscape(.Hoja_Trabajo.Trim) & "' "
                         Else
-                            sqlWhere &= "and Hoja_Trabajo = " & sqlEscape(.Hoja_Trabajo.Trim) & " "
+                            sqlWhere &= "and Hoja_Trabajo = '" & sqlEscape(.Hoja_Trabajo.Trim) & "' "
                         End If
                     End If
 
@@ -191,49 +191,49 @@ Public Class CLS_FileVirtualConf
 
                     If .Inc_Col.Trim.ToUpper <> FileVirtualConfDefault.Inc_Col.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Inc_Col = " & sqlEscape(.Inc_Col) & " "
+                            sqlWhere &= " Inc_Col = '" & sqlEscape(.Inc_Col) & "' "
                         Else
-                            sqlWhere &= "and Inc_Col = " & sqlEscape(.Inc_Col) & " "
+                            sqlWhere &= "and Inc_Col = '" & sqlEscape(.Inc_Col) & "' "
                         End If
                     End If
 
                     If .Key_Col.Trim.ToUpper <> FileVirtualConfDefault.Key_Col.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Key_Col = " & sqlEscape(.Key_Col) & " "
+                            sqlWhere &= " Key_Col = '" & sqlEscape(.Key_Col) & "' "
                         Else
-                            sqlWhere &= "and Key_Col = " & sqlEscape(.Key_Col) & " "
+                            sqlWhere &= "and Key_Col = '" & sqlEscape(.Key_Col) & "' "
                         End If
                     End If
 
                     If .Nom_Col.Trim.ToUpper <> FileVirtualConfDefault.Nom_Col.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Nom_Col = " & sqlEscape(.Nom_Col) & " "
+                            sqlWhere &= " Nom_Col = '" & sqlEscape(.Nom_Col) & "' "
                         Else
-                            sqlWhere &= "and Nom_Col = " & sqlEscape(.Nom_Col) & " "
+                            sqlWhere &= "and Nom_Col = '" & sqlEscape(.Nom_Col) & "' "
                         End If
                     End If
 
                     If .Org_Col.Trim.ToUpper <> FileVirtualConfDefault.Org_Col.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Org_Col = " & sqlEscape(.Org_Col) & " "
+                            sqlWhere &= " Org_Col = '" & sqlEscape(.Org_Col) & "' "
                         Else
-                            sqlWhere &= "and Org_Col = " & sqlEscape(.Org_Col) & " "
+                            sqlWhere &= "and Org_Col = '" & sqlEscape(.Org_Col) & "' "
                         End If
                     End If
 
                     If .Tip_Col.Trim.ToUpper <> FileVirtualConfDefault.Tip_Col.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Tip_Col = " & sqlEscape(.Tip_Col) & " "
+                            sqlWhere &= " Tip_Col = '" & sqlEscape(.Tip_Col) & "' "
                         Else
-                            sqlWhere &= "and Tip_Col = " & sqlEscape(.Tip_Col) & " "
+                            sqlWhere &= "and Tip_Col = '" & sqlEscape(.Tip_Col) & "' "
                         End If
                     End If
 
                     If .Ult_Archivo.Trim.ToUpper <> FileVirtualConfDefault.Ult_Archivo.Trim.ToUpper Then
                         If sqlWhere.Trim = String.Empty Then
-                            sqlWhere &= " Ult_Archivo = " & sqlEscape(.Ult_Archivo) & " "
+                            sqlWhere &= " Ult_Archivo = '" & sqlEscape(.Ult_Archivo) & "' "
                         Else
-                            sqlWhere &= "and Ult_Archivo = " & sqlEscape(.Ult_Archivo) & " "
+                            sqlWhere &= "and Ult_Archivo = '" & sqlEscape(.Ult_Archivo) & "' "
                         End If
                     End If
 
