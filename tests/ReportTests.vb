@@ -279,4 +279,29 @@ Public Class ReportTests
         Assert.Null(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 61, .Nom_Col = "Code"}))
         Assert.Throws(Of Exception)(Function() CLS_FileVirtualConf.FindBy(Nothing))
     End Sub
+
+    <Fact>
+    Public Sub HeaderDetailImportConfigurationsKeepTheirFieldPairs()
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "adm", .Iniciales = "ADM"}
+        Dim Pair = Function(Kind As String, Source As String, Target As String) New CLS_HeaderDetailImportFieldConfiguration With {.ConfigType = Kind, .SourceField = Source, .TargetField = Target}
+        Dim Import As New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 11, .DetailBook = 12, .ImportBook = 13, .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {Pair("INSERT", "Code", "StoreCode"), Pair("UPDATE", "Name", "StoreName")}}
+        Dim Id = Import.Insert()
+        Dim Loaded As New CLS_HEADERDETAIL_IMPORT(Id)
+        Assert.Equal({Id, 11, 12, 13}, {Loaded.Id, Loaded.HeaderBook, Loaded.DetailBook, Loaded.ImportBook})
+        Assert.Equal({"StoreCode", "StoreName"}, Loaded.FieldConfig.Select(Function(f) f.TargetField))
+
+        Loaded.DetailBook = 14
+        Loaded.FieldConfig.RemoveAt(1)
+        Loaded.Update()
+        Loaded = New CLS_HEADERDETAIL_IMPORT(Id)
+        Assert.Equal(14, Loaded.DetailBook)
+        Assert.Equal("Code", Loaded.FieldConfig.Single().SourceField)
+        Assert.Equal(Id, CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.DetailBook = 14, .ImportBook = 13}).Single().Id)
+
+        Assert.Contains(CLS_HEADERDETAIL_IMPORT.GetSimpleReportTable().Rows.Cast(Of DataRow), Function(r) CInt(r("DbeSetfBook")) = Id)
+        Loaded.DeleteLogic()
+        Assert.DoesNotContain(CLS_HEADERDETAIL_IMPORT.GetSimpleReportTable().Rows.Cast(Of DataRow), Function(r) CInt(r("DbeSetfBook")) = Id)
+        Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
+        Assert.Throws(Of Exception)(Function() CLS_HEADERDETAIL_IMPORT.FindBy(Nothing))
+    End Sub
 End Class

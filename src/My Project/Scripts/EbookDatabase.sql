@@ -368,3 +368,35 @@ CREATE TABLE BOOK_VIRTUAL_COLUMN_CONF (
     COLUMN_KEY VARCHAR(2) NULL DEFAULT 'N',
     ORIGINAL_NAME VARCHAR(128) NULL
 );
+
+-- Internal book HdrDetImport_Sist (CLS_HEADERDETAIL_IMPORT): an import configuration per header row, its field pairs in the detail; eBOOK_ImportHeader numbers the imports.
+IF OBJECT_ID('iHdrDetImport', 'U') IS NULL
+CREATE TABLE iHdrDetImport (
+    DbeSetfBook INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    DbeInsertador VARCHAR(10) NULL,
+    DbeFecha DATETIME NULL,
+    DbeHdrBook INT NULL,
+    DbeHdrDetail INT NULL,
+    DbeImportTemplateBook INT NULL,
+    DbeImportDelete INT NULL
+);
+
+IF OBJECT_ID('iHdrDetImport_Det', 'U') IS NULL
+CREATE TABLE iHdrDetImport_Det (
+    DbeSetfBook INT NULL,
+    DbeInsertador VARCHAR(10) NULL,
+    DbeFecha DATETIME NULL,
+    DbeFieldValueType VARCHAR(20) NULL,
+    DbeFieldName VARCHAR(128) NULL,
+    DbeImportFieldName VARCHAR(128) NULL,
+    DbeImportDelete INT NULL
+);
+
+IF NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks WHERE DdbName = 'HdrDetImport_Sist')
+INSERT INTO eBOOK_DataDictionaryBooks (DdbName, DdbTableName, DdbDetailTableName) VALUES ('HdrDetImport_Sist', 'iHdrDetImport', 'iHdrDetImport_Det');
+
+IF OBJECT_ID('eBOOK_ImportHeader', 'U') IS NULL
+CREATE TABLE eBOOK_ImportHeader (
+    ImportId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    DbeImportTemplateBook INT NULL
+);

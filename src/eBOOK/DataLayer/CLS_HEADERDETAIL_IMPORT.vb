@@ -122,9 +122,9 @@ Namespace eBOOK.DataLayer
                                     With FieldConfig1
 
                                         sql &= "insert into " & DetTbl & " (" _
-                                        & "DbeFecha, DbeInsertador" & ", DbeFieldValueType, DbeFieldName, DbeImportFieldName" _
+                                        & "DbeSetfBook, DbeFecha, DbeInsertador" & ", DbeFieldValueType, DbeFieldName, DbeImportFieldName" _
                                         & ") values ( " _
-                                        & "GETDATE(), '" & LORVAVEX.PROCNASA.sqlEscape(User) _
+                                        & "SCOPE_IDENTITY(), GETDATE(), '" & LORVAVEX.PROCNASA.sqlEscape(User) _
                                         & "', '" & LORVAVEX.PROCNASA.sqlEscape(.ConfigType) & "', '" & LORVAVEX.PROCNASA.sqlEscape(.SourceField) & "', '" & LORVAVEX.PROCNASA.sqlEscape(.TargetField) & "' " _
                                         & ") ; "
 
@@ -201,10 +201,10 @@ Namespace eBOOK.DataLayer
 
 
                         'Updates the entry of the Header table
-                        sql = " delete from " & HdrTbl & " where DbeSetfBook = " & Math.Abs(Me.Id) & "; "
+                        sql = ""
 
                         sql &= "update " & HdrTbl & " set " _
-                                & "DbeInsertador = '" & LORVAVEX.PROCNASA.sqlEscape(User) & "', DbeFecha = GETDATE(), DbeSetfBook = " & Me.Id _
+                                & "DbeInsertador = '" & LORVAVEX.PROCNASA.sqlEscape(User) & "', DbeFecha = GETDATE()" _
                                 & ", DbeHdrBook = " & Me.HeaderBook & ", DbeHdrDetail = " & Me.DetailBook & ", DbeImportTemplateBook = " & Me.ImportBook _
                                 & " where DbeSetfBook = " & Math.Abs(Me.Id) _
                                 & "; "
@@ -221,9 +221,9 @@ Namespace eBOOK.DataLayer
                                     With FieldConfig1
 
                                         sql &= "insert into " & DetTbl & " (" _
-                                        & "DbeFecha, DbeInsertador" & ", DbeFieldValueType, DbeFieldName, DbeImportFieldName" _
+                                        & "DbeSetfBook, DbeFecha, DbeInsertador" & ", DbeFieldValueType, DbeFieldName, DbeImportFieldName" _
                                         & ") values ( " _
-                                        & "GETDATE(), '" & LORVAVEX.PROCNASA.sqlEscape(User) _
+                                        & Math.Abs(Me.Id) & ", GETDATE(), '" & LORVAVEX.PROCNASA.sqlEscape(User) _
                                         & "', '" & LORVAVEX.PROCNASA.sqlEscape(.ConfigType) & "', '" & LORVAVEX.PROCNASA.sqlEscape(.SourceField) & "', '" & LORVAVEX.PROCNASA.sqlEscape(.TargetField) & "' " _
                                         & ") ; "
 
