@@ -101,7 +101,7 @@ Namespace eBOOK.DataLayer
 
                     If KeyCols IsNot Nothing AndAlso KeyCols.Length > 0 Then
 
-                        Dim tabla As DataTable = ExecuteDatatable("SELECT * FROM CONF_TRANSF_DATO D WHERE D.Cve_Bloq=" & Book.HeaderTableName & "'", CONFIG.SystemConnectionString)
+                        Dim tabla As DataTable = ExecuteDatatable("SELECT * FROM CONF_TRANSF_DATO D WHERE D.Cve_Bloq='" & Book.HeaderTableName & "'", CONFIG.SystemConnectionString)
 
                         If tabla IsNot Nothing Then
 
@@ -114,7 +114,7 @@ Namespace eBOOK.DataLayer
                                     If String.IsNullOrEmpty(cConfig_Item.Protocolo) AndAlso String.IsNullOrEmpty(cConfig_Item.Service_Name) AndAlso cConfig_Item.Puerto = 0 Then
 
                                         ConnectionString = "Data Source =" & cConfig_Item.UServidor & ";User ID=" & cConfig_Item.UUsuario & ";Password=" & cConfig_Item.UPassword & ";Unicode=True" & cConfig_Item.UDatabase
-                                        ddtOra = ExecuteDatatable("SELECT * FROM CONF_TRANSF_DATO D WHERE D.Cve_Bloq=" & cConfig_Item.UTable & "'", ConnectionString)
+                                        ddtOra = ExecuteDatatable("SELECT * FROM CONF_TRANSF_DATO D WHERE D.Cve_Bloq='" & cConfig_Item.UTable & "'", ConnectionString)
                                         TipoConexion = "database"
 
                                     Else
@@ -189,7 +189,7 @@ Namespace eBOOK.DataLayer
                                                     Or UCase(tipo_col) = "" Or UCase(tipo_col) = "" OrElse UCase(tipo_col) = "" _
                                                     OrElse UCase(tipo_col) = "" OrElse UCase(tipo_col) = "" OrElse UCase(tipo_col) = "" Then
 
-                                                    If Not Functions.isReservedName(Nom_Columna) AndAlso
+                                                    If Not CLS_Book.isReservedName(Nom_Columna) AndAlso
                                                         existInOraTable(Nom_Columna, ddtOra) Then
 
                                                         If Not IsDBNull(rowDeclare("Data_Precision")) AndAlso
@@ -504,7 +504,7 @@ Namespace eBOOK.DataLayer
                                         keysColSTATEMENT.AppendLine(col_conf.GetInsertScript)
 
                                         'If it cell into book is readonly, no update.
-                                        If col_conf.Inc_Col = "SI" Then
+                                        If col_conf.Inc_Col = "Y" Then
 
                                             cellType = col_conf.Tip_Col.Trim.ToUpper
                                             Select Case cellType
@@ -633,7 +633,7 @@ Namespace eBOOK.DataLayer
         ''' </summary>
         Public Function GetSimpleHelpTable() As DataTable
 
-            Dim strSQL As String = "SELECT Id_Bloq, Nombre AS NOMBRE FROM CONF_BLOQ"
+            Dim strSQL As String = "SELECT BLOQID AS Id_Bloq, BLOQDS AS NOMBRE FROM CONF_CTL_BLOQUE"
             Try
                 Return ExecuteDatatable(strSQL, CONFIG.SystemConnectionString)
 
@@ -797,7 +797,7 @@ Namespace eBOOK.DataLayer
 
                 For ix_col As Integer = 1 To ColConf.ColumnName.Length
 
-                    If ColConf.IncludeColumn(ix_col - 1) = "SI" Then
+                    If ColConf.IncludeColumn(ix_col - 1) = "Y" Then
                         Dim cellType As String = ColConf.ColumnType(ix_col - 1)
 
                         Select Case cellType
@@ -939,7 +939,7 @@ Namespace eBOOK.DataLayer
             Try
                 For fila = 1 To Cols_Cnf.ColumnName.Length
 
-                    If Cols_Cnf.IncludeColumn(fila - 1) = "SI" Then
+                    If Cols_Cnf.IncludeColumn(fila - 1) = "Y" Then
                         tipo = Cols_Cnf.ColumnType(fila - 1)
 
                         If tipo = "NUMERO" Then
@@ -1066,7 +1066,7 @@ Namespace eBOOK.DataLayer
 
             For fila = 1 To Cols_Cnf.ColumnName.Length
 
-                If Cols_Cnf.IncludeColumn(fila - 1) = "SI" Then
+                If Cols_Cnf.IncludeColumn(fila - 1) = "Y" Then
 
                     If I_Tipo_Dato Then
                         I_Tipo_Dato = False
