@@ -120,7 +120,13 @@ Public Class WelraviaMenuTests
         Assert.Equal(CObj(Ids(2)), Permissions.GetMenuPermitionByGroupCode("G1").Rows(0)("NOMCodigo"))
         Assert.Equal(CObj("G1"), Permissions.GetGroupUser("AR").Rows(0)("group6"))
         Assert.Equal(2, Permissions.GetAllUserPermitions("", "P1", "G1").Rows.Count)
+        SqlHelper.ExecuteNonQuery("INSERT INTO ADM_USUARIOS (CLOGIN, CINICIALES, CGRUPO) VALUES ('ar', 'AR', 'G1')", [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+        Dim All = Permissions.GetAllUserPermitions("AR", "P1", Nothing)
+        SqlHelper.ExecuteNonQuery("DELETE FROM ADM_USUARIOS WHERE CINICIALES = 'AR'", [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+        Assert.Equal({Ids(0) & "AR", Ids(1) & "P1", Ids(2) & "G1"}, All.Rows.Cast(Of DataRow).Select(Function(r) r("NOMCodigo") & r("XIInitials")))
         Assert.Equal(Ids.Take(3), Permissions.GetAllUserPermitionsv2("AR", "P1", Nothing).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("NOMCodigo"))).OrderBy(Function(i) i))
         Assert.Equal({"B", "D"}, Permissions.GetAllUserPermitionsMenu("", "P1", "G2").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NOMBRE"))).OrderBy(Function(n) n))
+        SqlHelper.ExecuteNonQuery("INSERT INTO NIVMEN00 (NOMBRE) VALUES ('System')", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Contains("System", Permissions.GetMenuAll().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NOMBRE"))))
     End Sub
 End Class

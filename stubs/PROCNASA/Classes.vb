@@ -17,8 +17,16 @@ Namespace LORVAVEX.PROCNASA.Classes
             Return New CLS_USUARIO With {.ID = CInt(Row("ID")), .Login = Row("CLOGIN").ToString, .Nombre = Row("CNOMBRE").ToString, .Iniciales = Row("CINICIALES").ToString}
         End Function
 
+        ' Reads the user with these initials from the Minetra database as GetUsuarioDbMinetra_ does, with its group (CGRUPO) in GroupsInfo, or returns Nothing.
         Public Shared Function GetUsuaurioByIniciales_(ByVal Iniciales As String) As CLS_USUARIO
-            Throw New NotImplementedException("CLS_USUARIO.GetUsuaurioByIniciales_: the Minetra users and groups tables have no schema in this stand-in yet")
+            Dim Command As New SqlCommand("SELECT * FROM ADM_USUARIOS WHERE CINICIALES = @Iniciales")
+            Command.Parameters.AddWithValue("@Iniciales", Iniciales)
+            Dim Table = DataAccess.SqlHelper.ExecuteDatatable(Command, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+            If Table.Rows.Count = 0 Then Return Nothing
+            Dim Row = Table.Rows(0)
+            Dim User As New CLS_USUARIO With {.ID = CInt(Row("ID")), .Login = Row("CLOGIN").ToString, .Nombre = Row("CNOMBRE").ToString, .Iniciales = Row("CINICIALES").ToString}
+            If Not IsDBNull(Row("CGRUPO")) Then User.GroupsInfo.Add(New CLS_GROUP With {.Clave = Row("CGRUPO").ToString})
+            Return User
         End Function
 
     End Class

@@ -65,6 +65,10 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             Return Run(Command, ConnectionString, Function(Target) Target.ExecuteScalar())
         End Function
 
+        Public Function ExecuteDatatable(ByVal Command As SqlCommand, ByVal ConnectionString As String) As DataTable
+            Return Run(Command, ConnectionString, AddressOf Fill)
+        End Function
+
         Public Sub DropProcedure(ByVal Name As String)
             ExecuteNonQuery("DROP PROCEDURE IF EXISTS " & QuoteName(Name), [GLOBAL].CONFIG.SystemConnectionString)
         End Sub

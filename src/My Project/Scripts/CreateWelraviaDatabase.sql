@@ -214,7 +214,7 @@ IF OBJECT_ID('Usp_GetPositionPermitions', 'P') IS NULL
 EXEC('CREATE PROCEDURE Usp_GetPositionPermitions @PositionCode NVARCHAR(20) AS EXEC Usp_GetUserPermitions @PositionCode');
 IF OBJECT_ID('Usp_GetGroupPermitions', 'P') IS NULL
 EXEC('CREATE PROCEDURE Usp_GetGroupPermitions @GroupCode NVARCHAR(MAX) AS
-IF @GroupCode LIKE ''WHERE %'' EXEC(''SELECT NOMCodigo, XInitials, XPermitted FROM (SELECT NOMCodigo, XIInitials AS XInitials, XPermitted FROM XIClientMenuPermissions) p '' + @GroupCode)
+IF @GroupCode LIKE ''WHERE %'' EXEC(''SELECT NOMCodigo, XIInitials, XPermitted FROM (SELECT NOMCodigo, XIInitials, XIInitials AS XInitials, XPermitted FROM XIClientMenuPermissions) p '' + @GroupCode)
 ELSE EXEC Usp_GetUserPermitions @GroupCode');
 IF OBJECT_ID('Usp_GetUserPermitions_version2', 'P') IS NULL
 EXEC('CREATE PROCEDURE Usp_GetUserPermitions_version2 @INICPW NVARCHAR(20), @PCDCPW NVARCHAR(20), @GcdUser NVARCHAR(20) = NULL, @criteria NVARCHAR(MAX) = NULL AS
