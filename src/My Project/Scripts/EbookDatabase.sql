@@ -111,3 +111,41 @@ CREATE TABLE iSemaphoreConfig (
 IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
+
+-- DefaultBooks, Facturak, Datasets (issue 13): the default books' tables, registered under their book names.
+IF OBJECT_ID('eVisit', 'U') IS NULL
+CREATE TABLE eVisit (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IPAddress7 VARCHAR(50) NULL,
+    UsuarioId7 INT NULL,
+    Consultable BIT NOT NULL DEFAULT 1
+);
+
+IF OBJECT_ID('eSucurOrders', 'U') IS NULL
+CREATE TABLE eSucurOrders (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    nombre VARCHAR(150) NULL,
+    domical VARCHAR(150) NULL,
+    numext VARCHAR(20) NULL,
+    numint VARCHAR(20) NULL,
+    colcal VARCHAR(100) NULL,
+    locali VARCHAR(100) NULL,
+    desmun VARCHAR(100) NULL,
+    codpos INT NULL,
+    idestado INT NULL,
+    email VARCHAR(100) NULL,
+    nrfcal VARCHAR(30) NULL,
+    telcal VARCHAR(30) NULL,
+    telcal1 VARCHAR(30) NULL
+);
+
+IF OBJECT_ID('eCountry', 'U') IS NULL
+CREATE TABLE eCountry (
+    empais_Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    empais_Name VARCHAR(100) NULL,
+    empais_Abbr VARCHAR(10) NULL
+);
+
+INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
+SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry')) AS DefaultBooks (Book)
+WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

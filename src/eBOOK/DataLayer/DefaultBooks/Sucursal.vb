@@ -134,8 +134,8 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     If Not IsDBNull(Row.Item("Id")) Then
                         Id = CInt(Row.Item("Id"))
                     End If
-                    If Not IsDBNull(Row.Item(PostalCodeField)) Then
-                        Estado = CStr(Row.Item(PostalCodeField))
+                    If Not IsDBNull(Row.Item(StateIdField)) Then
+                        IdEstado = CInt(Row.Item(StateIdField))
                     End If
                     If Not IsDBNull(Row.Item(StateIdField)) Then
                         Estado = CStr(Row.Item(StateIdField))

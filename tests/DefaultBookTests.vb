@@ -1,0 +1,45 @@
+''' <summary>The default books of the eBook database (DB-*), Facturak (FK-*) and the book datasets (DS-*).</summary>
+<Collection("server")>
+Public Class DefaultBookTests
+    Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+
+    Public Sub New(fixture As ServerFixture)
+    End Sub
+
+    <Fact>
+    Public Sub VisitsAreRecordedAndFoundWhenViewable()
+        Dim Id = New Visit With {.IpAddress07 = "10.0.0.7", .UserId07 = 42}.Insert()
+        Dim Found = Visit.FindBy(New Visit With {.IpAddress07 = "10.0.0.7"})
+        Assert.Equal({Id, 42}, {Found.Single().Id, Found.Single().UserId07})
+        SQLDisconectedSchema.ExecuteNonQuery("UPDATE eVisit SET Consultable = 0 WHERE Id = " & Id, Cnn)
+        Assert.Null(Visit.FindBy(New Visit With {.UserId07 = 42}))
+        Assert.Throws(Of Exception)(Function() Visit.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub BranchesAreSavedLoadedAndSearched()
+        Dim Branch As New Sucursal With {.Nombre = "O'Hara", .Calle = "Juarez", .CP = 6600, .IdEstado = 9, .Telefono = "555"}
+        Dim Id = Branch.Insert()
+        Branch = New Sucursal(Id)
+        Assert.Equal({"O'Hara", "Juarez", "555"}, {Branch.Nombre, Branch.Calle, Branch.Telefono})
+        Assert.Equal({6600, 9}, {Branch.CP, Branch.IdEstado})
+        Branch.Municipio = "Cuauhtemoc"
+        Assert.Equal(1, Branch.Update())
+        Dim Found = Sucursal.FindBy(New Sucursal With {.Nombre = "O'Hara", .CP = 6600})
+        Assert.Equal({"Cuauhtemoc", "9"}, {Found.Single().Municipio, Found.Single().IdEstado.ToString})
+        Assert.Null(Sucursal.FindBy(New Sucursal With {.Calle = "Nowhere"}))
+        Assert.Throws(Of Exception)(Function() New Sucursal(-1))
+    End Sub
+
+    <Fact>
+    Public Sub CountriesAreSavedSearchedAndListed()
+        Dim Id = New Country With {.Name04 = "Mexico", .Abbreviation04 = "MX"}.Insert()
+        Dim Saved As New Country(Id)
+        Assert.Equal({"Mexico", "MX"}, {Saved.Name04, Saved.Abbreviation04})
+        Saved.Name04 = "México"
+        Assert.Equal(1, Saved.Update())
+        Assert.Equal(Id, Country.FindBy(New Country With {.Abbreviation04 = "M"}).Single().Id)
+        Assert.Contains(Country.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("Nombre").ToString = "México")
+        Assert.Equal(0, New Country With {.Id = -5}.Update())
+    End Sub
+End Class
