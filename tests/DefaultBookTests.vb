@@ -42,4 +42,34 @@ Public Class DefaultBookTests
         Assert.Contains(Country.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("Nombre").ToString = "México")
         Assert.Equal(0, New Country With {.Id = -5}.Update())
     End Sub
+    <Fact>
+    Public Sub CompanyDetailsAreSavedAndReadWithTheirDocumentNumber()
+        Dim Companies As New CLS_CompanyDAO()
+        Dim Id = Companies.Insert(New CLS_CompanyInfo With {.RazonSocial = "Acme SA", .RFC = "ACM010101AAA", .Localidad = "Centro", .Municipio = "Monterrey", .CodigoPostal = "64000"})
+        Dim Saved = Companies.GetEntityObject()
+        Assert.Equal({"Acme SA", "Centro", "Monterrey", "64000"}, {Saved.RazonSocial, Saved.Localidad, Saved.Municipio, Saved.CodigoPostal})
+        Assert.Equal(Id, Saved.Id)
+        Saved.Web = "acme.example"
+        Assert.Equal(1, Companies.Update(Saved))
+        Assert.Equal("acme.example", Companies.GetEntityObject().Web)
+        Assert.Equal(1, Companies.GetDocumentNumber())
+        Assert.Throws(Of Exception)(Function() Companies.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub FiscalProfileIsSavedAndReadWithItsDocumentNumber()
+        Dim Profiles As New CLS_CompaniaDAO()
+        Dim Profile As New CLS_CompaniaInfo With {.Rfc = "ACM010101AAA", .RazonSocial = "Acme SA", .Telefono = "555"}
+        Profile.DomicilioFical.Calle = "Reforma"
+        Profile.DomicilioFical.CodigoPostal = "06600"
+        Dim Id = Profiles.Insert(Profile)
+        Dim Saved = Profiles.GetCompaniaInfo()
+        Assert.Equal({"ACM010101AAA", "Reforma", "06600"}, {Saved.Rfc, Saved.DomicilioFical.Calle, Saved.DomicilioFical.CodigoPostal})
+        Assert.Equal(Id, Saved.Id)
+        Saved.DomicilioFical.Municipio = "Cuauhtemoc"
+        Assert.Equal(1, Profiles.Update(Saved))
+        Assert.Equal("Cuauhtemoc", Profiles.GetCompaniaInfo().DomicilioFical.Municipio)
+        Assert.Equal(Id, Profiles.GetDocumentNumber())
+        Assert.Contains("EmisorTelefono", Profiles.GetCompaniaTableSchema().Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+    End Sub
 End Class

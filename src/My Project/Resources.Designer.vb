@@ -136,5 +136,23 @@ Namespace My.Resources
                 Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("logoprinksmall"))))
             End Get
         End Property
+
+        Friend ReadOnly Property MinetraPiolaDataGetInfoCompania() As String
+            Get
+                Return ResourceManager.GetString("MinetraPiolaDataGetInfoCompania")
+            End Get
+        End Property
+
+        Friend ReadOnly Property MinetraPiolaDataGetDocumentNumber() As String
+            Get
+                Return ResourceManager.GetString("MinetraPiolaDataGetDocumentNumber")
+            End Get
+        End Property
+
+        Friend ReadOnly Property MinetraPiolaDataErrorOnGet() As String
+            Get
+                Return ResourceManager.GetString("MinetraPiolaDataErrorOnGet")
+            End Get
+        End Property
     End Module
 End Namespace

@@ -146,6 +146,49 @@ CREATE TABLE eCountry (
     empais_Abbr VARCHAR(10) NULL
 );
 
+IF OBJECT_ID('eFact_CompanyInfo', 'U') IS NULL
+CREATE TABLE eFact_CompanyInfo (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    KEY_FIELD INT NOT NULL DEFAULT 1,
+    NAME1 VARCHAR(200) NULL,
+    KNAME VARCHAR(200) NULL,
+    RFC VARCHAR(20) NULL,
+    PATH VARCHAR(150) NULL,
+    NUMEXT VARCHAR(20) NULL,
+    NUMINT VARCHAR(20) NULL,
+    DISTRITO VARCHAR(100) NULL,
+    MUNICIPIO VARCHAR(100) NULL,
+    CIUDAD VARCHAR(100) NULL,
+    DEPTO VARCHAR(100) NULL,
+    PAIS VARCHAR(100) NULL,
+    CodigoPais INT NULL,
+    ZIP INT NULL,
+    REF VARCHAR(200) NULL,
+    TELF1 VARCHAR(30) NULL,
+    TELFX VARCHAR(30) NULL,
+    FAX VARCHAR(30) NULL,
+    EMAIL VARCHAR(100) NULL,
+    WEBADD VARCHAR(150) NULL
+);
+
+IF OBJECT_ID('Sys_CompaniaTemplate', 'U') IS NULL
+CREATE TABLE Sys_CompaniaTemplate (
+    RowID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Rfc_Emisor VARCHAR(20) NULL,
+    Nombre_Emisor VARCHAR(200) NULL,
+    EmisorCalle VARCHAR(150) NULL,
+    EmisorNoExterior VARCHAR(20) NULL,
+    EmisorNoInterior VARCHAR(20) NULL,
+    EmisorColonia VARCHAR(100) NULL,
+    EmisorLocalidad VARCHAR(100) NULL,
+    EmisorMunicipio VARCHAR(100) NULL,
+    EmisorEstado VARCHAR(100) NULL,
+    EmisorPais VARCHAR(100) NULL,
+    EmisorCodigoPostal VARCHAR(10) NULL,
+    EmisorReferencia VARCHAR(200) NULL,
+    EmisorTelefono VARCHAR(30) NULL
+);
+
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
-SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry')) AS DefaultBooks (Book)
+SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate')) AS DefaultBooks (Book)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

@@ -56,6 +56,14 @@ Namespace eBOOK.DataLayer
             End Using
         End Function
 
+        ''' <summary>
+        ''' The columns of the book's header table, as an empty DataTable.
+        ''' </summary>
+        Public Function getTableSchema(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As DataTable
+            ConnectionString = Connection(ConnectionString)
+            Return PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM " & HeaderTable(Book, ConnectionString), ConnectionString)
+        End Function
+
         Private Function Connection(ByVal ConnectionString As String) As String
             Return If(String.IsNullOrEmpty(ConnectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
         End Function

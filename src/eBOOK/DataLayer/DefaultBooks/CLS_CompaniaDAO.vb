@@ -62,7 +62,7 @@ Public Class CLS_CompaniaDAO
             ' The physical table name is looked up on every call. The query text comes from
             ' resources, with {0} replaced by that name.
             Dim NombreTabla As String = mMaestraDAO.GetHeaderTableName(Sys_CompaniaTemplate)
-            Res = ExecuteDatatable(String.Format(My.Resources.Resources.MinetraPiolaDataGetInfoCompania, NombreTabla), ConnectionString)
+            Res = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format(My.Resources.Resources.MinetraPiolaDataGetInfoCompania, NombreTabla), ConnectionString)
         Catch ex As Exception
             Throw ex
         End Try
@@ -83,7 +83,7 @@ Public Class CLS_CompaniaDAO
         Dim mMaestraDAO As New CLS_MAESTRA _
             With {.ConnectionString = ConnectionString}
         Dim NombreTabla As String = mMaestraDAO.GetHeaderTableName(Sys_CompaniaTemplate)
-        Dim tmp As Object = ExecuteScalar(String.Format(My.Resources.Resources.MinetraPiolaDataGetDocumentNumber, NombreTabla), ConnectionString)
+        Dim tmp As Object = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format(My.Resources.Resources.MinetraPiolaDataGetDocumentNumber, NombreTabla), ConnectionString)
         ' CInt rounds halves to even, so 2.5 gives 2. A value above Int32.MaxValue throws
         ' OverflowException here; it is not caught.
         If tmp IsNot Nothing AndAlso IsNumeric(tmp) AndAlso CInt(tmp) > 0 Then

@@ -1,5 +1,5 @@
 Imports LORVAVEX.PROCNASA.DataAccess
-Imports LORVAVEX.PROCNASA.GLOBAL.CONFIG
+Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
@@ -32,14 +32,14 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         .Correo = row("EMAIL").ToString().Trim()
                         .Estado = row("DEPTO").ToString().Trim()
                         .Fax = row("FAX").ToString().Trim()
-                        ' When CodigoPais is DBNull, Id keeps the default of a new
+                        ' When ID is DBNull, Id keeps the default of a new
                         ' CLS_CompanyInfo.
-                        If Not IsDBNull(row("CodigoPais")) Then
-                            .Id = CInt(row("CodigoPais"))
+                        If Not IsDBNull(row("ID")) Then
+                            .Id = CInt(row("ID"))
                         End If
 
                         .Localidad = row("MUNICIPIO").ToString().Trim()
-                        .Municipio = row("MUNICIPIO").ToString().Trim()
+                        .Municipio = row("CIUDAD").ToString().Trim()
                         .NoExterior = row("NUMEXT").ToString().Trim()
                         .NoInterior = row("NUMINT").ToString().Trim()
                         .NombreComercial = row("KNAME").ToString().Trim()
@@ -73,7 +73,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 If Not String.IsNullOrEmpty(headerName) Then
                     ' ORDER BY ID makes Rows(0) the lowest ID, so the same record is returned when
                     ' several exist. An empty table returns Nothing.
-                    Dim dt As DataTable = SqlHelper.ExecuteDatatable($"SELECT * FROM {headerName} ORDER BY ID", SystemConnectionString)
+                    Dim dt As DataTable = SqlHelper.ExecuteDatatable($"SELECT * FROM {headerName} ORDER BY ID", CONFIG.SystemConnectionString)
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         response = ConvertDataRowToCompanyInfo(dt.Rows(0))
                     End If
@@ -156,7 +156,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         fields.Add(New CLS_FieldValues("PAIS", .Pais, FieldType.Texto))
                         fields.Add(New CLS_FieldValues("WEBADD", .Web, FieldType.Texto))
                         ' The record to change is picked by Id. ConvertDataRowToCompanyInfo fills
-                        ' Id from CodigoPais, so an object to update should come from
+                        ' Id from ID, so an object to update should come from
                         ' GetEntityObject or carry the same value.
                         response = Functions.UpdateinBook(CLS_CompanyDAO.BookName, fields, Nothing, .Id)
                     End With
@@ -182,7 +182,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 If Not String.IsNullOrEmpty(HeaderName) Then
                     ' This query has no WHERE or ORDER BY, so with several rows the scalar read is
                     ' not tied to a particular row. A DBNull value makes CInt throw.
-                    response = CInt(SqlHelper.ExecuteScalar($"SELECT KEY_FIELD FROM {HeaderName}", SystemConnectionString))
+                    response = CInt(SqlHelper.ExecuteScalar($"SELECT KEY_FIELD FROM {HeaderName}", CONFIG.SystemConnectionString))
                 Else
                     Throw New Exception($"No se localizó el nombre del libro ({ CLS_CompanyDAO.BookName }) en las tablas de diccionario.")
                 End If

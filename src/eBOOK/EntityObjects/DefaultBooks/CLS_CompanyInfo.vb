@@ -1,0 +1,28 @@
+Namespace eBook.EntityObjects.DefaultBooks
+
+    ''' <summary>
+    ''' The company-details record of the book eFact_CompanyInfo (CLS_CompanyDAO).
+    ''' </summary>
+    Public Class CLS_CompanyInfo
+        Public Property Id As Integer
+        Public Property RazonSocial As String = String.Empty
+        Public Property NombreComercial As String = String.Empty
+        Public Property RFC As String = String.Empty
+        Public Property Calle As String = String.Empty
+        Public Property NoExterior As String = String.Empty
+        Public Property NoInterior As String = String.Empty
+        Public Property Colonia As String = String.Empty
+        Public Property Localidad As String = String.Empty
+        Public Property Municipio As String = String.Empty
+        Public Property Estado As String = String.Empty
+        Public Property Pais As String = String.Empty
+        Public Property CodigoPostal As String = String.Empty
+        Public Property Referencia As String = String.Empty
+        Public Property Telefono1 As String = String.Empty
+        Public Property Telefono2 As String = String.Empty
+        Public Property Fax As String = String.Empty
+        Public Property Correo As String = String.Empty
+        Public Property Web As String = String.Empty
+    End Class
+
+End Namespace
