@@ -72,4 +72,36 @@ Public Class DefaultBookTests
         Assert.Equal(Id, Profiles.GetDocumentNumber())
         Assert.Contains("EmisorTelefono", Profiles.GetCompaniaTableSchema().Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
     End Sub
+    <Fact>
+    Public Sub EInvoicesAreFoundByUUIDAcrossTheInvoiceBooksWithTheirRelatedDocuments()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE eFacturasElectronicas_2 (Id INT IDENTITY(1,1) PRIMARY KEY, Folio VARCHAR(50), UUID VARCHAR(50), OperationBookId INT, OperationId INT); " &
+                                             "INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME) VALUES ('eFacturasElectronicas_2', 'eFacturasElectronicas_2'); " &
+                                             "INSERT INTO eFacturasElectronicas (Folio, UUID, OperationBookId, OperationId) VALUES ('A-1', 'U-1', 7, 70), ('A-2', 'U-2', 7, 70), ('A-3', 'U-3', 7, 71); " &
+                                             "INSERT INTO eFacturasElectronicas_2 (Folio, UUID) VALUES ('B-9', 'U''9')", Cnn)
+        Dim Invoices As New CLS_ComprobanteDAL()
+        Assert.Equal("A-2", Invoices.GetFolioxUUID("U-2"))
+        Assert.Equal("B-9", Invoices.GetFolioxUUID("U'9"))
+        Assert.Null(Invoices.GetFolioxUUID("U-0"))
+        Assert.Equal(CObj("A-3"), Invoices.GetComprobanteByUUID("U-3")("Folio"))
+        Assert.Throws(Of Exception)(Function() Invoices.GetFolioxUUID(""))
+        Assert.Equal({"A-1", "A-2"}, Invoices.GetDocumentosRelacionTable(7, 70).Rows.Cast(Of DataRow).Select(Function(r) r("Folio").ToString))
+    End Sub
+
+    <Fact>
+    Public Sub PaymentAccountsAreSavedAndLookedUp()
+        Dim Accounts As New CLS_CuentaPagoDAL()
+        Assert.False(Accounts.TieneRegistros())
+        Accounts.Insert(New CLS_CuentaPagoInfo With {.Clave = "BNK'1", .Descripcion = "Banco O'Neil", .CuentaContable = "1102"})
+        Dim Account = Accounts.GetEntityObject("BNK'1")
+        Assert.Equal({"Banco O'Neil", "1102"}, {Account.Descripcion, Account.CuentaContable})
+        Account.CuentaContable = "1103"
+        Assert.Equal(1, Accounts.Update(Account))
+        Assert.Equal("1103", Accounts.GetEntityObject("BNK'1").CuentaContable)
+        Assert.True(Accounts.TieneRegistros())
+        SQLDisconectedSchema.ExecuteNonQuery("UPDATE RecepcionPagosCuenta SET CuentaManifiesto = 'M-7'", Cnn)
+        Assert.Equal(CObj("M-7"), Accounts.GetCuentaByDescripcion("Banco O'Neil"))
+        Assert.Equal(CObj(""), Accounts.GetCuentaByDescripcion("Nadie"))
+        Assert.Equal(CObj("1103"), Accounts.GetSimpleHelpTable().Rows(0)("CuentaContable"))
+        Assert.Null(Accounts.GetEntityObject(Nothing))
+    End Sub
 End Class

@@ -189,6 +189,25 @@ CREATE TABLE Sys_CompaniaTemplate (
     EmisorTelefono VARCHAR(30) NULL
 );
 
+IF OBJECT_ID('RecepcionPagosCuenta', 'U') IS NULL
+CREATE TABLE RecepcionPagosCuenta (
+    CONSECUTIVO INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    Descripcion VARCHAR(255) NULL,
+    CuentaContable VARCHAR(50) NULL,
+    CuentaManifiesto VARCHAR(50) NULL
+);
+
+IF OBJECT_ID('eFacturasElectronicas', 'U') IS NULL
+CREATE TABLE eFacturasElectronicas (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Folio VARCHAR(50) NULL,
+    UUID VARCHAR(50) NULL,
+    OperationBookId INT NULL,
+    OperationId INT NULL
+);
+
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
-SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate')) AS DefaultBooks (Book)
+SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate'),
+    ('RecepcionPagosCuenta'), ('eFacturasElectronicas')) AS DefaultBooks (Book)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);
