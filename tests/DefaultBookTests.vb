@@ -104,4 +104,70 @@ Public Class DefaultBookTests
         Assert.Equal(CObj("1103"), Accounts.GetSimpleHelpTable().Rows(0)("CuentaContable"))
         Assert.Null(Accounts.GetEntityObject(Nothing))
     End Sub
+    <Fact>
+    Public Sub PayrollEmployeesAreSavedAndFound()
+        Dim Employees As New CLS_EmployeeDAL()
+        Dim Id = Employees.Insert(New CLS_EmployeeInfo With {.RFC = "PEGJ800101AB1", .Nombre = "Juan O'Pérez", .NumEmpleado = "E-7", .SalarioBaseCotApor = 350.5D,
+                                                                .FechaInicioRelLaboral = New Date(2020, 3, 1), .EstatusMigracionEspirit = True})
+        Dim Saved = Employees.GetEmployee(CLng(Id))
+        Assert.Equal({"Juan O'Pérez", "E-7"}, {Saved.Nombre, Saved.NumEmpleado})
+        Assert.Equal(350.5D, Saved.SalarioBaseCotApor)
+        Assert.Equal(New Date(2020, 3, 1), Saved.FechaInicioRelLaboral.Value)
+        Assert.True(Saved.EstatusMigracionEspirit)
+        Saved.Puesto = "Cajero"
+        Assert.Equal(1, Employees.Update(Saved))
+        Assert.Equal("Cajero", Employees.GetEmployee("PEGJ800101AB1").Puesto)
+        Assert.Equal(Id, Employees.GetEmployeeByNumEmpleado("E-7").Id)
+        Assert.True(Employees.EmployeeExists("PEGJ800101AB1"))
+        Assert.False(Employees.EmployeeExists("NOBODY"))
+        Assert.Throws(Of Exception)(Function() Employees.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub EndUserAccountsAreSavedSearchedAndListed()
+        Dim Users As New CLS_EndUserEmployeeDAL()
+        Dim Id = Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "ACME.JDOE", .Password = "s3cret", .Name = "John O'Doe", .City = "Monterrey", .ClientId = 5, .IsActive = True, .DirectoryCode = "ACME"})
+        Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "ACME.ANA", .Name = "Ana", .City = "Monterrey"})
+        Dim Saved = Users.GetContactInfo(Id)
+        Assert.Equal({"John O'Doe", "Monterrey", "ACME"}, {Saved.Name, Saved.City, Saved.DirectoryCode})
+        Assert.True(Saved.IsActive)
+        Saved.Position = "Gerente"
+        Assert.Equal(1, Users.Update(Saved))
+        Assert.Equal("Gerente", Users.GetContactInfo(Id, New CLS_Conf_Bloq().GetBookId(CLS_EndUserEmployeeDAL.BookName)).Position)
+        Assert.Equal(Id, Users.GetContactInfo("ACME.JDOE").Id)
+        Assert.Equal(Id, Users.GetContactInfoByClaveSupplier(5).Id)
+        Assert.Equal(Id, Users.FindBy(New CLS_EmployeeUserInfo With {.City = "Monterrey", .Name = "John O'Doe"}).Single().Id)
+        Assert.Equal(2, Users.GetContactsList().Count)
+        Assert.Equal(2, Users.GetSimpleHelpTable("ACME", New CLS_Conf_Bloq().GetBookId(CLS_EndUserEmployeeDAL.BookName)).Rows.Count)
+        Assert.Throws(Of Exception)(Function() Users.FindBy(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub UserNameAndPasswordAreChecked()
+        Dim Users As New CLS_EndUserEmployeeDAL()
+        Dim Id = Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "mgarcia", .Password = "Pa'ss"})
+        Assert.Equal(Id, Users.GetContactInfo("mgarcia", "Pa'ss").Id)
+        Assert.Null(Users.GetContactInfo("mgarcia", "wrong"))
+    End Sub
+
+    <Fact>
+    Public Sub ProductCategoriesAreSavedSearchedAndDeleted()
+        Dim Categories As New CLS_ProductCategoryDAO()
+        Dim BookId = New CLS_Conf_Bloq().GetBookId(CLS_ProductCategoryDAO.BookName)
+        Dim Id = Categories.Insert(New CLS_ProductCategoryInfo With {.Code = "BEB", .Name = "Bebidas", .IsActive = True})
+        Dim Child = Categories.Insert(BookId, New CLS_ProductCategoryInfo With {.Code = "REF", .Name = "Refrescos", .ParentId = Id})
+        Dim Saved = Categories.GetEntityObject(Child)
+        Assert.Equal({"REF", "Refrescos"}, {Saved.Code, Saved.Name})
+        Assert.Equal(Id, Saved.ParentId)
+        Assert.False(Saved.IsActive)
+        Saved.IsActive = True
+        Saved.Description = "Con gas"
+        Assert.Equal(1, Categories.Update(Saved))
+        Assert.Equal(1, Categories.Update(BookId, Saved))
+        Assert.Equal(Child, Categories.FindBy(New CLS_ProductCategoryInfo With {.ParentId = Id}).Single().Id)
+        Assert.Equal({"Bebidas", "Refrescos"}, Categories.GetSimpleHelpTable().Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+        Assert.Equal(1, Categories.Delete(BookId, Child))
+        Assert.Null(Categories.GetEntityObject(Child))
+        Assert.Throws(Of Exception)(Function() Categories.Insert(Nothing))
+    End Sub
 End Class

@@ -207,7 +207,85 @@ CREATE TABLE eFacturasElectronicas (
     OperationId INT NULL
 );
 
+IF OBJECT_ID('eEmployee', 'U') IS NULL
+CREATE TABLE eEmployee (
+    A17 INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    A04 VARCHAR(100) NULL,
+    A09 VARCHAR(100) NULL,
+    A115 VARCHAR(100) NULL,
+    A15 VARCHAR(100) NULL,
+    A19 VARCHAR(100) NULL,
+    A20 VARCHAR(100) NULL,
+    A22 VARCHAR(100) NULL,
+    A26 VARCHAR(100) NULL,
+    A29 VARCHAR(100) NULL,
+    A34 VARCHAR(100) NULL,
+    A39 VARCHAR(100) NULL,
+    A40 VARCHAR(100) NULL,
+    A41 VARCHAR(100) NULL,
+    A47 VARCHAR(100) NULL,
+    A54 VARCHAR(100) NULL,
+    A56 VARCHAR(100) NULL,
+    A42 DATETIME NULL,
+    PROC2 VARCHAR(100) NULL,
+    PROC15 VARCHAR(100) NULL,
+    PROC16 VARCHAR(100) NULL,
+    PROC18 VARCHAR(100) NULL,
+    PROC21 VARCHAR(100) NULL,
+    PROC25 VARCHAR(100) NULL,
+    PROC33 VARCHAR(100) NULL,
+    PROC34 VARCHAR(100) NULL,
+    PROC38 VARCHAR(100) NULL,
+    PROC39 VARCHAR(100) NULL,
+    PROC40 VARCHAR(100) NULL,
+    PROC7 DECIMAL(18,2) NULL,
+    PROC29 DECIMAL(18,2) NULL,
+    PROC22 BIT NULL
+);
+
+IF OBJECT_ID('eEmployeeUser', 'U') IS NULL
+CREATE TABLE eEmployeeUser (
+    Clave INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    UserName VARCHAR(100) NULL,
+    Pass VARCHAR(100) NULL,
+    Nombre VARCHAR(150) NULL,
+    RFC VARCHAR(20) NULL,
+    Numeroempleado VARCHAR(30) NULL,
+    ClaveSupplier INT NULL,
+    Puesto VARCHAR(100) NULL,
+    Calle VARCHAR(150) NULL,
+    Colonia VARCHAR(100) NULL,
+    Ciudad VARCHAR(100) NULL,
+    CP VARCHAR(10) NULL,
+    clavestate INT NULL,
+    Email VARCHAR(100) NULL,
+    Telefono VARCHAR(30) NULL,
+    Telefono2 VARCHAR(30) NULL,
+    Extension VARCHAR(10) NULL,
+    fax VARCHAR(30) NULL,
+    FaxExtension VARCHAR(10) NULL,
+    activo INT NULL,
+    QuienDecide INT NULL,
+    ClaveNiveles VARCHAR(100) NULL,
+    Empresa VARCHAR(150) NULL,
+    Notas VARCHAR(500) NULL,
+    AdminUser INT NULL,
+    Clavecompaniamanager INT NULL,
+    NombreCompaniamanager VARCHAR(150) NULL
+);
+
+IF OBJECT_ID('eProductCategory', 'U') IS NULL
+CREATE TABLE eProductCategory (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(100) NULL,
+    Descripcion VARCHAR(255) NULL,
+    IdPadre INT NULL,
+    Estado INT NULL,
+    Deleted INT NOT NULL DEFAULT 0
+);
+
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate'),
-    ('RecepcionPagosCuenta'), ('eFacturasElectronicas')) AS DefaultBooks (Book)
+    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory')) AS DefaultBooks (Book)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

@@ -124,7 +124,7 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Adds the field's value as a parameter and returns its name. Nothing, DBNull and a blank number
-        ''' are sent as NULL.
+        ''' are sent as NULL; a Fecha as a date.
         ''' </summary>
         Private Function Parameter(ByVal Command As SqlClient.SqlCommand, ByVal Field As Common.DataLayer.CLS_FieldValues) As String
             Dim Name As String = "@p" & Command.Parameters.Count
@@ -133,6 +133,8 @@ Namespace eBOOK.DataLayer
                 Value = DBNull.Value
             ElseIf Field.FieldType = FieldType.Numero Then
                 Value = CDec(Value)
+            ElseIf Field.FieldType = FieldType.Fecha Then
+                Value = CDate(Value)
             Else
                 Value = CStr(Value)
             End If

@@ -511,7 +511,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Dim TableName As String = New CLS_MAESTRA() With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookName)
             ' The RFC gets the same Nothing-to-empty and quote-doubling treatment as in
             ' GetEmployee(RFC).
-            Dim Obj As Object = SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0} WHERE RFC = '{1}'", TableName, If(RFC, String.Empty).Replace("'", "''")), Me.ConnectionString)
+            Dim Obj As Object = SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0} WHERE " & ModEnums.C_PROC18 & " = '{1}'", TableName, If(RFC, String.Empty).Replace("'", "''")), Me.ConnectionString)
             ' The result is True only when the count is exactly 1. A count of 0 returns False, and
             ' so does a count of 2 or more, which happens when the RFC appears on several records.
             If Obj IsNot Nothing AndAlso Not IsDBNull(Obj) AndAlso IsNumeric(Obj) AndAlso CInt(Obj) = 1 Then

@@ -383,21 +383,21 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "RFC", ModFunciones.sqlEscape(.RFC))
+                                Condition.AppendFormat("{0}='{1}'", "RFC", ModFunciones.sqlEscape(.RFC))
                             End If
                             If (.NumEmpleado.ToString().Trim() <> EmptyUser.NumEmpleado.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Numeroempleado", ModFunciones.sqlEscape(.NumEmpleado))
+                                Condition.AppendFormat("{0}='{1}'", "Numeroempleado", ModFunciones.sqlEscape(.NumEmpleado))
                             End If
                             If (.City.ToString().Trim() <> EmptyUser.City.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Ciudad", ModFunciones.sqlEscape(.City))
+                                Condition.AppendFormat("{0}='{1}'", "Ciudad", ModFunciones.sqlEscape(.City))
                             End If
                             If (.ClientId <> EmptyUser.ClientId) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
@@ -411,28 +411,28 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Colonia", ModFunciones.sqlEscape(.District))
+                                Condition.AppendFormat("{0}='{1}'", "Colonia", ModFunciones.sqlEscape(.District))
                             End If
                             If (.Email.ToString().Trim() <> EmptyUser.Email.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Email", ModFunciones.sqlEscape(.Email))
+                                Condition.AppendFormat("{0}='{1}'", "Email", ModFunciones.sqlEscape(.Email))
                             End If
                             If (.Extension.ToString().Trim() <> EmptyUser.Extension.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Extension", ModFunciones.sqlEscape(CStr(.Extension)))
+                                Condition.AppendFormat("{0}='{1}'", "Extension", ModFunciones.sqlEscape(CStr(.Extension)))
                             End If
                             If (.Fax.ToString().Trim() <> EmptyUser.Fax.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "fax", ModFunciones.sqlEscape(.Fax))
+                                Condition.AppendFormat("{0}='{1}'", "fax", ModFunciones.sqlEscape(.Fax))
                             End If
                             If (.Id <> EmptyUser.Id) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
@@ -446,28 +446,28 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Nombre", ModFunciones.sqlEscape(.Name))
+                                Condition.AppendFormat("{0}='{1}'", "Nombre", ModFunciones.sqlEscape(.Name))
                             End If
                             If (.Password.ToString().Trim() <> EmptyUser.Password.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Pass", ModFunciones.sqlEscape(.Password))
+                                Condition.AppendFormat("{0}='{1}'", "Pass", ModFunciones.sqlEscape(.Password))
                             End If
                             If (.Position.ToString().Trim() <> EmptyUser.Position.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Puesto", ModFunciones.sqlEscape(.Position))
+                                Condition.AppendFormat("{0}='{1}'", "Puesto", ModFunciones.sqlEscape(.Position))
                             End If
                             If (.PostCode.ToString().Trim() <> EmptyUser.PostCode.ToString().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "CP", ModFunciones.sqlEscape(.PostCode))
+                                Condition.AppendFormat("{0}='{1}'", "CP", ModFunciones.sqlEscape(.PostCode))
                             End If
                             If (.StateId <> EmptyUser.StateId) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
@@ -481,28 +481,28 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Calle", ModFunciones.sqlEscape(.Street))
+                                Condition.AppendFormat("{0}='{1}'", "Calle", ModFunciones.sqlEscape(.Street))
                             End If
                             If (.Telephone.ToString().Trim() <> EmptyUser.Telephone.ToString().Trim().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Telefono", ModFunciones.sqlEscape(.Telephone))
+                                Condition.AppendFormat("{0}='{1}'", "Telefono", ModFunciones.sqlEscape(.Telephone))
                             End If
                             If (.Telephone2.ToString().Trim() <> EmptyUser.Telephone2.ToString().Trim().Trim()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Telefono2", ModFunciones.sqlEscape(.Telephone2))
+                                Condition.AppendFormat("{0}='{1}'", "Telefono2", ModFunciones.sqlEscape(.Telephone2))
                             End If
                             If (.UserName.Trim().ToLower() <> EmptyUser.UserName.Trim().ToLower()) Then
                                 If (Condition.ToString().Trim() <> String.Empty) Then
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "UserName", ModFunciones.sqlEscape(.UserName))
+                                Condition.AppendFormat("{0}='{1}'", "UserName", ModFunciones.sqlEscape(.UserName))
                             End If
 
                             If (String.Compare(.DirectoryCode, EmptyUser.DirectoryCode, True) <> 0) Then
@@ -510,7 +510,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "ClaveNiveles", ModFunciones.sqlEscape(.DirectoryCode))
+                                Condition.AppendFormat("{0}='{1}'", "ClaveNiveles", ModFunciones.sqlEscape(.DirectoryCode))
                             End If
 
                             If (String.Compare(.Empresa, EmptyUser.Empresa, True) <> 0) Then
@@ -518,7 +518,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Empresa", ModFunciones.sqlEscape(.Empresa))
+                                Condition.AppendFormat("{0}='{1}'", "Empresa", ModFunciones.sqlEscape(.Empresa))
                             End If
 
                             If (String.Compare(.Notas, EmptyUser.Notas, True) <> 0) Then
@@ -526,7 +526,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                     Condition.Append(" AND ")
                                 End If
 
-                                Condition.AppendFormat("{0}={1}", "Notas", ModFunciones.sqlEscape(.Notas))
+                                Condition.AppendFormat("{0}='{1}'", "Notas", ModFunciones.sqlEscape(.Notas))
                             End If
 
 
