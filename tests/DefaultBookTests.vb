@@ -170,4 +170,51 @@ Public Class DefaultBookTests
         Assert.Null(Categories.GetEntityObject(Child))
         Assert.Throws(Of Exception)(Function() Categories.Insert(Nothing))
     End Sub
+    Private Shared Function Line(Account As String, Charge As Double, Payment As Double, Reference As String) As CLS_PolizaInfo
+        Return New CLS_PolizaInfo With {.CveCtaContable = Account, .CveDepartamento = "10", .Cargo = Charge, .Credito = Payment, .NumReferencia = Reference,
+                                        .SerieReferencia = "A", .NumPoliza = 1, .AnioProceso = 2026, .MesProceso = 3, .FechaPoliza = New Date(2026, 3, 5)}
+    End Function
+
+    <Fact>
+    Public Sub JournalEntriesAreValidatedAndSavedWithFolios()
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "admin", .Iniciales = "ADM"}
+        Dim Entries As New CLS_PolizaDAL(CLS_PolizaDAL.ePolizaBookName)
+        Assert.Equal(New CLS_Conf_Bloq().GetBookId(CLS_PolizaDAL.ePolizaBookName), Entries.IdBookPolizas)
+        Dim Sale = New List(Of CLS_PolizaInfo) From {Line("1105", 100, 0, "F-1"), Line("4000", 0, 100, "F-1")}
+        Assert.Equal("1", Entries.Save(Sale))
+        Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
+        Assert.Equal("2", Entries.Save(New List(Of CLS_PolizaInfo) From {Line("1102", 40, 0, "F-1"), Line("1105", 0, 40, "F-1")}, Tx))
+        Tx.CommitTransaction()
+        Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM ePoliza WHERE cFolioPoliza = 2 AND cRegisMod = 'ADM' AND cTransaccion IN (1, 2)", Cnn))
+
+        Dim Saved = SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM ePoliza WHERE cFolioPoliza = 1 ORDER BY Id", Cnn)
+        Sale(0).Id = CInt(Saved.Rows(0)(0)) : Sale(1).Id = CInt(Saved.Rows(1)(0))
+        Sale(0).CveBusqueda1 = "EDIT" : Sale(1).CveBusqueda1 = "EDIT"
+        Assert.Equal("", Entries.Save(Sale))
+        Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM ePoliza WHERE cCveBusqueda1 = 'EDIT' AND cFolioPoliza = 1 AND GUARDADO = 1", Cnn))
+        Assert.Equal(CObj(4), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM ePoliza", Cnn))
+
+        Assert.True(Entries.RegistrosTienenFolioPoliza(Sale))
+        Assert.False(Entries.PolizaEsValida(New List(Of CLS_PolizaInfo) From {Line("1105", 100, 0, "F-2")}))
+        Assert.Throws(Of Exception)(Function() Entries.PolizaEsValida(New List(Of CLS_PolizaInfo) From {Line("1105", -1, 0, "F-2")}))
+        Assert.Throws(Of Exception)(Function() Entries.Save(New List(Of CLS_PolizaInfo) From {Line("1105", 100, 0, "F-2")}))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceBalanceIsChargesLessPayments()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO ePoliza (cCveCuenta, cNumCliente, cFolioDeRef, cCargo, cAbono) VALUES ('1199', 'B', 'F-9', 500, 0), ('1199', 'B', 'F-9', 0, 120), ('1199', 'C', 'F-9', 0, 80)", Cnn)
+        Dim Entries As New CLS_PolizaDAL()
+        Assert.Equal(300D, Entries.GetSaldoFactura("1199", "F-9"))
+        Assert.Equal(380D, Entries.GetSaldoFactura("1199", "B", "F-9"))
+        Assert.Equal(0D, Entries.GetSaldoFactura("1199", "F-0"))
+    End Sub
+
+    <Fact>
+    Public Sub InvertLinesAreFoundByUUIDAndPeriod()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO INVERT (Uuid, cFolioPoliza, nEjerc, CMes) VALUES ('U-7', '5', 2026, 1), ('U-7', '8', 2026, 1), ('U-8', NULL, 2026, 2)", Cnn)
+        Dim Entries As New CLS_PolizaDAL()
+        Assert.Equal("8", Entries.GetPolizaDelUUID("5", "U-7"))
+        Assert.Null(Entries.GetPolizaDelUUID("5", "U-0"))
+        Assert.Equal(2, CType(Entries.getPolizasInvert("INVERT", 2026, 1), DataTable).Rows.Count)
+    End Sub
 End Class

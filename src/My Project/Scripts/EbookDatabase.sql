@@ -285,7 +285,94 @@ CREATE TABLE eProductCategory (
     Deleted INT NOT NULL DEFAULT 0
 );
 
+IF OBJECT_ID('ePoliza', 'U') IS NULL
+CREATE TABLE ePoliza (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    IdBook INT NULL,
+    cFechaRegis DATETIME NULL,
+    cActivo INT NULL,
+    cRegisMod VARCHAR(10) NULL,
+    cDELETED INT NOT NULL DEFAULT 0,
+    Deleted INT NOT NULL DEFAULT 0,
+    GUARDADO INT NULL,
+    cOrigen VARCHAR(20) NULL,
+    cCveEmpresa VARCHAR(20) NULL,
+    cCveBusqueda1 VARCHAR(50) NULL,
+    cCveBusqueda2 VARCHAR(50) NULL,
+    cEstatus VARCHAR(10) NULL,
+    cCveCuenta VARCHAR(50) NULL,
+    cCveDepto VARCHAR(20) NULL,
+    cNumCliente VARCHAR(50) NULL,
+    cEstatusDet VARCHAR(10) NULL,
+    cTipoMov VARCHAR(10) NULL,
+    cCveFlujo VARCHAR(20) NULL,
+    cRFC VARCHAR(20) NULL,
+    cVersionXML VARCHAR(10) NULL,
+    cMoneda VARCHAR(10) NULL,
+    cDescuenta VARCHAR(255) NULL,
+    cReferencia VARCHAR(255) NULL,
+    cReferenciaAux VARCHAR(255) NULL,
+    cFuente VARCHAR(50) NULL,
+    cFechaAfectac DATETIME NULL,
+    cFechaCptoDocto DATETIME NULL,
+    cFecha_Entrada DATETIME NULL,
+    cFolioPoliza INT NULL,
+    cNumeroPoliza INT NULL,
+    cPeriodoCapt INT NULL,
+    cTransaccion INT NULL,
+    cCargo DECIMAL(18,2) NULL,
+    cAbono DECIMAL(18,2) NULL,
+    cFolioDeRef VARCHAR(50) NULL,
+    cPeriodo INT NULL,
+    cEjercicio INT NULL,
+    nMesSinfExport INT NULL,
+    cTipoDoc INT NULL,
+    cFolio INT NULL,
+    cCodProv INT NULL,
+    IdInvert INT NULL,
+    nMontoXML DECIMAL(18,2) NULL,
+    nIdGrupoXML INT NULL,
+    nIdProcImportacion INT NULL,
+    cParidad DECIMAL(18,6) NULL,
+    CopaConceptoServicio VARCHAR(100) NULL,
+    IsEditedOrCreated INT NULL,
+    cMotivoEdicion VARCHAR(255) NULL
+);
+
+IF OBJECT_ID('INVERT', 'U') IS NULL
+CREATE TABLE INVERT (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Uuid VARCHAR(50) NULL,
+    cFolioPoliza VARCHAR(50) NULL,
+    nEjerc INT NULL,
+    CMes INT NULL
+);
+
+IF OBJECT_ID('eMatricula', 'U') IS NULL
+CREATE TABLE eMatricula (
+    Nombre VARCHAR(100) NOT NULL PRIMARY KEY,
+    Valor INT NOT NULL
+);
+
+-- The next folio of a named sequence (CLS_MatriculaDal records the one taken).
+IF OBJECT_ID('dbo.getNextSeq', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.getNextSeq (@Nombre VARCHAR(100)) RETURNS INT AS BEGIN RETURN ISNULL((SELECT Valor FROM eMatricula WHERE Nombre = @Nombre), 0) + 1 END');
+
+-- What is left to pay of an invoice: charges less payments of its live journal lines (account, series when given, number).
+IF OBJECT_ID('dbo.getSaldoFactura', 'FN') IS NULL
+EXEC('CREATE FUNCTION dbo.getSaldoFactura (@CveCtaCliente VARCHAR(50), @SerieReferencia VARCHAR(50), @NumeroReferencia VARCHAR(50)) RETURNS DECIMAL(18,2) AS BEGIN
+RETURN ISNULL((SELECT SUM(ISNULL(cCargo, 0) - ISNULL(cAbono, 0)) FROM ePoliza WHERE cDELETED = 0 AND Deleted = 0 AND cCveCuenta = @CveCtaCliente
+    AND cFolioDeRef = @NumeroReferencia AND (@SerieReferencia IS NULL OR cNumCliente = @SerieReferencia)), 0) END');
+
+-- A book's registry record, with its last folio.
+IF OBJECT_ID('dbo.getBookRecord2', 'IF') IS NULL
+EXEC('CREATE FUNCTION dbo.getBookRecord2 (@BookId INT) RETURNS TABLE AS RETURN (SELECT BLOQID, BLOQDS, BLOQACT FROM CONF_CTL_BLOQUE WHERE BLOQID = @BookId)');
+
+-- Releases the documents of a book that were assigned to be filled.
+IF OBJECT_ID('dbo.removeBookRecordAssigned', 'P') IS NULL
+EXEC('CREATE PROCEDURE dbo.removeBookRecordAssigned @BookId INT AS DELETE FROM CONF_CTL_DOCSTOFILL_BODY WHERE bookId = @BookId');
+
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate'),
-    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory')) AS DefaultBooks (Book)
+    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory'), ('ePoliza')) AS DefaultBooks (Book)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

@@ -39,7 +39,6 @@ Namespace eBOOK.DataLayer.DefaultBooks
             If Not String.IsNullOrEmpty(PolizasBookName) Then
                 Dim vCLS_Conf_Bloq As New CLS_Conf_Bloq With {.ConnectionString = Me.ConnectionString}
 
-                If PolizasBookName.IndexOf("ePoliza") > -1 Then PolizasBookName = String.Format("'{0}'", PolizasBookName)
                 Dim vBookInfo As CLS_BookInfo = vCLS_Conf_Bloq.GetBook(PolizasBookName)
                 Me.BookName = PolizasBookName
                 If vBookInfo IsNot Nothing Then
@@ -59,7 +58,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 
             Dim vSaldo As Object
             Using vSqlConnection As New SqlClient.SqlConnection(Me.ConnectionString)
-                Using vSqlCommand As New SqlClient.SqlCommand("SELECT dbo.getSaldoFactura(@CveCtaCliente, @NumeroReferencia)", vSqlConnection)
+                Using vSqlCommand As New SqlClient.SqlCommand("SELECT dbo.getSaldoFactura(@CveCtaCliente, NULL, @NumeroReferencia)", vSqlConnection)
                     vSqlCommand.Parameters.AddWithValue("@CveCtaCliente", If(CType(CveCtaCliente, Object), DBNull.Value))
                     vSqlCommand.Parameters.AddWithValue("@NumeroReferencia", If(CType(NumeroReferencia, Object), DBNull.Value))
                     vSqlConnection.Open()
@@ -310,7 +309,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             vSQLFields += String.Format(", {0} = {1}", "cParidad", IIf(Not PolizaDetalleInfo.Paridad Is Nothing, PolizaDetalleInfo.Paridad, "NULL"))
             vSQLFields += String.Format(", {0} = {1}", "CopaConceptoServicio", IIf(Not PolizaDetalleInfo.CopaConceptoServicio Is Nothing, String.Format("'{0}'", Funciones.sqlEscape(PolizaDetalleInfo.CopaConceptoServicio.ToString)), "NULL"))
             vSQLFields += String.Format(", {0} = {1}", "cMotivoEdicion", IIf(Not PolizaDetalleInfo.MotivoEdicion Is Nothing, String.Format("'{0}'", Funciones.sqlEscape(PolizaDetalleInfo.MotivoEdicion)), "NULL"))
-            Update = String.Format(" UPDATE {0} SET {1} WHERE IdBook = {2} AND cDELETED = 0 ; EXEC [removeBookRecordAssigned] {2} ; SELECT * FROM getBookRecord2({2}) ", HeaderTableName, vSQLFields, IdBookPolizas)
+            Update = String.Format(" UPDATE {0} SET {1} WHERE Id = {3} AND cDELETED = 0 ; EXEC [removeBookRecordAssigned] {2} ; SELECT * FROM getBookRecord2({2}) ", HeaderTableName, vSQLFields, IdBookPolizas, PolizaDetalleInfo.Id)
         End Function
 
         Public Function ActualizaPolizasExistentes(ListaPolizaInvert As List(Of CLS_PolizaInfo)) As String
