@@ -269,11 +269,12 @@ Namespace SqlServerStandIn
             Dim types = columns.Select(Function(c) TdsType.FromSqlType(c.SqlType)).ToArray()
             _w.U8(&H81) : _w.Num(types.Length, 2)
             For i = 0 To types.Length - 1
-                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8), 2) ' user type; flags: nullable, updatable unknown
+                _w.Num(0, 4) : _w.Num(If(columns(i).Nullable, 9, 8) Or If(columns(i).IsIdentity, &H10, 0), 2) ' user type; flags: nullable, updatable unknown, identity
                 types(i).WriteInfo(_w)
                 Dim name = If(columns(i).Name, "")
                 _w.BVarChar(name.Substring(0, Math.Min(name.Length, 128)))
             Next
+            If columns.Any(Function(c) c.BaseTable IsNot Nothing) Then WriteBrowseInfo(columns)
             Dim n = 0L
             For Each row In If(rows, Enumerable.Empty(Of Object()))
                 _w.U8(&HD1)
@@ -281,6 +282,25 @@ Namespace SqlServerStandIn
                 n += 1
             Next
             _pending = True : _pendingFromRows = True : _pendingSelect = True : _pendingCount = n
+        End Sub
+
+        ''' <summary>Browse mode: TABNAME (each base table, a one-part name) and COLINFO (each column's table, or an
+        ''' expression; key; base name when it differs), as SQL Server sends them between COLMETADATA and the rows.</summary>
+        Private Sub WriteBrowseInfo(columns As IList(Of ResultColumn))
+            Dim tables = columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct(StringComparer.OrdinalIgnoreCase).ToList()
+            _w.U8(&HA4) : _w.Num(tables.Sum(Function(t) 3 + t.Length * 2), 2)
+            For Each t In tables
+                _w.U8(1) : _w.UsVarChar(t)
+            Next
+            Dim info As New List(Of Byte)
+            For i = 0 To columns.Count - 1
+                Dim c = columns(i)
+                Dim table = If(c.BaseTable Is Nothing, 0, tables.FindIndex(Function(t) t.Equals(c.BaseTable, StringComparison.OrdinalIgnoreCase)) + 1)
+                Dim renamed = table > 0 AndAlso Not c.BaseColumn.Equals(c.Name)
+                info.AddRange({CByte(i + 1), CByte(table), CByte(If(table = 0, &H4, 0) Or If(c.IsKey, &H8, 0) Or If(renamed, &H20, 0))})
+                If renamed Then info.Add(CByte(c.BaseColumn.Length)) : info.AddRange(Encoding.Unicode.GetBytes(c.BaseColumn))
+            Next
+            _w.U8(&HA5) : _w.Num(info.Count, 2) : _w.Bytes(info.ToArray())
         End Sub
 
         Public Sub StatementDone(rowCount As Long?) Implements IResultSink.StatementDone
