@@ -217,4 +217,68 @@ Public Class DefaultBookTests
         Assert.Null(Entries.GetPolizaDelUUID("5", "U-0"))
         Assert.Equal(2, CType(Entries.getPolizasInvert("INVERT", 2026, 1), DataTable).Rows.Count)
     End Sub
+    Private Function NewDatasetBook(Name As String) As Integer
+        SQLDisconectedSchema.ExecuteNonQuery(String.Format("CREATE TABLE {0}Hdr (Id INT IDENTITY(1,1) PRIMARY KEY, Book_Id INT, RowSelected INT, RowFlag INT, Request INT, BookState INT DEFAULT 1, " &
+                                                           "DateIns DATETIME, UserIns VARCHAR(50), DateUpd DATETIME, UserUpd VARCHAR(50), Ejercicio INT, Mes INT, Cliente VARCHAR(50)); " &
+                                                           "CREATE TABLE {0}Det (Id INT IDENTITY(1,1) PRIMARY KEY, Header_Id INT, Line INT, Mes INT, Ejercicio INT, Book_Id INT, RowFlag INT, " &
+                                                           "DateIns DATETIME, UserIns VARCHAR(50), DateUpd DATETIME, UserUpd VARCHAR(50), Producto VARCHAR(50)); " &
+                                                           "INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, HEADER_TABLE_NAME, DETAIL_TABLE_NAME) VALUES ('{0}', '{0}', '{0}Hdr', '{0}Det')", Name), Cnn)
+        Return New CLS_Conf_Bloq().GetBookId(Name)
+    End Function
+
+    <Fact>
+    Public Sub GeneratedCommandsBecomeBookCommands()
+        NewDatasetBook("Quotes")
+        Using Adapter As New SqlDataAdapter("SELECT * FROM QuotesHdr", Cnn), Builder As New SqlCommandBuilder(Adapter)
+            Dim Insert = CLS_BookDataAdapter.GetBookInsertCommand(Builder.GetInsertCommand(True))
+            Assert.Contains("SELECT SCOPE_IDENTITY() AS Id", Insert.CommandText)
+            Assert.DoesNotContain(Insert.Parameters.Cast(Of SqlParameter), Function(p) p.SourceColumn = "Id")
+            Assert.Equal(UpdateRowSource.Both, Insert.UpdatedRowSource)
+            Dim Delete = CLS_BookDataAdapter.GetBookDeleteCommand("QuotesHdr", Builder.GetDeleteCommand(True))
+            Assert.Equal("Id", Delete.Parameters("@Id").SourceColumn)
+            Assert.Contains("[Id] = @Original_Id", CLS_BookDataAdapter.GetBookUpdateCommand(Builder.GetUpdateCommand(True)).CommandText)
+            Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
+            Assert.Same(Tx.Transaction, CLS_BookDataAdapter.GetBookUpdateCommand(Builder.GetUpdateCommand(True), Tx).Transaction)
+            Tx.RollBackTransaction()
+        End Using
+        Using Adapter As New SqlDataAdapter("SELECT * FROM QuotesDet WHERE Id = -1", Cnn), Builder As New SqlCommandBuilder(Adapter)
+            Assert.Contains("SELECT SCOPE_IDENTITY() AS Id", CLS_BookDataAdapter.GetBookDetInsertCommand(Builder.GetInsertCommand(True)).CommandText)
+            Assert.Equal("DELETE FROM QuotesDet WHERE Id = @Id ", CLS_BookDataAdapter.GetBookDetDeleteCommand("QuotesDet", Builder.GetDeleteCommand(True)).CommandText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BookHeaderAndDetailAreLoadedIntoADataSetAndSaved()
+        LORVAVEX.PROCNASA.[GLOBAL].gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.Login = "admin", .Iniciales = "ADM"}
+        Dim BookId = NewDatasetBook("Orders2")
+        Dim Book As New CLS_BookDataset(BookId, "", "", True)
+        Dim Header = Book.HeaderTable.NewRow()
+        Header("Cliente") = "O'Hara" : Header("Ejercicio") = 2026 : Header("Mes") = 4 : Header("^Local^") = Guid.NewGuid.ToString
+        Book.HeaderTable.Rows.Add(Header)
+        Dim Line = Book.DetailsTable.NewRow()
+        Line("Producto") = "Tornillo" : Line.SetParentRow(Header, Book.BookDataSet.Relations("Det"))
+        Book.DetailsTable.Rows.Add(Line)
+        Book.Update()
+        Dim Id = CInt(Header("Id"))
+        Assert.Equal(CObj("admin"), SQLDisconectedSchema.ExecuteScalar("SELECT UserIns FROM Orders2Hdr WHERE Cliente = 'O''Hara' AND Book_Id = " & BookId & " AND Id = " & Id, Cnn))
+        Assert.Equal(CObj(4), SQLDisconectedSchema.ExecuteScalar("SELECT Mes FROM Orders2Det WHERE Producto = 'Tornillo' AND RowFlag = 1 AND Header_Id = " & Id, Cnn))
+
+        Book = New CLS_BookDataset(BookId, "Mes = 4", "Cliente", True)
+        Assert.Equal(1, Book.DetailsTable.Rows.Count)
+        Book.HeaderTable.Rows(0)("Cliente") = "Acme"
+        Book.DetailsTable.Rows(0).Delete()
+        Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
+        Book.Update(Tx)
+        Tx.CommitTransaction()
+        Assert.Equal(CObj("Acme"), SQLDisconectedSchema.ExecuteScalar("SELECT Cliente FROM Orders2Hdr WHERE UserUpd = 'admin' AND Id = " & Id, Cnn))
+        Assert.Equal(CObj(0), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM Orders2Det", Cnn))
+
+        Book = New CLS_BookDataset("Orders2")
+        Book.HeaderTable.Rows(0).Delete()
+        Book.Update()
+        Assert.Equal(CObj(0), SQLDisconectedSchema.ExecuteScalar("SELECT BookState FROM Orders2Hdr WHERE Id = " & Id, Cnn))
+        Book.FillTable("Cliente = 'Nadie'")
+        Assert.Equal(0, Book.HeaderTable.Rows.Count)
+        Assert.Throws(Of Exception)(Function() New CLS_BookDataset(-7))
+    End Sub
 End Class

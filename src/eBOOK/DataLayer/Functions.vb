@@ -19,6 +19,13 @@ Namespace eBOOK.DataLayer
             Return BookTable(Book, "HEADER_TABLE_NAME", "DdbTableName", ConnectionString)
         End Function
 
+        ''' <summary>
+        ''' The header table looked up inside the caller's transaction.
+        ''' </summary>
+        Public Function GetHeaderTableName(ByVal Book As Object, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As String
+            Return BookTable(Book, "HEADER_TABLE_NAME", "DdbTableName", Nothing, Transaction)
+        End Function
+
         Public Function GetDetailTableName(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As String
             Return BookTable(Book, "DETAIL_TABLE_NAME", "DdbDetailTableName", ConnectionString)
         End Function
@@ -68,11 +75,16 @@ Namespace eBOOK.DataLayer
             Return If(String.IsNullOrEmpty(ConnectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
         End Function
 
-        Private Function BookTable(ByVal Book As Object, ByVal Column As String, ByVal DictionaryColumn As String, ByVal ConnectionString As String) As String
+        Private Function BookTable(ByVal Book As Object, ByVal Column As String, ByVal DictionaryColumn As String, ByVal ConnectionString As String, Optional ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction = Nothing) As String
             Dim Sql As String = String.Format("SELECT TOP 1 {0} FROM CONF_CTL_BLOQUE WHERE {1} = @Book", Column, If(TypeOf Book Is String, "BLOQDS", "BLOQID"))
             If TypeOf Book Is String Then Sql = String.Format("SELECT COALESCE(({0}), (SELECT TOP 1 {1} FROM eBOOK_DataDictionaryBooks WHERE DdbName = @Book))", Sql, DictionaryColumn)
             Using Command As New SqlClient.SqlCommand(Sql)
                 Command.Parameters.AddWithValue("@Book", Book)
+                If Transaction IsNot Nothing Then
+                    Command.Connection = Transaction.Connection
+                    Command.Transaction = Transaction.Transaction
+                    Return Convert.ToString(Command.ExecuteScalar()).Trim
+                End If
                 Return Convert.ToString(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Command, Connection(ConnectionString))).Trim
             End Using
         End Function

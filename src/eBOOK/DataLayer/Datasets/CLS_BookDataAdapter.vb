@@ -13,9 +13,8 @@ Public Class CLS_BookDataAdapter
                 Dim sb As New StringBuilder("SET NOCOUNT OFF;")
                 sb.AppendLine()
                 sb.AppendLine(.CommandText)
-                ' This SELECT re-reads the book by @BookID. It only finds the new row if @BookID
-                ' holds that row's id when the statement runs.
-                sb.AppendLine(" SELECT BookID, BookName, BookCreatedDate, BookLastModifiedDate FROM Book WHERE  BookID = @BookID")
+                ' This SELECT returns the new row's identity as Id.
+                sb.AppendLine(" SELECT SCOPE_IDENTITY() AS Id")
                 sb.AppendLine("SET NOCOUNT ON;")
                 Dim resCmd As New SqlCommand
                 With resCmd
@@ -24,8 +23,7 @@ Public Class CLS_BookDataAdapter
                     .CommandType = BaseInsertCommand.CommandType
                     .Connection = BaseInsertCommand.Connection
                     ' Both means the adapter copies output parameters and the first row from the
-                    ' SELECT back into the DataRow. That refreshes BookID and both dates after the
-                    ' insert.
+                    ' SELECT back into the DataRow. That gives the new row its Id after the insert.
                     .UpdatedRowSource = UpdateRowSource.Both
                     If (BaseInsertCommand.Parameters.Count > 0) Then
                         For Each par As SqlParameter In BaseInsertCommand.Parameters
@@ -71,7 +69,7 @@ Public Class CLS_BookDataAdapter
                 Dim sb As New StringBuilder("SET NOCOUNT OFF;")
                 sb.AppendLine()
                 sb.AppendLine(.CommandText)
-                sb.AppendLine(" SELECT BookID, BookName, BookCreatedDate, BookLastModifiedDate FROM Book WHERE  BookID = @BookID")
+                sb.AppendLine(" SELECT SCOPE_IDENTITY() AS Id")
                 sb.AppendLine("SET NOCOUNT ON;")
                 Dim resCmd As New SqlCommand
                 With resCmd
@@ -110,11 +108,11 @@ Public Class CLS_BookDataAdapter
     Public Shared Function GetBookDeleteCommand(ByVal TableName As String, ByVal BaseDeleteCommand As SqlCommand) As SqlCommand
         Try
             Dim resCmd As New SqlCommand With {
-                .CommandText = String.Format("Update {0} set BookState = 0 WHERE  BookID = @BookID ", TableName),
+                .CommandText = String.Format("Update {0} set BookState = 0 WHERE  Id = @Id ", TableName),
                 .Connection = BaseDeleteCommand.Connection
             }
             ' For a fixed-length BigInt the size 0 has no effect.
-            resCmd.Parameters.Add(New SqlParameter("@BookID", SqlDbType.BigInt, 0, "Unknown"))
+            resCmd.Parameters.Add(New SqlParameter("@Id", SqlDbType.BigInt, 0, "Id"))
             Return resCmd
         Catch ex As Exception
             Dim msg As String = String.Format("Ocurrio un error al traducir el comando (GetBookDeleteCommand): {0}", ex.Message)
@@ -126,10 +124,10 @@ Public Class CLS_BookDataAdapter
     Public Shared Function GetBookDeleteCommand(ByVal TableName As String, ByVal BaseDeleteCommand As SqlCommand, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As SqlCommand
         Try
             Dim resCmd As New SqlCommand With {
-                .CommandText = String.Format("Update {0} set BookState = 0 WHERE  BookID = @BookID ", TableName),
+                .CommandText = String.Format("Update {0} set BookState = 0 WHERE  Id = @Id ", TableName),
                 .Transaction = Transaction.Transaction
             }
-            resCmd.Parameters.Add(New SqlParameter("@BookID", SqlDbType.BigInt, 0, "Unknown"))
+            resCmd.Parameters.Add(New SqlParameter("@Id", SqlDbType.BigInt, 0, "Id"))
             Return resCmd
         Catch ex As Exception
             Dim msg As String = String.Format("Ocurrio un error al traducir el comando (GetBookDeleteCommand): {0}", ex.Message)
@@ -168,10 +166,10 @@ Public Class CLS_BookDataAdapter
             With BaseInsertCommand
                 Dim sb As New StringBuilder()
                 sb.AppendLine(.CommandText)
-                ' Returns TemplateFieldID so UpdatedRowSource.Both can refresh the row. There is
+                ' Returns the new Id so UpdatedRowSource.Both can refresh the row. There is
                 ' no InputOutput parameter here, so the returned row is the only way values come
                 ' back.
-                sb.AppendLine("SELECT TemplateFieldID FROM TemplateField WHERE TemplateFieldID = @TemplateFieldID")
+                sb.AppendLine("SELECT SCOPE_IDENTITY() AS Id")
                 sb.AppendLine("")
                 Dim resCmd As New SqlCommand
                 With resCmd
@@ -211,10 +209,10 @@ Public Class CLS_BookDataAdapter
     Public Shared Function GetBookDetDeleteCommand(ByVal TableName As String, ByVal BaseDeleteCommand As SqlCommand) As SqlCommand
         Try
             Dim resCmd As New SqlCommand With {
-                .CommandText = String.Format("DELETE FROM {0} WHERE TemplateFieldID = @TemplateFieldID ", TableName),
+                .CommandText = String.Format("DELETE FROM {0} WHERE Id = @Id ", TableName),
                 .Connection = BaseDeleteCommand.Connection
             }
-            resCmd.Parameters.Add(New SqlParameter("@TemplateFieldID", SqlDbType.BigInt, 0, "TemplateFieldID"))
+            resCmd.Parameters.Add(New SqlParameter("@Id", SqlDbType.BigInt, 0, "Id"))
             Return resCmd
         Catch ex As Exception
             Dim msg As String = String.Format("Ocurrio un error al traducir el comando (GetBookDetDeleteCommand): {0}", ex.Message)

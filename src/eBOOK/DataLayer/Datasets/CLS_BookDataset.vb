@@ -149,7 +149,7 @@ Public Class CLS_BookDataset
             sCommand.AppendFormat("SELECT * FROM {0} ", TableName)
             sCommand.AppendFormat("{0}",
                                   IIf(Not String.IsNullOrEmpty(DesiredFilter),
-                                      String.Format(" {0}", DesiredFilter), String.Empty))
+                                      String.Format(" WHERE {0}", DesiredFilter), String.Empty))
             sCommand.Append(" ORDER BY 1")
             If Not String.IsNullOrEmpty(OderString) Then sCommand.Append(String.Format(", {0}", OderString))
 
@@ -207,7 +207,7 @@ Public Class CLS_BookDataset
             sCommand.AppendFormat("SELECT * FROM {0} ", TableName)
             sCommand.AppendFormat("{0}",
                                   IIf(Not String.IsNullOrEmpty(DesiredFilter),
-                                      String.Format(" {0}", DesiredFilter), String.Empty))
+                                      String.Format(" WHERE {0}", DesiredFilter), String.Empty))
             sCommand.Append(" ORDER BY 1")
             If Not String.IsNullOrEmpty(OderString) Then sCommand.Append(String.Format(", {0}", OderString))
 
@@ -378,7 +378,7 @@ Public Class CLS_BookDataset
             _HeaderDA.DeleteCommand.Transaction = Transaction.Transaction
 
             _HeaderDA.Update(HeaderTable)
-
+            ActualizarOperacionesDetalle(Transaction.Connection, Transaction.Transaction)
             If Not String.IsNullOrEmpty(msgError) Then Throw New Exception(msgError)
         Catch ex As Exception
             Dim tmpMessage As String = String.Format("[Update] {0}", ex.Message)
@@ -502,6 +502,7 @@ Public Class CLS_BookDataset
 
                         R("Ejercicio") = ParentRow("Ejercicio")
                         R("Mes") = ParentRow("Mes")
+                        R("Header_Id") = ParentRow("Id")
 
                         R("DateIns") = myNow
                         R("UserIns") = gUsuario.Login
