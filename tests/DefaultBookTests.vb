@@ -281,4 +281,97 @@ Public Class DefaultBookTests
         Assert.Equal(0, Book.HeaderTable.Rows.Count)
         Assert.Throws(Of Exception)(Function() New CLS_BookDataset(-7))
     End Sub
+    Private Function NewAccount(Accounts As CLS_CuentaContableDAL, Key As String, Level As Integer, Optional Parent As Integer = 0) As Integer
+        Return Accounts.Insert(New CLS_CuentaContableInfo With {.CveCtaContable = Key, .Descripcion = "Cuenta " & Key, .TipoCuenta = 1, .NivelSum = Level,
+                                                               .IdCuentaPadre = If(Parent = 0, "", Parent.ToString), .EsDolares = "0"})
+    End Function
+
+    <Fact>
+    Public Sub AccountsAreSavedAndDeletedOnlyWithoutSubAccounts()
+        Dim Accounts As New CLS_CuentaContableDAL()
+        Dim Parent = NewAccount(Accounts, "7000", 1)
+        Dim Child = NewAccount(Accounts, "7000-01", 2, Parent)
+        Dim Saved = Accounts.GetCuentaInfo("7000-01")
+        Assert.Equal({"Cuenta 7000-01", Parent.ToString, "0"}, {Saved.Descripcion, Saved.IdCuentaPadre, Saved.EsDolares})
+        Saved.Descripcion = "Caja chica"
+        Assert.Equal(1, Accounts.Update(Saved))
+        Assert.Equal("Caja chica", Accounts.GetCuentaInfo(Child).Descripcion)
+        Assert.Throws(Of Exception)(Function() Accounts.DeleteCuenta("7000"))
+        Assert.Throws(Of Exception)(Function() Accounts.DeleteCuentaCatalogo("7000", False))
+        Assert.Equal(1, Accounts.DeleteCuentaCatalogo("7000-01", False))
+        Assert.Equal(1, Accounts.DeleteCuenta("7000"))
+        Assert.Null(Accounts.GetCuentaInfo("7000"))
+        Assert.Throws(Of Exception)(Function() Accounts.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub AccountsAreQueriedByLevelParentAndDescription()
+        Dim Accounts As New CLS_CuentaContableDAL()
+        Dim Parent = NewAccount(Accounts, "7100", 1)
+        NewAccount(Accounts, "7100-01", 2, Parent)
+        NewAccount(Accounts, "7100-02", 2, Parent)
+        Assert.Equal({"7100-01", "7100-02"}, Accounts.GetCuentasByCtaPadre("7100").Rows.Cast(Of DataRow).Select(Function(r) r("CveCtaContable").ToString))
+        Assert.Contains(Accounts.GetCuentasNivelX(2).Rows.Cast(Of DataRow), Function(r) r("CveCtaContable").ToString = "7100-02")
+        Assert.Empty(Accounts.GetCuentasNivel8(New CLS_Conf_Bloq().GetBookId(CLS_CuentaContableDAL.BookName)).Rows)
+        Assert.Equal(CObj("7100-01"), Accounts.GetCuentaByDescripcion("Cuenta 7100-01").Rows(0)("CveCtaContable"))
+        Assert.Equal("7100", Accounts.GetCuentaPadre("7100", 1))
+        Assert.Equal("", Accounts.GetCuentaPadre("7100", 2))
+        Assert.Equal("7100-01", Accounts.obtieneSiguienteCtaDeMayor("7100", 2))
+        Assert.Equal(3, Accounts.ObtenerSubCuentasDeUnaCtaMayor("7100", "7100-99").Rows.Count)
+        Assert.Equal(2, Accounts.GetCuentasContablesExt("CveCtaContable", "CveCtaContable LIKE '7100-%'").Rows.Count)
+        Assert.Contains(Accounts.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("CveCtaContable").ToString = "7100")
+        Dim Binding = CLS_CuentaContableDAL.GetBindingCuentas(CLS_CuentaContableDAL.BookName, "CveCtaContable", "Cuenta")
+        Assert.True(Binding > 0)
+        Assert.Equal(Binding, CLS_CuentaContableDAL.GetBindingCuentas(CLS_CuentaContableDAL.BookName, "CveCtaContable", "Cuenta"))
+        Assert.Null(Accounts.GetCuentasByCtaPadre("NOPE"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountsAreRelatedToDepartmentsInTheirBookAndView()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE CtaDeptoHdr (Id INT IDENTITY(1,1) PRIMARY KEY, CveCtaPadre VARCHAR(50)); " &
+                                             "CREATE TABLE CtaDeptoDet (Id INT IDENTITY(1,1) PRIMARY KEY, IdHeader INT, CveCtaPadre VARCHAR(50), Descripcion VARCHAR(50)); " &
+                                             "INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME, DETAIL_TABLE_NAME) VALUES ('CtaDepto', 'CtaDeptoHdr', 'CtaDeptoDet')", Cnn)
+        Dim BookId = New CLS_Conf_Bloq().GetBookId("CtaDepto")
+        Dim Grid As New DataTable
+        Grid.Columns.Add("CveCtaPadre") : Grid.Columns.Add("VENTAS", GetType(Boolean)) : Grid.Columns.Add("COMPRAS", GetType(Boolean))
+        Grid.Rows.Add("6100", True, False) : Grid.Rows.Add("6200", True, True)
+        Dim Accounts As New CLS_CuentaContableDAL()
+        Assert.True(Accounts.SaveRelacionCuentaDepto(Grid.Select(), BookId))
+        Assert.Equal(3, Accounts.GetRelacionCuentaDepto(BookId).Rows.Count)
+        Assert.Equal(CObj(3), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM eBookTables WHERE BookID = " & BookId, Cnn))
+        Grid.Rows(0)("VENTAS") = False
+        Accounts.SaveRelacionCuentaDepto(Grid.Select(), BookId)
+        Assert.Equal(CObj(0), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM CtaDeptoHdr WHERE CveCtaPadre = '6100'", Cnn))
+        Assert.Equal(0, Accounts.GetOrCreateViewRelacCuentaDepto("vCtaDepto"))
+        Assert.Equal(1, Accounts.GetOrCreateViewRelacCuentaDepto("vCtaDepto"))
+        Assert.True(CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM vCtaDepto WHERE Titulo = 'Cuentas Contables Depto. COMPRAS'", Cnn)) > 0)
+        Assert.Throws(Of Exception)(Function() Accounts.GetRelacionCuentaDepto(0))
+    End Sub
+
+    <Fact>
+    Public Sub LevelRecalculationProcedureIsInstalled()
+        Dim Accounts As New CLS_CuentaContableDAL()
+        Dim Parent = NewAccount(Accounts, "7300", 5)
+        Dim Child = NewAccount(Accounts, "7300-01", 5, Parent)
+        Assert.True(Accounts.CreateActualizaNivelesCuenta())
+        Assert.True(Accounts.CreateActualizaNivelesCuenta())
+        SQLDisconectedSchema.ExecuteNonQuery("EXEC spRecalculaNiveles", Cnn)
+        Assert.Equal({1, 2}, {Accounts.GetCuentaInfo(Parent).NivelSum, Accounts.GetCuentaInfo(Child).NivelSum})
+    End Sub
+
+    <Fact>
+    Public Sub ClientAccountsAreCreatedUnderAMainAccount()
+        Dim Accounts As New CLS_CuentaContableDAL()
+        Dim Main = NewAccount(Accounts, "1150", 3)
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO eClient (Clave, RazonSocial) VALUES ('C1', 'Uno SA'), ('C2', 'Dos SA'), ('C3', 'Tres SA')", Cnn)
+        Dim Ids = SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM eClient WHERE Clave IN ('C1', 'C2') ORDER BY Id", Cnn).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)
+        Assert.True(Accounts.AltaCuentaBySCR(String.Join(",", Ids), "1150"))
+        Assert.True(Accounts.AltaCuentaBySCR(String.Join(",", Ids), "1150"))
+        Dim Created = Accounts.GetCuentaInfo("1150-C2")
+        Assert.Equal({"Dos SA", Main.ToString}, {Created.Descripcion, Created.IdCuentaPadre})
+        Assert.Equal(4, Created.NivelSum)
+        Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM eCuentaContable WHERE CveCtaContable LIKE '1150-%'", Cnn))
+        Assert.Equal(CObj("1150-C1"), SQLDisconectedSchema.ExecuteScalar("SELECT CuentaContable FROM eClient WHERE Clave = 'C1'", Cnn))
+        Assert.Throws(Of Exception)(Function() Accounts.AltaCuentaBySCR("", "1150"))
+    End Sub
 End Class

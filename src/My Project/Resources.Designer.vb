@@ -154,5 +154,35 @@ Namespace My.Resources
                 Return ResourceManager.GetString("MinetraPiolaDataErrorOnGet")
             End Get
         End Property
+
+        Friend ReadOnly Property CreateRecalculaNiveles() As String
+            Get
+                Return ResourceManager.GetString("CreateRecalculaNiveles")
+            End Get
+        End Property
+
+        Friend ReadOnly Property AltaCuentasClientes() As String
+            Get
+                Return ResourceManager.GetString("AltaCuentasClientes")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SelectViewTable() As String
+            Get
+                Return ResourceManager.GetString("SelectViewTable")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SelectCountViewTable() As String
+            Get
+                Return ResourceManager.GetString("SelectCountViewTable")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CreateOrAlterViewTable() As String
+            Get
+                Return ResourceManager.GetString("CreateOrAlterViewTable")
+            End Get
+        End Property
     End Module
 End Namespace

@@ -372,7 +372,89 @@ EXEC('CREATE FUNCTION dbo.getBookRecord2 (@BookId INT) RETURNS TABLE AS RETURN (
 IF OBJECT_ID('dbo.removeBookRecordAssigned', 'P') IS NULL
 EXEC('CREATE PROCEDURE dbo.removeBookRecordAssigned @BookId INT AS DELETE FROM CONF_CTL_DOCSTOFILL_BODY WHERE bookId = @BookId');
 
+IF OBJECT_ID('eCuentaContable', 'U') IS NULL
+CREATE TABLE eCuentaContable (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CveCtaContable VARCHAR(50) NULL,
+    Descripcion VARCHAR(255) NULL,
+    TipoCuenta INT NULL,
+    NivelSum INT NULL,
+    CategoriaCuenta VARCHAR(20) NULL,
+    CveCtaEquivalencia VARCHAR(50) NULL,
+    CodAgrupacionSAT VARCHAR(20) NULL,
+    CodigoBancoSAT VARCHAR(20) NULL,
+    CtaBeneficiario VARCHAR(50) NULL,
+    IdCuentaPadre INT NULL,
+    Nivel1 VARCHAR(50) NULL,
+    Nivel2 VARCHAR(50) NULL,
+    Nivel3 VARCHAR(50) NULL,
+    Nivel4 VARCHAR(50) NULL,
+    Nivel5 VARCHAR(50) NULL,
+    Nivel6 VARCHAR(50) NULL,
+    Nivel7 VARCHAR(50) NULL,
+    Nivel8 VARCHAR(50) NULL,
+    TextoNivel1 VARCHAR(255) NULL,
+    TextoNivel2 VARCHAR(255) NULL,
+    TextoNivel3 VARCHAR(255) NULL,
+    TextoNivel4 VARCHAR(255) NULL,
+    TextoNivel5 VARCHAR(255) NULL,
+    TextoNivel6 VARCHAR(255) NULL,
+    TextoNivel7 VARCHAR(255) NULL,
+    TextoNivel8 VARCHAR(255) NULL,
+    EsDolares INT NULL,
+    CveCtaComplementaria VARCHAR(50) NULL
+);
+
+IF OBJECT_ID('eTiposCtaPrim', 'U') IS NULL
+CREATE TABLE eTiposCtaPrim (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    AltTableName VARCHAR(128) NULL,
+    FkTableName VARCHAR(128) NULL
+);
+
+IF OBJECT_ID('eBookTables', 'U') IS NULL
+CREATE TABLE eBookTables (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    BookID INT NULL,
+    ParentTableDetailId INT NULL,
+    TableDetailName VARCHAR(128) NULL,
+    Titulo VARCHAR(255) NULL,
+    FilterSQL VARCHAR(1000) NULL
+);
+
+IF OBJECT_ID('TAB_EST', 'U') IS NULL
+CREATE TABLE TAB_EST (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    CODIGO VARCHAR(100) NULL,
+    DESCRIPCION VARCHAR(255) NULL,
+    TABLA VARCHAR(128) NULL,
+    FIELD1 VARCHAR(128) NULL,
+    FIELD2 VARCHAR(128) NULL,
+    FIELD3 VARCHAR(128) NULL,
+    FIELD4 VARCHAR(128) NULL,
+    FIELD5 VARCHAR(128) NULL,
+    FIELD6 VARCHAR(128) NULL,
+    TAB_HEADER1 VARCHAR(255) NULL,
+    TAB_HEADER2 VARCHAR(255) NULL,
+    TAB_HEADER3 VARCHAR(255) NULL,
+    TAB_HEADER4 VARCHAR(255) NULL,
+    TAB_HEADER5 VARCHAR(255) NULL,
+    TAB_HEADER6 VARCHAR(255) NULL,
+    BOOKID INT NULL,
+    TAB_STATUS INT NULL,
+    FILTER INT NULL
+);
+
+IF OBJECT_ID('eClient', 'U') IS NULL
+CREATE TABLE eClient (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    RazonSocial VARCHAR(200) NULL,
+    CuentaContable VARCHAR(50) NULL
+);
+
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate'),
-    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory'), ('ePoliza')) AS DefaultBooks (Book)
+    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory'), ('ePoliza'),
+    ('eCuentaContable'), ('eTiposCtaPrim'), ('eClient')) AS DefaultBooks (Book)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

@@ -11,6 +11,10 @@ Namespace eBOOK.DataLayer
             Return Functions.GetHeaderTableName(Book, ConnectionString)
         End Function
 
+        Public Function GetDetailTableName(ByVal Book As Object) As String
+            Return Functions.GetDetailTableName(Book, ConnectionString)
+        End Function
+
     End Class
 
 End Namespace

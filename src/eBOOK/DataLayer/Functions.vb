@@ -71,6 +71,18 @@ Namespace eBOOK.DataLayer
             Return PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM " & HeaderTable(Book, ConnectionString), ConnectionString)
         End Function
 
+        ''' <summary>
+        ''' Saves a header record: inserts it (returning the new id), or with an Id updates that record
+        ''' (returning the rows updated).
+        ''' </summary>
+        Public Function SaveHeaderData(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal ConnectionString As String = Nothing) As Integer
+            Return InsertinBook(Book, Fields, Details, ConnectionString)
+        End Function
+
+        Public Function SaveHeaderData(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal Id As Long = 0, Optional ByVal ConnectionString As String = Nothing) As Integer
+            Return UpdateinBook(Book, Fields, Details, Id, ConnectionString)
+        End Function
+
         Private Function Connection(ByVal ConnectionString As String) As String
             Return If(String.IsNullOrEmpty(ConnectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
         End Function

@@ -5,6 +5,8 @@ Namespace eBook.DataLayer
     ''' </summary>
     Public Module eBookDefaultsBooksNames
         Public Const Sys_CompaniaTemplate As String = "Sys_CompaniaTemplate"
+        ''' <summary>Kinds of main accounts: where an account key may be in use (AltTableName, FkTableName, NombreCampo).</summary>
+        Public Const BookName_TiposCtaPrim As String = "eTiposCtaPrim"
         Public Const Sys_TemplateRfc_Emisor As String = "Rfc_Emisor"
         Public Const Sys_TemplateNombre_Emisor As String = "Nombre_Emisor"
         Public Const Sys_TemplateEmisorCalle As String = "EmisorCalle"

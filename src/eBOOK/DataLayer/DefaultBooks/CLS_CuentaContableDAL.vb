@@ -481,6 +481,7 @@ Namespace eBook.DataLayer.DefaultBooks
                 Dim Sentence As New System.Text.StringBuilder
 
                 For Each dr As DataRow In Rows
+                    Sentence.Clear()
                     If Not IsAllFalse(dr) Then
                         Sentence.AppendLine(String.Format("DELETE [{0}] WHERE [IdHeader] IN (SELECT [Id] FROM [{1}] WHERE [CveCtaPadre] = '{2}')", DetailTableName, HeaderTableName, EscapeSql(dr("CveCtaPadre").ToString.Trim)))
                         Sentence.AppendLine(String.Format("DELETE [{0}] WHERE [CveCtaPadre] = '{1}'", HeaderTableName, EscapeSql(dr("CveCtaPadre").ToString.Trim)))
