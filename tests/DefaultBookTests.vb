@@ -363,15 +363,71 @@ Public Class DefaultBookTests
     Public Sub ClientAccountsAreCreatedUnderAMainAccount()
         Dim Accounts As New CLS_CuentaContableDAL()
         Dim Main = NewAccount(Accounts, "1150", 3)
-        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO eClient (Clave, RazonSocial) VALUES ('C1', 'Uno SA'), ('C2', 'Dos SA'), ('C3', 'Tres SA')", Cnn)
-        Dim Ids = SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM eClient WHERE Clave IN ('C1', 'C2') ORDER BY Id", Cnn).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO U104_MT_n_Cliente (CLAVE, RAZON_SOCIAL) VALUES ('C1', 'Uno SA'), ('C2', 'Dos SA'), ('C3', 'Tres SA')", Cnn)
+        Dim Ids = SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM U104_MT_n_Cliente WHERE CLAVE IN ('C1', 'C2') ORDER BY Id", Cnn).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)
         Assert.True(Accounts.AltaCuentaBySCR(String.Join(",", Ids), "1150"))
         Assert.True(Accounts.AltaCuentaBySCR(String.Join(",", Ids), "1150"))
         Dim Created = Accounts.GetCuentaInfo("1150-C2")
         Assert.Equal({"Dos SA", Main.ToString}, {Created.Descripcion, Created.IdCuentaPadre})
         Assert.Equal(4, Created.NivelSum)
         Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM eCuentaContable WHERE CveCtaContable LIKE '1150-%'", Cnn))
-        Assert.Equal(CObj("1150-C1"), SQLDisconectedSchema.ExecuteScalar("SELECT CuentaContable FROM eClient WHERE Clave = 'C1'", Cnn))
+        Assert.Equal(CObj("1150-C1"), SQLDisconectedSchema.ExecuteScalar("SELECT Cuenta_Contable FROM U104_MT_n_Cliente WHERE CLAVE = 'C1'", Cnn))
         Assert.Throws(Of Exception)(Function() Accounts.AltaCuentaBySCR("", "1150"))
+    End Sub
+    <Fact>
+    Public Sub ClientsAreSavedFoundAndListed()
+        Dim Clients As New CLS_ClientDAL()
+        Dim Id = Clients.Insert(New CLS_ClientInfo With {.Clave = "CL-1", .RazonSocial = "O'Brien SA", .NombreComercial = "OBrien", .RFC = "OBR010101AB1", .IsActive = True, .CodigoPostal = 64000, .DiasCredito = 30})
+        Clients.Insert(New CLS_ClientInfo With {.Clave = "CL-2", .RazonSocial = "O'Brien Hermanos", .NombreComercial = "OBH", .RFC = "OBR010101AB2", .IsActive = True})
+        Dim Saved = Clients.GetClient(CLng(Id))
+        Assert.Equal({"CL-1", "O'Brien SA", "64000", "30"}, {Saved.Clave, Saved.RazonSocial, Saved.CodigoPostal.ToString, Saved.DiasCredito.ToString})
+        Assert.True(Saved.IsActive)
+        Saved.Web = "obrien.example"
+        Assert.Equal(1, Clients.Update(Saved))
+        Assert.Equal(1, Clients.UpdateObservacion(Id, "Paga a 30 días"))
+        Saved = Clients.GetClient("OBR010101AB1")
+        Assert.Equal({"obrien.example", "Paga a 30 días"}, {Saved.Web, Saved.Observaciones})
+        Assert.True(Clients.ClientExists("OBR010101AB1"))
+        Assert.False(Clients.ClientExists("NOBODY"))
+        Assert.Equal("CL-2", Clients.GetClient("OBR010101AB", Id).Clave)
+        Assert.Contains(Clients.GetClients(), Function(c) c.Clave = "CL-2")
+        Assert.Equal(2, Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "o'brien"}).Count)
+        Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
+        Assert.Equal(CObj(Id), Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "O'Brien", .CodigoPostal = 64000}, Tx).Single().Id)
+        Tx.RollBackTransaction()
+        Assert.Contains(Clients.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("RFC").ToString = "OBR010101AB2")
+        Assert.Throws(Of Exception)(Function() Clients.GetClient(-1L))
+        Assert.Throws(Of Exception)(Function() Clients.FindBy(Nothing))
+    End Sub
+
+    ''' <summary>The general configuration and the books the production and statistics reports read: liquidation, statistics configuration and origin.</summary>
+    Private Sub ReportBooks()
+        SQLDisconectedSchema.ExecuteNonQuery("IF OBJECT_ID('Liquidacion', 'U') IS NULL BEGIN " &
+            "CREATE TABLE Liquidacion (Id INT IDENTITY(1,1) PRIMARY KEY, ComercialId INT, BOARD_INNS INT, CloseDate DATETIME, Clave VARCHAR(50), NombreComercial VARCHAR(100), RFCType INT, " &
+            "CountOrder INT, Importe DECIMAL(18,2), RoomTax DECIMAL(18,2), Rooms INT, Pax INT, Path_ENTIDADESADMON VARCHAR(50)); " &
+            "CREATE TABLE StatConf (Id INT IDENTITY(1,1) PRIMARY KEY, StatCountOrder INT, DESCRIPTION VARCHAR(50), BOARD_INNS INT); " &
+            "CREATE TABLE Origen (Id INT IDENTITY(1,1) PRIMARY KEY, Codigo VARCHAR(50), Clave VARCHAR(50), BOARD_INNS INT); " &
+            "INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME) VALUES ('Liquidacion', 'Liquidacion'), ('StatConf', 'StatConf'), ('Origen', 'Origen'); " &
+            "INSERT INTO iFrontGeneralConfig (FR240010BookId, TabConfBookId, Tab_EstBookId) SELECT " &
+            "(SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'Liquidacion'), (SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'StatConf'), (SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'Origen') END", Cnn)
+    End Sub
+
+    <Fact>
+    Public Sub ClientProductionAndStatisticsReportsSumTheLiquidations()
+        ReportBooks()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO U104_MT_n_Cliente (CLAVE, NOMBRE_COMERCIAL, EmpresaPadre, CLIENTE_ID) VALUES ('H-1', 'Hotel Uno', 5, 901), ('H-2', 'Hotel Dos', 5, 902); " &
+            "INSERT INTO eEmpresa (Empresa_id, Presupuesto) VALUES (5, 1000); INSERT INTO ePath (Path_ENTIDADESADMON, Descripcion) VALUES ('P1', 'Norte'); " &
+            "INSERT INTO StatConf (StatCountOrder, DESCRIPTION, BOARD_INNS) VALUES (1, 'AGENCIAS', 7); " &
+            "INSERT INTO Origen (Codigo, Clave, BOARD_INNS) VALUES ('AG-1', 'H-1', 7), ('AG-2', 'H-2', 7); " &
+            "INSERT INTO Liquidacion (ComercialId, BOARD_INNS, CloseDate, Clave, NombreComercial, RFCType, CountOrder, Importe, RoomTax, Rooms, Pax, Path_ENTIDADESADMON) VALUES " &
+            "(7, 7, '20260310', 'H-1', 'Hotel Uno', 2, 1, 100, 100, 1, 2, 'P1'), (7, 7, '20260311', 'H-1', 'Hotel Uno', 2, 1, 50, 50, 1, 1, 'P1'), " &
+            "(7, 7, '20260311', 'H-2', 'Hotel Dos', 2, 1, 70, 70, 2, 2, 'P1'), (7, 7, '20260311', 'H-9', 'Sin cliente', 2, 1, 30, 30, 1, 1, 'P1')", Cnn)
+        Dim Clients As New CLS_ClientDAL()
+        Dim Tree = Clients.GetClientTreeProduction(7, New Date(2026, 3, 1), New Date(2026, 3, 31))
+        Assert.Equal({"H-9:30", "H-1:150", "H-2:70"}, Tree.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE").ToString & ":" & CDec(r("Importe")).ToString("0")))
+        Dim Stats = Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "AGENCIAS", "")
+        Assert.Equal({"AG-1:50:150:1000", "AG-2:70:70:1000"}, Stats.Rows.Cast(Of DataRow).OrderBy(Function(r) r("Estadistica").ToString).
+                         Select(Function(r) String.Join(":", r("Estadistica"), CDec(r("Dia")).ToString("0"), CDec(r("Mes")).ToString("0"), CDec(r("Presupuesto")).ToString("0"))))
+        Assert.Throws(Of Exception)(Function() Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "NINGUNA", ""))
     End Sub
 End Class

@@ -24,7 +24,7 @@ Public Class CLS_GeneralConfigDAL
 
         Try
             ' An empty name means the book is not registered, and that is raised as an error.
-            Dim HeaderTableName As String = Functions.GetHeaderTableName(BookName)
+            Dim HeaderTableName As String = eBOOK.DataLayer.Functions.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(HeaderTableName) Then
                 Dim Sqlstr As String
                 ' There is no WHERE clause. Only the first row returned is used, so the
@@ -106,7 +106,7 @@ Public Class CLS_GeneralConfigDAL
                     FieldValues.Add(New CLS_FieldValues("Tab_tcBookId", CStr(.Tab_tcBookId), ModEnums.FieldType.Numero))
                     FieldValues.Add(New CLS_FieldValues("TabConfBookId", CStr(.TabConfBookId), ModEnums.FieldType.Numero))
                     FieldValues.Add(New CLS_FieldValues("FR240010BookId", CStr(.FR240010BookId), ModEnums.FieldType.Numero))
-                    Result = Functions.InsertinBook(BookName, FieldValues, Nothing)
+                    Result = eBOOK.DataLayer.Functions.InsertinBook(BookName, FieldValues, Nothing)
                 End With
             Else
                 Throw New Exception("GeneralCfg es Nothing")
@@ -137,7 +137,7 @@ Public Class CLS_GeneralConfigDAL
                     FieldValues.Add(New CLS_FieldValues("TabConfBookId", CStr(.TabConfBookId), ModEnums.FieldType.Numero))
                     FieldValues.Add(New CLS_FieldValues("FR240010BookId", CStr(.FR240010BookId), ModEnums.FieldType.Numero))
                     ' .Id selects the row to update, so it must identify an existing record.
-                    Result = Functions.UpdateinBook(BookName, FieldValues, Nothing, .Id)
+                    Result = eBOOK.DataLayer.Functions.UpdateinBook(BookName, FieldValues, Nothing, .Id)
                 End With
             Else
                 Throw New Exception("GeneralCfg es Nothing")
@@ -178,9 +178,9 @@ Public Class CLS_StatisticReportsDAL
                 ' GetEntityObject returns a new object when the header table has no rows, so an Id
                 ' above zero is required here.
                 If Cfg.Id > 0 Then
-                    ST52TableName = Functions.GetHeaderTableName(Cfg.TabConfBookId)
-                    FR240010TableName = Functions.GetHeaderTableName(Cfg.FR240010BookId)
-                    TS018TableName = Functions.GetHeaderTableName(Cfg.Tab_EstBookId)
+                    ST52TableName = eBOOK.DataLayer.Functions.GetHeaderTableName(Cfg.TabConfBookId)
+                    FR240010TableName = eBOOK.DataLayer.Functions.GetHeaderTableName(Cfg.FR240010BookId)
+                    TS018TableName = eBOOK.DataLayer.Functions.GetHeaderTableName(Cfg.Tab_EstBookId)
                     ' Only the ST52 and FR240010 table names are required here.
                     If Not String.IsNullOrEmpty(ST52TableName) AndAlso Not String.IsNullOrEmpty(FR240010TableName) Then
                         ' QueConsSWHD starts at 0 so that, when StatCode2 is empty, the check

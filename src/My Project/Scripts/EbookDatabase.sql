@@ -445,16 +445,130 @@ CREATE TABLE TAB_EST (
     FILTER INT NULL
 );
 
-IF OBJECT_ID('eClient', 'U') IS NULL
-CREATE TABLE eClient (
+-- The client master (book eClient) and the catalogues its searches join.
+IF OBJECT_ID('U104_MT_n_Cliente', 'U') IS NULL
+CREATE TABLE U104_MT_n_Cliente (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    Clave VARCHAR(50) NULL,
-    RazonSocial VARCHAR(200) NULL,
-    CuentaContable VARCHAR(50) NULL
+    cxp_banco_extranjero_destino_SAT VARCHAR(50) NULL,
+    Cxp_BANCO_de_destino_servnac_SAT VARCHAR(50) NULL,
+    Clave_Clte_en_UNL VARCHAR(50) NULL,
+    Clave_Prov_en_UNL VARCHAR(50) NULL,
+    Cxp_CD_CUENTA_destino_SAT VARCHAR(50) NULL,
+    CALLE VARCHAR(150) NULL,
+    CLAVE VARCHAR(50) NULL,
+    Codigo_Postal VARCHAR(10) NULL,
+    COLONIA VARCHAR(100) NULL,
+    ComercialId INT NULL,
+    Cxc_ComercialId INT NULL,
+    Control_Interno VARCHAR(50) NULL,
+    CoreBusiness INT NULL,
+    Cuenta_Contable VARCHAR(50) NULL,
+    CLAVE_EJECUTIVO VARCHAR(50) NULL,
+    CVE_FLUJO_PAGOS_CLIENTES INT NULL,
+    CVE_FLUJO_PAGOS_PROVEEDORES INT NULL,
+    Departamento VARCHAR(50) NULL,
+    Descripcion_de_Cuenta_Contable VARCHAR(255) NULL,
+    Descripcion_Departamento VARCHAR(255) NULL,
+    DiasCredito INT NULL,
+    EjecutivoId INT NULL,
+    EMAIL VARCHAR(100) NULL,
+    EmpresaPadre INT NULL,
+    ESTADO VARCHAR(100) NULL,
+    Etiqueta VARCHAR(100) NULL,
+    Cxp_Forma_Pago VARCHAR(50) NULL,
+    Fax_gral VARCHAR(30) NULL,
+    Grupo VARCHAR(50) NULL,
+    IdEstado INT NULL,
+    IsActive INT NOT NULL DEFAULT 1,
+    LOCALIDAD VARCHAR(100) NULL,
+    MarketSegmentId INT NULL,
+    MUNICIPIO VARCHAR(100) NULL,
+    Cxp_num_cuenta_pagos_SAT VARCHAR(50) NULL,
+    NO_EXTERIOR VARCHAR(20) NULL,
+    NO_INTERIOR VARCHAR(20) NULL,
+    NOMBRE_COMERCIAL VARCHAR(200) NULL,
+    Observaciones VARCHAR(1000) NULL,
+    PAIS VARCHAR(100) NULL,
+    Cxc_Pais_Id INT NULL,
+    RFC VARCHAR(20) NULL,
+    RFCType INT NULL,
+    RAZON_SOCIAL VARCHAR(200) NULL,
+    REFERENCIA VARCHAR(200) NULL,
+    Regimen_Fiscal_Receptor VARCHAR(10) NULL,
+    Status INT NULL,
+    Telefono VARCHAR(30) NULL,
+    Telefono2 VARCHAR(30) NULL,
+    ValidaCtaContable INT NULL,
+    ValInterna VARCHAR(50) NULL,
+    Web VARCHAR(150) NULL,
+    CLIENTE_ID INT NULL
+);
+
+IF OBJECT_ID('U104_MTE_Estado', 'U') IS NULL
+CREATE TABLE U104_MTE_Estado (
+    IdEstado INT NOT NULL PRIMARY KEY,
+    Estado VARCHAR(100) NULL
+);
+
+IF OBJECT_ID('U111_MTE_Pais', 'U') IS NULL
+CREATE TABLE U111_MTE_Pais (
+    PaisId INT NOT NULL PRIMARY KEY,
+    PaisNom VARCHAR(100) NULL,
+    Descripcion VARCHAR(255) NULL
+);
+
+IF OBJECT_ID('U072_MTE_COMERCIAL', 'U') IS NULL
+CREATE TABLE U072_MTE_COMERCIAL (
+    ID INT NOT NULL PRIMARY KEY,
+    Nombre_Comercial VARCHAR(200) NULL
+);
+
+IF OBJECT_ID('eEmpresa', 'U') IS NULL
+CREATE TABLE eEmpresa (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Empresa_id INT NULL,
+    Nombre VARCHAR(200) NULL,
+    Presupuesto DECIMAL(18,2) NULL
+);
+
+IF OBJECT_ID('ePath', 'U') IS NULL
+CREATE TABLE ePath (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Path_ENTIDADESADMON VARCHAR(50) NULL,
+    Descripcion VARCHAR(255) NULL
+);
+
+-- The front end's general configuration: the ids of the books its reports read.
+IF OBJECT_ID('iFrontGeneralConfig', 'U') IS NULL
+CREATE TABLE iFrontGeneralConfig (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Db_CapctBookId INT NULL,
+    Db_DatosBookId INT NULL,
+    Tab_EstBookId INT NULL,
+    Tabcia73BookId INT NULL,
+    Tab_htBookId INT NULL,
+    Tab_tcBookId INT NULL,
+    TabConfBookId INT NULL,
+    FR240010BookId INT NULL
 );
 
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
-SELECT Book, Book, 0, '1', 0, Book FROM (VALUES ('eVisit'), ('eSucurOrders'), ('eCountry'), ('eFact_CompanyInfo'), ('Sys_CompaniaTemplate'),
-    ('RecepcionPagosCuenta'), ('eFacturasElectronicas'), ('eEmployee'), ('eEmployeeUser'), ('eProductCategory'), ('ePoliza'),
-    ('eCuentaContable'), ('eTiposCtaPrim'), ('eClient')) AS DefaultBooks (Book)
+SELECT Book, Book, 0, '1', 0, TableName FROM (VALUES
+    ('eVisit', 'eVisit'),
+    ('eSucurOrders', 'eSucurOrders'),
+    ('eCountry', 'eCountry'),
+    ('eFact_CompanyInfo', 'eFact_CompanyInfo'),
+    ('Sys_CompaniaTemplate', 'Sys_CompaniaTemplate'),
+    ('RecepcionPagosCuenta', 'RecepcionPagosCuenta'),
+    ('eFacturasElectronicas', 'eFacturasElectronicas'),
+    ('eEmployee', 'eEmployee'),
+    ('eEmployeeUser', 'eEmployeeUser'),
+    ('eProductCategory', 'eProductCategory'),
+    ('ePoliza', 'ePoliza'),
+    ('eCuentaContable', 'eCuentaContable'),
+    ('eTiposCtaPrim', 'eTiposCtaPrim'),
+    ('eClient', 'U104_MT_n_Cliente'),
+    ('eEmpresa', 'eEmpresa'),
+    ('ePath', 'ePath'),
+    ('iFrontGeneralConfig', 'iFrontGeneralConfig')) AS DefaultBooks (Book, TableName)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

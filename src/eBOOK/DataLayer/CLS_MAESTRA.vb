@@ -11,6 +11,10 @@ Namespace eBOOK.DataLayer
             Return Functions.GetHeaderTableName(Book, ConnectionString)
         End Function
 
+        Public Function GetHeaderTableName(ByVal Book As Object, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As String
+            Return Functions.GetHeaderTableName(Book, Transaction)
+        End Function
+
         Public Function GetDetailTableName(ByVal Book As Object) As String
             Return Functions.GetDetailTableName(Book, ConnectionString)
         End Function

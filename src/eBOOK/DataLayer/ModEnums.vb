@@ -62,6 +62,96 @@ Namespace eBOOK.DataLayer
         Public Const MSG_61 As String = "No se recibió el renglón del empleado."
         Public Const MSG_62 As String = "No se recibió el empleado."
 
+
+        ''' <summary>
+        ''' Columns of the client master (book eClient, table U104_MT_n_Cliente).
+        ''' </summary>
+        Public NotInheritable Class eCliente
+            Public Const BANCO_DEST_EXT_SAT As String = "cxp_banco_extranjero_destino_SAT"
+            Public Const BANCO_DEST_NAL_SAT As String = "Cxp_BANCO_de_destino_servnac_SAT"
+            Public Const CLAVE_CLTE_EN_UNL As String = "Clave_Clte_en_UNL"
+            Public Const CLAVE_PROV_EN_UNL As String = "Clave_Prov_en_UNL"
+            Public Const CUENTA_DEST_SAT As String = "Cxp_CD_CUENTA_destino_SAT"
+            Public Const Calle As String = "CALLE"
+            Public Const Clave As String = "CLAVE"
+            Public Const CodigoPostal As String = "Codigo_Postal"
+            Public Const Colonia As String = "COLONIA"
+            Public Const ComercialId As String = "ComercialId"
+            Public Const ControInterno As String = "Control_Interno"
+            Public Const CoreBusiness As String = "CoreBusiness"
+            Public Const CuentaContable As String = "Cuenta_Contable"
+            Public Const CveEjecutivo As String = "CLAVE_EJECUTIVO"
+            Public Const CveFlujoPagosClientes As String = "CVE_FLUJO_PAGOS_CLIENTES"
+            Public Const CveFlujoPagosProv As String = "CVE_FLUJO_PAGOS_PROVEEDORES"
+            Public Const Departamento As String = "Departamento"
+            Public Const DescripcionDeCuentaContable As String = "Descripcion_de_Cuenta_Contable"
+            Public Const DescripcionDepartamento As String = "Descripcion_Departamento"
+            Public Const DiasCredito As String = "DiasCredito"
+            Public Const EjecutivoId As String = "EjecutivoId"
+            Public Const Email As String = "EMAIL"
+            Public Const EmpresaPadre As String = "EmpresaPadre"
+            Public Const Estado As String = "ESTADO"
+            Public Const Etiqueta As String = "Etiqueta"
+            Public Const FORMA_PAGO As String = "Cxp_Forma_Pago"
+            Public Const FaxGral As String = "Fax_gral"
+            Public Const Grupo As String = "Grupo"
+            Public Const Id As String = "Id"
+            Public Const IdEstado As String = "IdEstado"
+            Public Const IsActive As String = "IsActive"
+            Public Const Localidad As String = "LOCALIDAD"
+            Public Const MarketSegmentId As String = "MarketSegmentId"
+            Public Const Municipio As String = "MUNICIPIO"
+            Public Const NUM_CTA_PAGO As String = "Cxp_num_cuenta_pagos_SAT"
+            Public Const NoExterior As String = "NO_EXTERIOR"
+            Public Const NoInterior As String = "NO_INTERIOR"
+            Public Const NombreComercial As String = "NOMBRE_COMERCIAL"
+            Public Const Observaciones As String = "Observaciones"
+            Public Const Pais As String = "PAIS"
+            Public Const PaisId As String = "Cxc_Pais_Id"
+            Public Const RFC As String = "RFC"
+            Public Const RFCType As String = "RFCType"
+            Public Const RazonSocial As String = "RAZON_SOCIAL"
+            Public Const Referencia As String = "REFERENCIA"
+            Public Const RegimenFiscalReceptor As String = "Regimen_Fiscal_Receptor"
+            Public Const Status As String = "Status"
+            Public Const Telefono As String = "Telefono"
+            Public Const Telefono2 As String = "Telefono2"
+            Public Const VALIDA_CTA_CONTA As String = "ValidaCtaContable"
+            Public Const ValInterna As String = "ValInterna"
+            Public Const Web As String = "Web"
+        End Class
+
+        ' Books the client master reads beside its own, by name.
+        Public NotInheritable Class eClientesContactos
+            Public Const BookName As String = "eClientesContactos"
+            Public Const ClienteId As String = "ClienteId"
+        End Class
+        Public NotInheritable Class eComercial
+            Public Const BookName As String = "eComercial"
+        End Class
+        Public NotInheritable Class eContacto
+            Public Const BookName As String = "eContacto"
+            Public Const NombreCompleto As String = "NombreCompleto"
+        End Class
+        Public NotInheritable Class eEmpresa
+            Public Const BookName As String = "eEmpresa"
+        End Class
+        Public NotInheritable Class eEstado
+            Public Const BookName As String = "eEstado"
+        End Class
+        Public NotInheritable Class eEstatusClientes
+            Public Const BookName As String = "eEstatusClientes"
+        End Class
+        Public NotInheritable Class ePais
+            Public Const BookName As String = "ePais"
+        End Class
+        Public NotInheritable Class ePath
+            Public Const BookName As String = "ePath"
+        End Class
+        Public NotInheritable Class eSegmentoDeMercado
+            Public Const BookName As String = "eSegmentoDeMercado"
+        End Class
+
     End Module
 
 End Namespace

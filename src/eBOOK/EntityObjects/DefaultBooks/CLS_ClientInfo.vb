@@ -1,0 +1,60 @@
+Namespace eBook.EntityObjects.DefaultBooks
+
+    ''' <summary>
+    ''' A client of the client master, book eClient (CLS_ClientDAL). Values read as they come from
+    ''' the row stay Objects: Nothing is a field never set.
+    ''' </summary>
+    Public Class CLS_ClientInfo
+        Public Property Id As Object
+        Public Property CodigoPostal As Object
+        Public Property CoreBusinessId As Object
+        Public Property ExecutiveId As Object
+        Public Property EmpresaPadre As Object
+        Public Property IdEstado As Object
+        Public Property MarketSegmentId As Object
+        Public Property RFCType As Object
+        Public Property StatusId As Object
+        Public Property DiasCredito As Object
+        Public Property Telefono As Object
+        Public Property Telefono2 As Object
+        Public Property Fax As Object
+        Public Property IdPais As Object
+        Public Property ControlInterno As Object
+        Public Property Departamento As Object
+        Public Property DescDepartamento As Object
+        Public Property DescCtaContable As Object
+        Public Property ClaveCliente As Object
+        Public Property ClaveProveedor As Object
+        Public Property cxpFormaPago As Object
+        Public Property CtaDestSAT As Object
+        Public Property BancoDestNalSAT As Object
+        Public Property BancoDestExtranjeroSAT As Object
+        Public Property ValidaCtaContable As Object
+        Public Property Grupo As Object
+        Public Property CveFlujoPagosClientes As Object
+        Public Property CveFlujoPagosProv As Object
+        Public Property ValInterna As Object
+        Public Property IsActive As Boolean
+        Public Property Calle As String = String.Empty
+        Public Property Clave As String = String.Empty
+        Public Property Colonia As String = String.Empty
+        Public Property CveCtaContable As String = String.Empty
+        Public Property CveEjecutivo As String = String.Empty
+        Public Property Email As String = String.Empty
+        Public Property Estado As String = String.Empty
+        Public Property Localidad As String = String.Empty
+        Public Property Municipio As String = String.Empty
+        Public Property NoExterior As String = String.Empty
+        Public Property NoInterior As String = String.Empty
+        Public Property NombreComercial As String = String.Empty
+        Public Property NumCtaPago As String = String.Empty
+        Public Property Observaciones As String = String.Empty
+        Public Property Pais As String = String.Empty
+        Public Property RazonSocial As String = String.Empty
+        Public Property Referencia As String = String.Empty
+        Public Property RegimenFiscalReceptor As String = String.Empty
+        Public Property RFC As String = String.Empty
+        Public Property Web As String = String.Empty
+    End Class
+
+End Namespace
