@@ -430,4 +430,43 @@ Public Class DefaultBookTests
                          Select(Function(r) String.Join(":", r("Estadistica"), CDec(r("Dia")).ToString("0"), CDec(r("Mes")).ToString("0"), CDec(r("Presupuesto")).ToString("0"))))
         Assert.Throws(Of Exception)(Function() Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "NINGUNA", ""))
     End Sub
+    <Fact>
+    Public Sub ProductsAreSavedFoundAndListed()
+        Dim Products As New CLS_ProductDAO()
+        Dim Id = Products.Insert(New CLS_ProductInfo With {.Code = "P-01", .Name = "Tornillo O'Neil", .Price = 2.5D, .CategoryId = 3, .CurrencyId = 1, .ValidaCtaContable = True, .AfectaExistencia = "1"})
+        Products.Insert(New CLS_ProductInfo With {.Code = "P-02", .Name = "Tuerca", .Price = 1D, .CategoryId = 3})
+        Dim Saved = Products.GetEntityObject(CLng(Id))
+        Assert.Equal({"P-01", "Tornillo O'Neil", "1"}, {Saved.Code, Saved.Name, Saved.AfectaExistencia})
+        Assert.Equal(2.5D, Saved.Price)
+        Saved.Description = "Acero"
+        Assert.Equal(1, Products.Update(Saved))
+        Assert.Equal("Acero", Products.GetEntityObject("P-01").Description)
+        Assert.Equal({"P-01", "P-02"}, Products.FindBy(New CLS_ProductInfo With {.CategoryId = 3}).Select(Function(p) p.Code))
+        Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
+        Assert.Equal(CLng(Id), Products.FindBy(New CLS_ProductInfo With {.Name = "Tornillo O'Neil", .AfectaExistencia = "1"}, Tx).Single().Id)
+        Tx.RollBackTransaction()
+        Assert.Equal({"P-02"}, Products.FindByCodes(New List(Of String) From {"P-02", "P-99"}).Select(Function(p) p.Code))
+        Assert.Contains(Products.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("Codigo").ToString = "P-02")
+        Assert.Null(Products.GetEntityObject("P-99"))
+        Assert.Throws(Of Exception)(Function() Products.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub ProductReportNamesCategoryAndCurrency()
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO eCurrency (Codigo, Nombre) VALUES ('MXN', 'Peso'); INSERT INTO eProductCategory (Codigo, Nombre) VALUES ('HER', 'Herramienta')", Cnn)
+        Dim Products As New CLS_ProductDAO()
+        Products.Insert(New CLS_ProductInfo With {.Code = "R-01", .Name = "Martillo", .Price = 99D,
+                                                  .CategoryId = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT Id FROM eProductCategory WHERE Codigo = 'HER'", Cnn)),
+                                                  .CurrencyId = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT Id FROM eCurrency WHERE Codigo = 'MXN'", Cnn))})
+        Dim Row = Products.GetReport().Rows.Cast(Of DataRow).Single(Function(r) r("Codigo").ToString = "R-01")
+        Assert.Equal({"Martillo", "Herramienta", "Peso"}, {Row("Nombre").ToString, Row("Categoria").ToString, Row("Moneda").ToString})
+    End Sub
+
+    <Fact>
+    Public Sub ProductIndexesAreCreatedOnce()
+        Dim Products As New CLS_ProductDAO()
+        Assert.True(Products.CreateIndexProductosNUM_DOCAndClave(Cnn))
+        Assert.True(Products.CreateIndexProductosNUM_DOCAndClave(Cnn))
+        Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM sys.indexes WHERE name IN ('IX_eProduct_NUM_DOC', 'IX_eProduct_Id_Codigo')", Cnn))
+    End Sub
 End Class

@@ -538,6 +538,46 @@ CREATE TABLE ePath (
     Descripcion VARCHAR(255) NULL
 );
 
+IF OBJECT_ID('eProduct', 'U') IS NULL
+CREATE TABLE eProduct (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NUM_DOC INT NULL,
+    Codigo VARCHAR(50) NULL,
+    Nombre VARCHAR(200) NULL,
+    Descripcion VARCHAR(500) NULL,
+    IdCategoria INT NULL,
+    Precio DECIMAL(18,4) NULL,
+    Impuesto DECIMAL(18,4) NULL,
+    IdMoneda INT NULL,
+    CuentaContable VARCHAR(50) NULL,
+    CodigoBarras VARCHAR(50) NULL,
+    UnidadMedida VARCHAR(20) NULL,
+    FactorConversion VARCHAR(20) NULL,
+    ClaveIngrediente VARCHAR(50) NULL,
+    RFCProveedor VARCHAR(20) NULL,
+    RazonSocialProveedor VARCHAR(200) NULL,
+    PrecioMinimo FLOAT NULL,
+    PrecioMaximo FLOAT NULL,
+    IEPS FLOAT NULL,
+    AfectaExistencia VARCHAR(10) NULL,
+    ClaveProdServ VARCHAR(20) NULL,
+    ClaveUnidad VARCHAR(20) NULL,
+    Descuento VARCHAR(20) NULL,
+    valida_cta_contable BIT NULL,
+    CostoFijo INT NULL,
+    CuentaCompaq INT NULL,
+    Esrecurrente BIT NULL,
+    impuesto_multid INT NULL,
+    ObjetoImpuesto VARCHAR(10) NULL
+);
+
+IF OBJECT_ID('eCurrency', 'U') IS NULL
+CREATE TABLE eCurrency (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Codigo VARCHAR(10) NULL,
+    Nombre VARCHAR(100) NULL
+);
+
 -- The front end's general configuration: the ids of the books its reports read.
 IF OBJECT_ID('iFrontGeneralConfig', 'U') IS NULL
 CREATE TABLE iFrontGeneralConfig (
@@ -570,5 +610,7 @@ SELECT Book, Book, 0, '1', 0, TableName FROM (VALUES
     ('eClient', 'U104_MT_n_Cliente'),
     ('eEmpresa', 'eEmpresa'),
     ('ePath', 'ePath'),
-    ('iFrontGeneralConfig', 'iFrontGeneralConfig')) AS DefaultBooks (Book, TableName)
+    ('iFrontGeneralConfig', 'iFrontGeneralConfig'),
+    ('eProduct', 'eProduct'),
+    ('eCurrency', 'eCurrency')) AS DefaultBooks (Book, TableName)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);
