@@ -404,9 +404,10 @@ Public Class DefaultBookTests
     Private Sub ReportBooks()
         SQLDisconectedSchema.ExecuteNonQuery("IF OBJECT_ID('Liquidacion', 'U') IS NULL BEGIN " &
             "CREATE TABLE Liquidacion (Id INT IDENTITY(1,1) PRIMARY KEY, ComercialId INT, BOARD_INNS INT, CloseDate DATETIME, Clave VARCHAR(50), NombreComercial VARCHAR(100), RFCType INT, " &
-            "CountOrder INT, Importe DECIMAL(18,2), RoomTax DECIMAL(18,2), Rooms INT, Pax INT, Path_ENTIDADESADMON VARCHAR(50)); " &
-            "CREATE TABLE StatConf (Id INT IDENTITY(1,1) PRIMARY KEY, StatCountOrder INT, DESCRIPTION VARCHAR(50), BOARD_INNS INT); " &
-            "CREATE TABLE Origen (Id INT IDENTITY(1,1) PRIMARY KEY, Codigo VARCHAR(50), Clave VARCHAR(50), BOARD_INNS INT); " &
+            "CountOrder INT, Importe DECIMAL(18,2), RoomTax DECIMAL(18,2), Rooms INT, Pax INT, Path_ENTIDADESADMON VARCHAR(50), " &
+            "CorteFechasHotel INT, FechaCorte DATETIME, DetailStatisticId INT, Cantidad INT, ParentId INT, IdTrab INT); " &
+            "CREATE TABLE StatConf (Id INT IDENTITY(1,1) PRIMARY KEY, StatCountOrder INT, DESCRIPTION VARCHAR(50), BOARD_INNS INT, Codigo VARCHAR(50), IdHotel INT); " &
+            "CREATE TABLE Origen (Id INT IDENTITY(1,1) PRIMARY KEY, Codigo VARCHAR(50), Clave VARCHAR(50), BOARD_INNS INT, CorteFechasHotel INT, IdTrab INT); " &
             "INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME) VALUES ('Liquidacion', 'Liquidacion'), ('StatConf', 'StatConf'), ('Origen', 'Origen'); " &
             "INSERT INTO iFrontGeneralConfig (FR240010BookId, TabConfBookId, Tab_EstBookId) SELECT " &
             "(SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'Liquidacion'), (SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'StatConf'), (SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'Origen') END", Cnn)
@@ -468,5 +469,43 @@ Public Class DefaultBookTests
         Assert.True(Products.CreateIndexProductosNUM_DOCAndClave(Cnn))
         Assert.True(Products.CreateIndexProductosNUM_DOCAndClave(Cnn))
         Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM sys.indexes WHERE name IN ('IX_eProduct_NUM_DOC', 'IX_eProduct_Id_Codigo')", Cnn))
+    End Sub
+    <Fact>
+    Public Sub WorkersAreSavedFoundAndListed()
+        Dim Workers As New CLS_TrabajadorDAL()
+        Workers.Insert(New CLS_ClientInfo With {.Clave = "T-0", .NombreComercial = "Base", .RFC = "BAS", .RFCType = 2, .IsActive = True})
+        Dim Id = Workers.Insert(New CLS_ClientInfo With {.Clave = "T-1", .RazonSocial = "Juan O'Gorman", .NombreComercial = "Juan", .RFC = "OGJ800101", .RFCType = 2, .IsActive = True})
+        Dim Saved = Workers.GetTrabajador(Id)
+        Assert.Equal({"T-1", "Juan O'Gorman", Id.ToString}, {Saved.Clave, Saved.RazonSocial, Saved.Id.ToString})
+        Saved.Municipio = "Monterrey"
+        Assert.Equal(1, Workers.Update(Saved))
+        Assert.Equal(CObj(Id), Workers.FindBy(New CLS_ClientInfo With {.Municipio = "monterrey", .RazonSocial = "O'Gorman"}).Single().Id)
+        Assert.Contains(Workers.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("DisplayField").ToString = "OGJ800101 - Juan")
+        Assert.Throws(Of Exception)(Function() Workers.GetTrabajador(-1))
+        Assert.Throws(Of Exception)(Function() Workers.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub WorkerProductionAndStatisticsReportsReadTheLiquidations()
+        ReportBooks()
+        Dim Workers As New CLS_TrabajadorDAL()
+        Dim Parent = Workers.Insert(New CLS_ClientInfo With {.Clave = "W-P", .NombreComercial = "Matriz", .RFCType = 2, .IsActive = True})
+        Dim Child = Workers.Insert(New CLS_ClientInfo With {.Clave = "W-1", .NombreComercial = "Sucursal", .RFCType = 2, .IsActive = True, .EmpresaPadre = Parent})
+        Dim Other = Workers.Insert(New CLS_ClientInfo With {.Clave = "W-2", .NombreComercial = "Otra", .RFCType = 2, .IsActive = True, .EmpresaPadre = Parent})
+        SQLDisconectedSchema.ExecuteNonQuery(String.Format("INSERT INTO eEjecutivo (Nombre, Tipo) VALUES ('Ana', 'T'); " &
+            "UPDATE MT005030 SET IdEjecutivo = (SELECT MAX(Id) FROM eEjecutivo) WHERE IdTrab IN ({0}, {1}); " &
+            "INSERT INTO eEstadoCuenta (Descripcion) VALUES ('Cuenta'); " &
+            "INSERT INTO StatConf (Codigo, IdHotel) VALUES ('VENTAS', 8); " &
+            "INSERT INTO Origen (CorteFechasHotel, IdTrab) VALUES (8, {0}), (8, {1}); " &
+            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-1', 8, '20260420', Id, 40, 2, (SELECT MAX(Id) FROM eEstadoCuenta), {0} FROM StatConf WHERE Codigo = 'VENTAS'; " &
+            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-2', 8, '20260420', Id, 60, 3, (SELECT MAX(Id) FROM eEstadoCuenta), {1} FROM StatConf WHERE Codigo = 'VENTAS'",
+            Child, Other), Cnn)
+        Dim Tree = Workers.GetTrabajadorTreeProduction(8, New Date(2026, 4, 1), New Date(2026, 4, 30))
+        Assert.Equal({Parent.ToString & ":-1", Child.ToString & ":" & Parent, Other.ToString & ":" & Parent},
+                     Tree.Rows.Cast(Of DataRow).Where(Function(r) CInt(r(0)) >= Parent).Select(Function(r) r(0).ToString & ":" & r(1).ToString).Distinct())
+        Dim Stats = Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "VENTAS", "")
+        Assert.Equal({"40", "60"}, Stats.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Importe")).ToString("0")))
+        Assert.Equal(100D, CDec(Stats.Rows(0)("ImporteDia")))
+        Assert.Throws(Of Exception)(Function() Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "NINGUNA", ""))
     End Sub
 End Class

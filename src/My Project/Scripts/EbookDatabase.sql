@@ -578,6 +578,54 @@ CREATE TABLE eCurrency (
     Nombre VARCHAR(100) NULL
 );
 
+-- The workers (book eTrabajador), kept with the client's entity, and the executives and account statements their reports join.
+IF OBJECT_ID('MT005030', 'U') IS NULL
+CREATE TABLE MT005030 (
+    IdTrab INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Clave VARCHAR(50) NULL,
+    RazonSocial VARCHAR(200) NULL,
+    NombreComercial VARCHAR(200) NULL,
+    RFC VARCHAR(20) NULL,
+    RFCType INT NULL,
+    Calle VARCHAR(150) NULL,
+    NoExterior VARCHAR(20) NULL,
+    NoInterior VARCHAR(20) NULL,
+    Colonia VARCHAR(100) NULL,
+    Localidad VARCHAR(100) NULL,
+    Municipio VARCHAR(100) NULL,
+    Ciudad VARCHAR(100) NULL,
+    Estado VARCHAR(100) NULL,
+    IdEstado INT NULL,
+    Pais VARCHAR(100) NULL,
+    IdPais INT NULL,
+    CodigoPostal VARCHAR(10) NULL,
+    Referencia VARCHAR(200) NULL,
+    Telefono VARCHAR(30) NULL,
+    Email VARCHAR(100) NULL,
+    Web VARCHAR(150) NULL,
+    EmpresaPadre INT NULL,
+    IdGiro INT NULL,
+    IdEjecutivo INT NULL,
+    IdSegmento INT NULL,
+    IdEstatus INT NULL,
+    IsActive INT NOT NULL DEFAULT 1,
+    DiasCredito INT NULL,
+    Observaciones VARCHAR(1000) NULL
+);
+
+IF OBJECT_ID('eEjecutivo', 'U') IS NULL
+CREATE TABLE eEjecutivo (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(150) NULL,
+    Tipo CHAR(1) NULL
+);
+
+IF OBJECT_ID('eEstadoCuenta', 'U') IS NULL
+CREATE TABLE eEstadoCuenta (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(255) NULL
+);
+
 -- The front end's general configuration: the ids of the books its reports read.
 IF OBJECT_ID('iFrontGeneralConfig', 'U') IS NULL
 CREATE TABLE iFrontGeneralConfig (
@@ -612,5 +660,8 @@ SELECT Book, Book, 0, '1', 0, TableName FROM (VALUES
     ('ePath', 'ePath'),
     ('iFrontGeneralConfig', 'iFrontGeneralConfig'),
     ('eProduct', 'eProduct'),
-    ('eCurrency', 'eCurrency')) AS DefaultBooks (Book, TableName)
+    ('eCurrency', 'eCurrency'),
+    ('eTrabajador', 'MT005030'),
+    ('eEjecutivo', 'eEjecutivo'),
+    ('eEstadoCuenta', 'eEstadoCuenta')) AS DefaultBooks (Book, TableName)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);

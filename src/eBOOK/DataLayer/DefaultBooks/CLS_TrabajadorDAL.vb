@@ -965,7 +965,7 @@ Public Class CLS_TrabajadorDAL
 							sbSQLQuery.AppendLine(String.Format(" INNER JOIN {0} ", strEstadoCuenta))
 							' The statistic filter sits in this ON clause, so only rows of the
 							' first statistic code are returned.
-							sbSQLQuery.AppendLine(String.Format(" ON {0}.CorteFechasHotel = {2} AND {1} ", strEstadoCuenta, strDetailStatisticIdJoin1, HotelId))
+							sbSQLQuery.AppendLine(String.Format(" ON {0}.CorteFechasHotel = {2} AND {0}.IdTrab = {3}.IdTrab AND {1} ", strEstadoCuenta, strDetailStatisticIdJoin1, HotelId, strFR240010BookId))
 							sbSQLQuery.AppendLine(String.Format(" INNER JOIN {0} ", strIdEstadoCuenta))
 							sbSQLQuery.AppendLine(String.Format(" ON {1}.Id = {0}.ParentId ", strFR240010BookId, strIdEstadoCuenta))
 							sbSQLQuery.AppendLine(String.Format(" LEFT OUTER JOIN {0} T ", strCorteFechasHotel))

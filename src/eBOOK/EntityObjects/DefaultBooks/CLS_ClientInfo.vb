@@ -5,6 +5,45 @@ Namespace eBook.EntityObjects.DefaultBooks
     ''' the row stay Objects: Nothing is a field never set.
     ''' </summary>
     Public Class CLS_ClientInfo
+
+        ''' <summary>
+        ''' The book of the workers that CLS_TrabajadorDAL keeps as CLS_ClientInfo, and its columns.
+        ''' </summary>
+        Public Const BookName As String = "eTrabajador"
+
+        Public NotInheritable Class ColumnNames
+            Public Const ClientId As String = "IdTrab"
+            Public Const Clave As String = "Clave"
+            Public Const RazonSocial As String = "RazonSocial"
+            Public Const NombreComercial As String = "NombreComercial"
+            Public Const RFC As String = "RFC"
+            Public Const RFCType As String = "RFCType"
+            Public Const Calle As String = "Calle"
+            Public Const NoExterior As String = "NoExterior"
+            Public Const NoInterior As String = "NoInterior"
+            Public Const Colonia As String = "Colonia"
+            Public Const Localidad As String = "Localidad"
+            Public Const Municipio As String = "Municipio"
+            Public Const Ciudad As String = "Ciudad"
+            Public Const Estado As String = "Estado"
+            Public Const EstadoId As String = "IdEstado"
+            Public Const Pais As String = "Pais"
+            Public Const CountryId As String = "IdPais"
+            Public Const CodigoPostal As String = "CodigoPostal"
+            Public Const Referencia As String = "Referencia"
+            Public Const Tel1 As String = "Telefono"
+            Public Const Email As String = "Email"
+            Public Const Web As String = "Web"
+            Public Const EmpresaPadre As String = "EmpresaPadre"
+            Public Const CoreBusinessId As String = "IdGiro"
+            Public Const ExecutiveId As String = "IdEjecutivo"
+            Public Const MarketSegmentId As String = "IdSegmento"
+            Public Const ClientStatusId As String = "IdEstatus"
+            Public Const IsActive As String = "IsActive"
+            Public Const DiasCredito As String = "DiasCredito"
+            Public Const Observaciones As String = "Observaciones"
+        End Class
+
         Public Property Id As Object
         Public Property CodigoPostal As Object
         Public Property CoreBusinessId As Object
