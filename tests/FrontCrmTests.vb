@@ -6,6 +6,7 @@ Public Class FrontCrmTests
 
     <Fact>
     Public Sub FrontConfigurationIsOneRecordOfItsBook()
+        SqlHelper.ExecuteNonQuery("DELETE FROM iFrontGeneralConfig", LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
         Dim Config = Front.DataLayer.CLS_GeneralConfigDAL.GetEntityObject()
         Assert.Equal(0, Config.Id)
         Config.TabConfBookId = 12

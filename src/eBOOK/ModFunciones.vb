@@ -1,15 +1,20 @@
 Namespace eBook
 
     ''' <summary>
-    ''' Text helpers of the eBook layer.
+    ''' Helpers of the eBook layer for SQL written as text.
     ''' </summary>
     Public Module ModFunciones
 
         ''' <summary>
-        ''' Doubles single quotes; the caller writes the surrounding quotes.
+        ''' How dates are written into SQL text: unseparated, which SQL Server reads the same in every language.
+        ''' </summary>
+        Public Const constFormatoFechaHora As String = "yyyyMMdd HH:mm:ss"
+
+        ''' <summary>
+        ''' The text for a SQL literal: single quotes doubled, Nothing as empty.
         ''' </summary>
         Public Function sqlEscape(ByVal Text As String) As String
-            Return LORVAVEX.PROCNASA.Funciones.sqlEscape(Text)
+            Return If(Text, String.Empty).Replace("'", "''")
         End Function
 
     End Module

@@ -1,5 +1,9 @@
 Namespace Front.EntityObjects
-    ''' <summary>The Front general configuration record: the ids of the books that its reports read.</summary>
+
+    ''' <summary>
+    ''' The general configuration of the front end (book iFrontGeneralConfig): the ids of the books its
+    ''' reports read.
+    ''' </summary>
     Public Class CLS_GeneralConfigInfo
         Public Property Id As Integer
         Public Property Db_CapctBookId As Integer
@@ -11,4 +15,5 @@ Namespace Front.EntityObjects
         Public Property TabConfBookId As Integer
         Public Property FR240010BookId As Integer
     End Class
+
 End Namespace

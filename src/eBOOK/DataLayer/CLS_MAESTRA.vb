@@ -16,7 +16,7 @@ Namespace eBOOK.DataLayer
         End Function
 
         Public Function GetHeaderTableName(ByVal Book As Object, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As String
-            Return Functions.InTransaction(Transaction, Function(Key) Functions.GetHeaderTableName(Book, Key))
+            Return Functions.GetHeaderTableName(Book, Transaction)
         End Function
 
     End Class

@@ -38,6 +38,13 @@ Namespace eBOOK.DataLayer
             Return ReservedNames(0)
         End Function
 
+        ''' <summary>
+        ''' The header table looked up inside the caller's transaction.
+        ''' </summary>
+        Public Function GetHeaderTableName(ByVal Book As Object, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As String
+            Return InTransaction(Transaction, Function(Key) GetHeaderTableName(Book, Key))
+        End Function
+
         Public Function GetDetailTableName(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As String
             Return BookTable(Book, "DETAIL_TABLE_NAME", "DdbDetailTableName", ConnectionString)
         End Function
@@ -100,6 +107,26 @@ Namespace eBOOK.DataLayer
             End Try
         End Function
 
+        ''' <summary>
+        ''' The columns of the book's header table, as an empty DataTable.
+        ''' </summary>
+        Public Function getTableSchema(ByVal Book As Object, Optional ByVal ConnectionString As String = Nothing) As DataTable
+            ConnectionString = Connection(ConnectionString)
+            Return PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM " & HeaderTable(Book, ConnectionString), ConnectionString)
+        End Function
+
+        ''' <summary>
+        ''' Saves a header record: inserts it (returning the new id), or with an Id updates that record
+        ''' (returning the rows updated).
+        ''' </summary>
+        Public Function SaveHeaderData(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal ConnectionString As String = Nothing) As Integer
+            Return InsertinBook(Book, Fields, Details, ConnectionString)
+        End Function
+
+        Public Function SaveHeaderData(ByVal Book As Object, ByVal Fields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal Details As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal Id As Long = 0, Optional ByVal ConnectionString As String = Nothing) As Integer
+            Return UpdateinBook(Book, Fields, Details, Id, ConnectionString)
+        End Function
+
         Private Function Connection(ByVal ConnectionString As String) As String
             Return If(String.IsNullOrEmpty(ConnectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
         End Function
@@ -160,7 +187,7 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Adds the field's value as a parameter and returns its name. Nothing, DBNull and a blank number
-        ''' are sent as NULL.
+        ''' are sent as NULL; a Fecha as a date.
         ''' </summary>
         Private Function Parameter(ByVal Command As SqlClient.SqlCommand, ByVal Field As Common.DataLayer.CLS_FieldValues) As String
             Dim Name As String = "@p" & Command.Parameters.Count

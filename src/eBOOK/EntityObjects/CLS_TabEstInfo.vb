@@ -1,14 +1,14 @@
 Namespace eBook.EntityObjects
 
     ''' <summary>
-    ''' A help (lookup) definition: a row of TAB_EST.
+    ''' A structure table (TAB_EST): a code bound to a book's table and up to six fields with their headers.
     ''' </summary>
     Public Class CLS_TabEstInfo
 
-        ''' <summary>TAB_STATUS: 1 active, 0 inactive.</summary>
         Public Enum eStatus
             InActivo = 0
             Activo = 1
+            Active = Activo
         End Enum
 
         Public Property Id As Integer
