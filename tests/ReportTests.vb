@@ -1,4 +1,4 @@
-''' <summary>eBOOK reports (EB-2, EB-14, EB-18 … EB-20, EB-45), subsets (EB-48), workspaces (EB-49, EB-56 … EB-58), virtual-book settings (EB-21, EB-27, EB-30), files (EB-25, EB-26) and imports (EB-31, EB-32).</summary>
+''' <summary>eBOOK reports (EB-2, EB-14, EB-18 … EB-20, EB-45), subsets (EB-48), workspaces (EB-49, EB-56 … EB-58), virtual books (EB-7, EB-9) and their settings (EB-21, EB-27, EB-30), files (EB-25, EB-26) and imports (EB-31, EB-32).</summary>
 <Collection("server")>
 Public Class ReportTests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
@@ -303,5 +303,37 @@ Public Class ReportTests
         Assert.DoesNotContain(CLS_HEADERDETAIL_IMPORT.GetSimpleReportTable().Rows.Cast(Of DataRow), Function(r) CInt(r("DbeSetfBook")) = Id)
         Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
         Assert.Throws(Of Exception)(Function() CLS_HEADERDETAIL_IMPORT.FindBy(Nothing))
+    End Sub
+    <Fact>
+    Public Sub VirtualBooksAreCreatedInOneTransactionAndListed()
+        Dim BookId = New CLS_Conf_Bloq().Insert(New CLS_BookInfo With {.Name = "VirtualSales", .sobrenombre = "SalesVB", .HeaderTableName = "tSalesVB"})
+        Call New CLS_Conf_TransfVirtual With {.UCve_bloq = BookId, .UServidor = "127.0.0.2", .UTable = "Orders", .UKeyCol = "OrderId"}.Insert()
+        Assert.Throws(Of Exception)(Function() New CLS_BookVirtual(0))
+        Dim Column = Function(Name As String, Kind As String, Included As String) New CLS_FileVirtualConf With {.Inc_Col = Included, .Nom_Col = Name, .Org_Col = Name & "Src", .Tip_Col = Kind, .Ult_Import = Today}
+        Dim Virtual As New CLS_BookVirtual(BookId) With {.FieldConfigurations = New List(Of CLS_FileVirtualConf) From {
+            Column("OrderId", "Numero", "Y"), Column("Note", "Texto", "N"), Column("Store", "Numero", "Y")}}
+
+        Dim TemplateId = Virtual.CreateVirtualBook()
+        Dim Copy = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT BLOQID FROM CONF_CTL_BLOQUE WHERE ISVIRTUAL = 1 AND NUMPLANT = " & TemplateId, Cnn))
+        Assert.Equal(CObj("VirtualSales"), SQLDisconectedSchema.ExecuteScalar("SELECT DESC_DOC FROM CONF_DOC WHERE CVE_DOC = " & TemplateId, Cnn))
+        Assert.Equal("OrderId", CLS_Conf_TransfVirtual.getObjectFromBookId(Copy).UKeyCol)
+        Assert.Equal(3, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = Copy}).Count)
+        Dim Keys = SQLDisconectedSchema.ExecuteDatatable("SELECT CAMPO, COORD_Y FROM CVE02 WHERE CVE_PLANT = " & TemplateId & " ORDER BY COORD_Y", Cnn)
+        Assert.Equal({"OrderIdSrc", "5", "StoreSrc", "25"}, Keys.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) v.ToString())))
+        Assert.Equal(CObj(Copy), SQLDisconectedSchema.ExecuteScalar("SELECT Cve_Bloq FROM TEMPLATE_ACCESS WHERE Cve_Doc = " & TemplateId, Cnn))
+        Assert.Equal(CObj(TemplateId), SQLDisconectedSchema.ExecuteScalar("SELECT Cve_Doc FROM BOOK_ACCESS WHERE Cve_Bloq = " & Copy, Cnn))
+        Assert.Equal(2, Virtual.GetSimpleHelpTable().Select("NOMBRE = 'VirtualSales'").Length)
+    End Sub
+
+    <Fact>
+    Public Sub VirtualBooksAreRefreshedByTheirProcedure()
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE tRefreshVB (Folio INT, Cau INT)", Cnn)
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE PROCEDURE spUpdateTable_tRefreshVB @BookId INT, @Folio INT AS INSERT INTO tRefreshVB (Folio, Cau) VALUES (@Folio, @BookId)", Cnn)
+        Try
+            Assert.Equal(0, CLS_BookVirtual.UpdateBookVirtual(7, 12, "spUpdateTable_tRefreshVB"))
+            Assert.Equal({CObj(12), CObj(7)}, SQLDisconectedSchema.ExecuteDatatable("SELECT Folio, Cau FROM tRefreshVB", Cnn).Rows(0).ItemArray)
+        Finally
+            SQLDisconectedSchema.ExecuteNonQuery("DROP PROCEDURE spUpdateTable_tRefreshVB; DROP TABLE tRefreshVB", Cnn)
+        End Try
     End Sub
 End Class

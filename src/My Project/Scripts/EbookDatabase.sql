@@ -1389,3 +1389,23 @@ CREATE TABLE eBOOK_ImportHeader (
     ImportId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     DbeImportTemplateBook INT NULL
 );
+
+-- Virtual books (issue 12, CLS_BookVirtual): a numeric field's place and source column in Num03; the access rows of a new virtual book's template and book.
+IF NOT EXISTS (SELECT * FROM sys.columns WHERE object_id = OBJECT_ID('Num03') AND name = 'Plantilla')
+ALTER TABLE Num03 ADD Coord_X SMALLINT NULL, Coord_Y SMALLINT NULL, Dato_Num VARCHAR(255) NULL, Idx_Tab SMALLINT NULL, Letra VARCHAR(3) NULL, Nom_Col VARCHAR(100) NULL, Plantilla INT NULL;
+
+IF OBJECT_ID('TEMPLATE_ACCESS', 'U') IS NULL
+CREATE TABLE TEMPLATE_ACCESS (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Cve_Doc INT NULL,
+    Cve_Bloq INT NULL,
+    Cve_Gru VARCHAR(100) NULL
+);
+
+IF OBJECT_ID('BOOK_ACCESS', 'U') IS NULL
+CREATE TABLE BOOK_ACCESS (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Cve_Bloq INT NULL,
+    Cve_Doc INT NULL,
+    Cve_Gru VARCHAR(100) NULL
+);

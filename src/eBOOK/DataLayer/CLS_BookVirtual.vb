@@ -468,7 +468,7 @@ Namespace eBOOK.DataLayer
                     Dim trn As SqlClient.SqlTransaction = cn.BeginTransaction(IsolationLevel.ReadCommitted)
 
                     'Crea plantilla para archivo virtual.
-                    sqlStatement = (New CLS_CONF_DOC() With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript() & ""
+                    sqlStatement = (New CLS_CONF_DOC() With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript() & ";SELECT SCOPE_IDENTITY()"
                     Try
                         Using cmdPlantilla As New SqlCommand(sqlStatement, cn, trn)
                             Id_Plan = CInt(cmdPlantilla.ExecuteScalar())
