@@ -1,9 +1,7 @@
-Imports LORVAVEX.PROCNASA.[GLOBAL]
-
 ''' <summary>eBOOK books, templates and documents (EB-11 … EB-55): attachments, templates and their fields, helps, notes, session variables.</summary>
 <Collection("server")>
 Public Class TemplateTests
-    Private ReadOnly Cnn As String = CONFIG.SystemConnectionString
+    Private ReadOnly Cnn As String = [GLOBAL].CONFIG.SystemConnectionString
 
     Public Sub New(fixture As ServerFixture)
     End Sub

@@ -1,5 +1,3 @@
-Option Strict On
-
 Namespace DORVOVIK.EntityObjects
     ''' <summary>A link between a group and a user.</summary>
     Public Class CLS_RelGroupUserInfo

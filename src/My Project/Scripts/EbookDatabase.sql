@@ -1,4 +1,4 @@
--- eBook (system) database: book registries and the tables their jobs use. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateEbookDatabase and UpgradeEbookDatabase). One batch, no GO.
+-- eBook (system) database: book registries and the tables their jobs use. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateEbookDatabase, UpgradeEbookDatabase and UpdateEbookTable). One batch, no GO.
 
 IF OBJECT_ID('CONF_CTL_BLOQUE', 'U') IS NULL
 CREATE TABLE CONF_CTL_BLOQUE (

@@ -1,5 +1,3 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.Welravia.EntityObjects
-
 Namespace eBook.EntityObjects.InternalBooks
 
     ''' <summary>
@@ -27,7 +25,7 @@ Namespace eBook.EntityObjects.InternalBooks
         Public Property ExeParameters As String = String.Empty
         Public Property StoredProcedure As String = String.Empty
         Public Property IconPath As String = String.Empty
-        Public Property MinetraOptionType As CLS_OptionTypeInfo.eMinetraElement
+        Public Property MinetraOptionType As Welravia.EntityObjects.CLS_OptionTypeInfo.eMinetraElement
         Public Property OptionTypeId As String = String.Empty
         Public Property IdConfiguracion As Integer
         Public Property MinetraParameters As String = String.Empty

@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 Namespace eBook.EntityObjects.InternalBooks
 
     ''' <summary>
@@ -14,21 +12,21 @@ Namespace eBook.EntityObjects.InternalBooks
         Public Property ViewExpiredActivities As Object
         Public Property GroupType As Object
         Public Property ActiveViewType As Object
-        Public Property BackgroundColor As Color
-        Public Property DurationColor As Color
-        Public Property TextColor As Color
-        Public Property BackgroundInProcessColor As Color
-        Public Property DurationInProcessColor As Color
-        Public Property TextInProcessColor As Color
-        Public Property BackgroundFinishedColor As Color
-        Public Property DurationFinishedColor As Color
-        Public Property TextFinishedColor As Color
-        Public Property BackgroundCancelledColor As Color
-        Public Property DurationCancelledColor As Color
-        Public Property TextCancelledColor As Color
-        Public Property BackgroundFinalizadoColor As Color
-        Public Property DurationFinalizadoColor As Color
-        Public Property TextFinalizadoColor As Color
+        Public Property BackgroundColor As Drawing.Color
+        Public Property DurationColor As Drawing.Color
+        Public Property TextColor As Drawing.Color
+        Public Property BackgroundInProcessColor As Drawing.Color
+        Public Property DurationInProcessColor As Drawing.Color
+        Public Property TextInProcessColor As Drawing.Color
+        Public Property BackgroundFinishedColor As Drawing.Color
+        Public Property DurationFinishedColor As Drawing.Color
+        Public Property TextFinishedColor As Drawing.Color
+        Public Property BackgroundCancelledColor As Drawing.Color
+        Public Property DurationCancelledColor As Drawing.Color
+        Public Property TextCancelledColor As Drawing.Color
+        Public Property BackgroundFinalizadoColor As Drawing.Color
+        Public Property DurationFinalizadoColor As Drawing.Color
+        Public Property TextFinalizadoColor As Drawing.Color
 
     End Class
 

@@ -1,4 +1,4 @@
--- UpgradeRalriRabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.
+-- Minetra (corporate) database. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateRalriRabase and UpgradeRalriRabase). One batch, no GO.
 
 -- DORVOVIK and Corp (issues 8 and 9): the login lock table, super users, group project permissions, usage statistics, corporate projects, users and groups of the Minetra database.
 IF OBJECT_ID('LOCK_TABLE', 'U') IS NULL

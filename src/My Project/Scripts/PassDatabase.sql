@@ -1,4 +1,4 @@
--- CreatePassDatabase: no objects yet; each area adds the ones its jobs use. One batch, no GO.
+-- Pass database: users, groups, messages, permissions. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreatePassDatabase, UpgradePassDatabase and UpdatePasswordTable). One batch, no GO.
 
 -- DORVOVIK (issues 8 and 9): users, systems, group links, messages, permissions and the login lock table of the Pass database.
 IF OBJECT_ID('USUARIOS', 'U') IS NULL
