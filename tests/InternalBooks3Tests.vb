@@ -53,6 +53,9 @@ Public Class InternalBooks3Tests
         Assert.Null(Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "nobody"}))
         Assert.Equal(1, Agenda.GetExpiredActivitiesNumber(Nothing, "ana", New Date(2026, 3, 3)))
         Assert.Throws(Of Exception)(Function() Agenda.FindBy(Nothing))
+        Assert.Equal(1, Agenda.DeleteAppointment(Meeting.Id))
+        Assert.Null(Agenda.GetEntityObject(Meeting.Id))
+        Assert.Equal("Room 1", Agenda.GetEntityObject(-Meeting.Id).Location)
     End Sub
 
     <Fact>
@@ -331,6 +334,9 @@ Public Class InternalBooks3Tests
         Assert.Contains(Calendars.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CStr(r("Cod")) = "CAL")
         Assert.Equal(CObj(CInt(CLS_eSchedulesConfig_Info.eDateType.StaticDate)), Calendars.GetDate_Types(Config.Id).Rows(0)("Id"))
         Assert.Throws(Of Exception)(Function() Calendars.Insert(Nothing))
+        Assert.Equal(1, Calendars.Delete(Config.Id))
+        Assert.Null(Calendars.GetEntityObject(Config.Id))
+        Assert.Equal(-Config.Id, Calendars.GetId("CAL"))
     End Sub
 
     <Fact>

@@ -725,9 +725,10 @@ WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.
 -- Internal books part 3 (issue 16): agenda, schedule configurations, senders, template pages, movement and
 -- account types, SQL triggers, layouts, calendars and complementary template controls. Each book is found
 -- by its name through eBOOK_DataDictionaryBooks.
+-- Agenda_Sistema and eSchedulesConfig: id_eBook is the book's key; Id, the record's id, is copied from it when a row is made, so that a soft delete can negate it.
 IF OBJECT_ID('Agenda_Sistema', 'U') IS NULL
 CREATE TABLE Agenda_Sistema (
-    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    id_eBook INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Id INT NULL,
     CreationDate DATETIME NULL DEFAULT GETDATE(),
     ActivityTypeName VARCHAR(100) NULL, SubActivityTypeName VARCHAR(100) NULL,
     AssignedUser VARCHAR(50) NULL, Supervisor VARCHAR(50) NULL, Supervisor2 VARCHAR(50) NULL, AsignadoPor VARCHAR(50) NULL,
@@ -742,6 +743,8 @@ CREATE TABLE Agenda_Sistema (
     AgendaCodeSecundaria VARCHAR(50) NULL, AppointmentIdSecundaria INT NULL, HelpDocCodeSecundaria INT NULL, HelpDocIdSecundaria INT NULL,
     HelpDocCodeOriginalSecundaria INT NULL, HelpDocIdOriginalSecundaria INT NULL, AppointmentIdOriginalSecundaria INT NULL
 );
+IF OBJECT_ID('Agenda_Sistema_Id', 'TR') IS NULL
+EXEC('CREATE TRIGGER Agenda_Sistema_Id ON Agenda_Sistema AFTER INSERT AS UPDATE Agenda_Sistema SET Id = id_eBook WHERE id_eBook IN (SELECT id_eBook FROM inserted)');
 
 IF OBJECT_ID('iScheduleConfig', 'U') IS NULL
 CREATE TABLE iScheduleConfig (
@@ -829,7 +832,7 @@ CREATE TABLE eLayoutFieldValidation (
 
 IF OBJECT_ID('eSchedulesConfig', 'U') IS NULL
 CREATE TABLE eSchedulesConfig (
-    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    id_eBook INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Id INT NULL,
     Cod VARCHAR(50) NULL, Nom VARCHAR(100) NULL, Nom03 VARCHAR(100) NULL, Description VARCHAR(500) NULL,
     Val00 BIT NULL, Val01 BIT NULL, Val02 BIT NULL,
     Txt01 VARCHAR(20) NULL, Txt02 VARCHAR(20) NULL, Txt03 NVARCHAR(MAX) NULL, Txt04 VARCHAR(100) NULL, Txt05 VARCHAR(100) NULL,
@@ -844,6 +847,8 @@ CREATE TABLE eSchedulesConfig (
     Num07 INT NULL, Num08 INT NULL, Num09 INT NULL, Num10 INT NULL,
     Fec00 DATETIME NULL, Fec01 DATETIME NULL, AddProcID INT NULL, EditProcID INT NULL, DelProcID INT NULL
 );
+IF OBJECT_ID('eSchedulesConfig_Id', 'TR') IS NULL
+EXEC('CREATE TRIGGER eSchedulesConfig_Id ON eSchedulesConfig AFTER INSERT AS UPDATE eSchedulesConfig SET Id = id_eBook WHERE id_eBook IN (SELECT id_eBook FROM inserted)');
 
 IF OBJECT_ID('CompControls_Sist', 'U') IS NULL
 CREATE TABLE CompControls_Sist (
