@@ -96,7 +96,7 @@ Namespace eBOOK.DataLayer
         ''' <summary>
         ''' Runs Work with SqlHelper joined to the transaction's connection, under a key that stands for it.
         ''' </summary>
-        Friend Function InTransaction(Of T)(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, T)) As T
+        Private Function InTransaction(Of T)(ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction, ByVal Work As Func(Of String, T)) As T
             Dim Joined = PROCNASA.DataAccess.SqlHelper.CHKConnections
             Dim Key As String = "Transaction " & Transaction.GetHashCode()
             PROCNASA.DataAccess.SqlHelper.CHKConnections = New Dictionary(Of String, Tuple(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)) From {{Key, Tuple.Create(Transaction.Connection, Transaction.Transaction)}}
