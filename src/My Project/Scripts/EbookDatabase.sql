@@ -1,5 +1,8 @@
 -- eBook (system) database: book registries and the tables their jobs use. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateEbookDatabase, UpgradeEbookDatabase and UpdateEbookTable). One batch, no GO.
 
+-- Schema of the help tables that CLS_HELP reads (NALCPS.<table>).
+IF NOT EXISTS (SELECT * FROM sys.schemas WHERE name = 'NALCPS') EXEC('CREATE SCHEMA NALCPS');
+
 IF OBJECT_ID('CONF_CTL_BLOQUE', 'U') IS NULL
 CREATE TABLE CONF_CTL_BLOQUE (
     BLOQID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -686,7 +689,7 @@ CREATE TABLE iFirmaDelDocumento (
     Text1 VARCHAR(20) NULL,
     DataData1 DATETIME NULL,
     Texto1evento VARCHAR(MAX) NULL,
-    Flag1 BIT NULL,
+    Flag1 INT NULL,
     DataData2 DATETIME NULL,
     Flagevento BIT NULL,
     DataData4 DATETIME NULL
@@ -1783,6 +1786,8 @@ CREATE TABLE U104_MT_n_Cliente (
     Web VARCHAR(150) NULL,
     CLIENTE_ID INT NULL
 );
+IF OBJECT_ID('U104_MT_n_Cliente_Id', 'TR') IS NULL
+EXEC('CREATE TRIGGER U104_MT_n_Cliente_Id ON U104_MT_n_Cliente AFTER INSERT AS UPDATE U104_MT_n_Cliente SET CLIENTE_ID = Id WHERE Id IN (SELECT Id FROM inserted)');
 
 IF OBJECT_ID('U104_MTE_Estado', 'U') IS NULL
 CREATE TABLE U104_MTE_Estado (
