@@ -71,7 +71,7 @@ Public Class TemplateTests
     Public Sub DashboardLevelColumnsAreRead()
         Scalar("INSERT INTO CONF_NIVEL (IdTablero, Columna, Col_Descri, Tipo, Orden, Tablero, Estatus, Ocultar, ShowPercentage) VALUES (41, 'Total', 'O''Neil total', 'n', 2, 4, 'A', 1, 0), (42, 'Qty', 'Quantity', 'N', 1, 4, 'A', 0, 1)")
         Dim Level As New CLS_CONF_NIVEL(41)
-        Assert.Equal({"Total", "O'Neil total", "N"}, {Level.Columna, Level.Col_Descri, Level.Tipo})
+        Assert.Equal({"Total", "O'Neil total", "N", "A"}, {Level.Columna, Level.Col_Descri, Level.Tipo, Level.Estatus})
         Assert.True(Level.Ocultar)
         Assert.Equal({42, 41}, CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 4}).Select(Function(l) l.IdTablero))
         Assert.Equal(41, CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 4, .Col_Descri = "O'Neil total"}).Single().IdTablero)
@@ -159,7 +159,7 @@ Public Class TemplateTests
     <Fact>
     Public Sub KeyFieldsAreSavedSearchedAndSharedAcrossTemplates()
         Dim Fields As New CLS_DOC_CVE02()
-        Fields.Insert(NewField(51, "Client", "Client's code"))
+        Assert.Equal(1, Fields.Insert(NewField(51, "Client", "Client's code")))
         Fields.Insert(NewField(52, "Client", "Client"))
         Dim Field = Fields.FindBy(New CLS_TemplateFieldInfo With {.TemplateId = 51, .FieldName = "Client"}).Single()
         Assert.Equal({"CVE02", "Client's code", "Active = 1", "N/A"}, {Field.FieldType, Field.Description, Field.FilterField, Field.DefaultValue})
@@ -264,7 +264,6 @@ Public Class TemplateTests
     ''' <summary>Makes the help table NALCPS.Colors, which the caller drops: the schema test compares this database with a new one.</summary>
     Private Function NewColors(Code As String) As CLS_TabEstInfo
         Dim Helps As New CLS_HELP()
-        If CInt(Scalar("SELECT COUNT(*) FROM sys.schemas WHERE name = 'NALCPS'")) = 0 Then Scalar("EXEC('CREATE SCHEMA NALCPS')")
         Scalar("CREATE TABLE NALCPS.Colors (Code VARCHAR(10), Name VARCHAR(50)); INSERT INTO NALCPS.Colors VALUES ('R', 'Red'), ('G', 'Green'), ('B', 'Blue'), ('B', 'Blue')")
         Return Helps.GetHelp(Helps.Insert(NewHelp(Code, "Colors")))
     End Function
@@ -402,12 +401,14 @@ Public Class TemplateTests
             Dim Header As New CLS_Book_Document("Doc_Lines", Cnn)
             Header.Num_Doc = 7
             Header.dtDocument.Rows.Add(Header.dtDocument.NewRow())
+            Header.dtDocument.Rows.Add(Header.dtDocument.NewRow())
             Header.dtDocument.Rows(0)("CVETAB") = 9
             Header.dtDocument.Rows(0)("NumEncDoc") = 7
             Header.dtDocument.Rows(0)("Item") = "Paper"
             Header.Update(True)
             Assert.Equal(CObj("Paper"), Scalar("SELECT Item FROM Doc_Lines WHERE NumEncDoc = 7"))
             Assert.Equal(9, Header.GetCve_Enc())
+            Assert.Equal(CObj(5), Scalar("SELECT COUNT(*) FROM Doc_Lines"))
             Assert.Equal(0, New CLS_Book_Document("Doc_Lines").GetCve_Enc())
             Assert.Throws(Of Exception)(Function() New CLS_Book_Document("NoSuchTable"))
         Finally

@@ -81,7 +81,7 @@ Namespace eBOOK.DataLayer
                     A_Dta.SetDataAdapter_("SELECT * FROM " & A_Dtb)
                     A_Dta.DataAdapter.FillSchema(A_dtDoc, SchemaType.Mapped)
                     'Se pone autogenerado para los identificadores de fila tipo Uniqueidentifier
-                    If Not A_dtDoc Is Nothing AndAlso A_dtDoc.Columns.Contains(DB_CONFIG.ObjectIdField) Then A_dtDoc.Columns(DB_CONFIG.ObjectIdField).DefaultValue = Guid.NewGuid()
+                    If Not A_dtDoc Is Nothing AndAlso A_dtDoc.Columns.Contains(DB_CONFIG.ObjectIdField) Then AddHandler A_dtDoc.TableNewRow, Sub(o, e) e.Row(DB_CONFIG.ObjectIdField) = Guid.NewGuid()
                 End If
             Catch ex As Exception
                 ' Callers get a plain Exception carrying only this message text.
@@ -103,8 +103,6 @@ Namespace eBOOK.DataLayer
                     ' adds nothing; otherwise it is appended after AND as it stands and must be a
                     ' valid SQL condition.
                     A_Dta.DataAdapter.Fill(A_dtDoc)
-                    'Se pone autogenerado para los identificadores de fila tipo Uniqueidentifier
-                    If Not A_dtDoc Is Nothing AndAlso A_dtDoc.Columns.Contains(DB_CONFIG.ObjectIdField) Then A_dtDoc.Columns(DB_CONFIG.ObjectIdField).DefaultValue = Guid.NewGuid()
                     ' Loaded rows are marked unchanged so Update only sends edits made after
                     ' loading.
                     A_dtDoc.AcceptChanges()

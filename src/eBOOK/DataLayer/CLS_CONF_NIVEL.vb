@@ -83,6 +83,7 @@ Namespace eBOOK.DataLayer
                     ' null check.
                     Me.Columna = drw("Columna").ToString.Trim
                     Me.Col_Descri = drw("Col_Descri").ToString.Trim
+                    Me.Estatus = drw("Estatus").ToString.Trim
                     ' Tipo is upper-cased but not trimmed, unlike Columna and Col_Descri.
                     Me.Tipo = drw("Tipo").ToString.ToUpper
 

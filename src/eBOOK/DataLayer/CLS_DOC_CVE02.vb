@@ -79,7 +79,7 @@ Namespace eBOOK.DataLayer
         ''' <remarks></remarks>
         Public Function Insert(ByVal FieldInfo As CLS_TemplateFieldInfo) As Integer
             Try
-                Return SqlHelper.ExecuteScalar(GetInsertScript(FieldInfo), Me.ConnectionString)
+                Return SqlHelper.ExecuteNonQuery(GetInsertScript(FieldInfo), Me.ConnectionString)
             Catch ex As Exception
                 Dim sMsg = String.Format("[Insert] Imposible insertar el elemento. {0}", ex.Message)
                 Console.WriteLine(sMsg)
