@@ -83,6 +83,7 @@ Public Class InternalBooks1Tests
         Saved.xBookDelegateName = "Repost"
         Assert.Equal(1L, CLS_BookSpecialEvent.Update(Saved))
         Assert.Equal(Id, CLS_BookSpecialEvent.FindBy(New BookSpecialEventInfo With {.BookId = 8, .xBookDelegateName = "Repost"}).Single().Id)
+        Assert.Equal(Id, CLS_BookSpecialEvent.FindBy(New BookSpecialEventInfo With {.BookId = 8, .EventTypeId = BookSpecialEventInfo.eEventType.AfterSave}).Single().Id)
         Assert.Null(CLS_BookSpecialEvent.FindBy(New BookSpecialEventInfo With {.BookId = 9}))
         Assert.Throws(Of Exception)(Function() CLS_BookSpecialEvent.FindBy(Nothing))
     End Sub
@@ -354,7 +355,8 @@ Public Class InternalBooks1Tests
         Assert.True(Signatures.GetEntityObject(First).Devuelto)
         Assert.Equal(CObj(First), Signatures.GetEntityObjectByGrupo(10).Rows(0)("Numero1evento"))
         Assert.Equal({First, Second}, Signatures.getEntityObjectByCicloDocumentoDataTable(3, Doc).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Numero1evento"))))
-        Assert.Equal(Second, Signatures.getEntityObjectByCicloDocumentoCancelar(3, Doc, 2).Id)
+        Dim Cancelled = Signatures.getEntityObjectByCicloDocumentoCancelar(3, Doc, 2)
+        Assert.Equal({Second, 1}, {Cancelled.Id, Cancelled.Cancelada})
         Assert.Equal(1, Signatures.getEntityObjectsbyCicloGrupo(3, 11).Rows.Count)
         Assert.Equal(2, Signatures.getEntityObjectByIdDoc(3, Doc, 0).Rows.Count)
         Assert.Equal(CObj("Order 1"), Signatures.getEntityObjectByIdDoc(3, Doc, 1).Rows.Cast(Of DataRow).Single()("Descripcion"))
@@ -378,25 +380,31 @@ Public Class InternalBooks1Tests
 
     <Fact>
     Public Sub NotificationRecipientsAreKeptInTheirBook()
-        Dim Recipients As New CLS_DestinatariosNotificacion_DAL()
-        Dim Id = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ana", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.U, .ReceiverName = "Ana"})
-        Dim Saved = Recipients.GetEntityHeader(Recipients.GetDestinatarios("N'1").Rows(0))
-        Assert.Equal(Id, Saved.Id)
-        Assert.Equal(CLS_DestinatariosNotificacion_Info.eReceiverType.U, Saved.ReceiverType)
-        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO usuario_aplicacion (Iniciales, NombreCompuesto) VALUES ('ADM', 'Admin'); UPDATE DestinatariosNotificacion SET usuario_creador = 'ADM', usuario_modifico = 'ADM' WHERE Id = " & Id, Cnn)
-        Saved.ReceiverName = "Ana María"
-        Assert.Equal(1, Recipients.Update(Saved))
-        Assert.Equal("Ana María", Recipients.GetEntityObject(Id).ReceiverName)
-        Dim Transaction As New CLS_SqlCommandWithTransaction(Cnn)
-        Dim Second = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ops", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.R}, Transaction)
-        Saved.ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.A
-        Assert.Equal(1, Recipients.Update(Saved, Transaction))
-        Assert.Equal(2, Recipients.GetDestinatarios("N'1", Transaction).Rows.Count)
-        Assert.True(Recipients.Delete(Second, Transaction))
-        Transaction.RollBackTransaction()
-        Assert.Equal(CObj("U"), Recipients.GetDestinatarios("N'1").Rows.Cast(Of DataRow).Single()("ReceiverType"))
-        Assert.True(Recipients.Delete(Id))
-        Assert.Null(Recipients.GetEntityObject(Id))
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO usuario_aplicacion (Iniciales, NombreCompuesto) VALUES ('ADM', 'Admin')", Cnn)
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Iniciales = "ADM"}
+        Try
+            Dim Recipients As New CLS_DestinatariosNotificacion_DAL()
+            Dim Id = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ana", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.U, .ReceiverName = "Ana"})
+            Dim Saved = Recipients.GetEntityHeader(Recipients.GetDestinatarios("N'1").Rows(0))
+            Assert.Equal(Id, Saved.Id)
+            Assert.Equal(CLS_DestinatariosNotificacion_Info.eReceiverType.U, Saved.ReceiverType)
+            Assert.Equal("Ana", Recipients.GetEntityObject(Id).ReceiverName)
+            Saved.ReceiverName = "Ana María"
+            Assert.Equal(1, Recipients.Update(Saved))
+            Assert.Equal("Ana María", Recipients.GetEntityObject(Id).ReceiverName)
+            Dim Transaction As New CLS_SqlCommandWithTransaction(Cnn)
+            Dim Second = Recipients.Insert(New CLS_DestinatariosNotificacion_Info With {.NotificationCode = "N'1", .ReceiverCode = "ops", .ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.R}, Transaction)
+            Saved.ReceiverType = CLS_DestinatariosNotificacion_Info.eReceiverType.A
+            Assert.Equal(1, Recipients.Update(Saved, Transaction))
+            Assert.Equal(2, Recipients.GetDestinatarios("N'1", Transaction).Rows.Count)
+            Assert.True(Recipients.Delete(Second, Transaction))
+            Transaction.RollBackTransaction()
+            Assert.Equal(CObj("U"), Recipients.GetDestinatarios("N'1").Rows.Cast(Of DataRow).Single()("ReceiverType"))
+            Assert.True(Recipients.Delete(Id))
+            Assert.Null(Recipients.GetEntityObject(Id))
+        Finally
+            [GLOBAL].gUsuario = Nothing
+        End Try
     End Sub
 
     <Fact>

@@ -224,7 +224,7 @@ Public Class InternalBooks3Tests
 
         ' Deployed on the book's table, the trigger runs on insert and is listed as present.
         Assert.Empty(CLS_TriggersSQL_DAL.GetSimpleHelpTable_TriggersBDDSQL().Rows)
-        CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(Trigger)
+        Assert.True(CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(Trigger))
         Dim Note = Function(Code As String) SQLDisconectedSchema.ExecuteScalar(String.Format("INSERT INTO Shipments (Code) VALUES ('{0}'); SELECT Note FROM Shipments WHERE Code = '{0}'", Code), Cnn)
         Assert.Equal(CObj("seen"), Note("A"))
         Assert.Equal(CObj(Trigger.Id), CLS_TriggersSQL_DAL.GetSimpleHelpTable_TriggersBDDSQL().Rows(0)("Id"))

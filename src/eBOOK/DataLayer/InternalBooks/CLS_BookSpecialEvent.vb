@@ -225,7 +225,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                             If .EventTypeId <> RefEvent.EventTypeId Then
                                 If SqlQuery.ToString.Trim() <> String.Empty Then SqlQuery.Append(" AND ")
-                                SqlQuery.Append(String.Format("{0} = {1}", CLS_BookSpecialEvent.EventTypeIdField, .EventTypeId))
+                                SqlQuery.Append(String.Format("{0} = {1:D}", CLS_BookSpecialEvent.EventTypeIdField, .EventTypeId))
                             End If
 
                             If .Id <> RefEvent.Id Then

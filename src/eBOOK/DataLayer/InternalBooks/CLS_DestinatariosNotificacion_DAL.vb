@@ -287,7 +287,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                 If EntityObject IsNot Nothing Then
 
-                    Return Functions.InsertinBook(BookName, GetListFields(EntityObject), Nothing, ConnectionString)
+                    Return Functions.InsertinBook(BookName, GetListFields(EntityObject, True), Nothing, ConnectionString)
 
                 Else
                     Throw New Exception("No se ha Recibido la información del Objeto Correctamente.")
@@ -359,7 +359,7 @@ Namespace eBOOK.DataLayer.InternalBooks
             Try
 
                 If EntityObject IsNot Nothing Then
-                    Return Functions.InsertinBook(BookName, GetListFields(EntityObject), Nothing, Transact)
+                    Return Functions.InsertinBook(BookName, GetListFields(EntityObject, True), Nothing, Transact)
                 Else
                     Throw New Exception("No se ha Recibido la información del Objeto Correctamente.")
                 End If
@@ -540,7 +540,7 @@ Namespace eBOOK.DataLayer.InternalBooks
         ''' Retorna la Lista de Parametros en Forma de List(Of CLS_FieldValues) para Realizar la inserción en el Libro.
         ''' </summary>
         ''' <param name="s">Objeto Principal con la Información</param>
-        Private Function GetListFields(s As CLS_DestinatariosNotificacion_Info) As List(Of CLS_FieldValues)
+        Private Function GetListFields(s As CLS_DestinatariosNotificacion_Info, Optional Creating As Boolean = False) As List(Of CLS_FieldValues)
 
             Try
 
@@ -548,13 +548,15 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                 With s
 
-                    ' NotificationCode and ReceiverType are passed as Clave fields, and the other
-                    ' two as Texto. ReceiverType goes as its enum name, matching the text
+                    ' NotificationCode and ReceiverType are passed as Clave fields, and the others
+                    ' as Texto. ReceiverType goes as its enum name, matching the text
                     ' GetEntityHeader maps back. Id is not in this list.
                     _list.Add(New CLS_FieldValues("NotificationCode", .NotificationCode, ModEnums.FieldType.Clave))
                     _list.Add(New CLS_FieldValues("ReceiverCode", .ReceiverCode, ModEnums.FieldType.Texto))
                     _list.Add(New CLS_FieldValues("ReceiverType", .ReceiverType.ToString, ModEnums.FieldType.Clave))
                     _list.Add(New CLS_FieldValues("ReceiverName", .ReceiverName, ModEnums.FieldType.Texto))
+                    If Creating Then _list.Add(New CLS_FieldValues("usuario_creador", [GLOBAL].gUsuario.Iniciales, ModEnums.FieldType.Texto))
+                    _list.Add(New CLS_FieldValues("usuario_modifico", [GLOBAL].gUsuario.Iniciales, ModEnums.FieldType.Texto))
 
                 End With
 

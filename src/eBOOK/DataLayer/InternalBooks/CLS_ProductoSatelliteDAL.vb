@@ -245,10 +245,10 @@ Namespace eBOOK.DataLayer.InternalBooks
         Public Function InsertInDbMinetra(ByVal SateliteInfo As CLS_ProductoSatelliteInfo, ByVal ProjectId As String, ByVal License As String) As Integer
             Try
                 Dim sql2 As New System.Text.StringBuilder
-                ' The new ID is MAX(ID) + 1 over rows of the given licence and of the configured
-                ' ProjectCode, not of the ProjectId argument. With a highest ID of 41 it is 42;
-                ' with no matching rows MAX returns NULL and the ID starts at 1.
-                sql2.AppendFormat("SELECT MAX(ID) As [Id] FROM {0} where Licencia = '{1}' AND ProyectoID = '{2}'", "ProductoSatelite", SqlText(License), SqlText(PROCNASA.GLOBAL.CONFIG.ProjectCode))
+                ' The new ID is MAX(ID) + 1 over rows of the given licence and ProjectId. With a
+                ' highest ID of 41 it is 42; with no matching rows MAX returns NULL and the ID
+                ' starts at 1.
+                sql2.AppendFormat("SELECT MAX(ID) As [Id] FROM {0} where Licencia = '{1}' AND ProyectoID = '{2}'", "ProductoSatelite", SqlText(License), SqlText(ProjectId))
                 Dim NewId = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(sql2.ToString, PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
                 NewId = If(IsDBNull(NewId), 1, NewId + 1)
                 sql2.Clear()

@@ -458,6 +458,8 @@ Public Class CLS_TriggersSQL_DAL
 
                 End Try
 
+                Return Value >= 0
+
             End Using
 
         Catch ex As Exception
