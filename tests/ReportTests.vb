@@ -8,7 +8,7 @@ Public Class ReportTests
 
     Private Function NewReport(Name As String) As CLS_ReportInfo
         Return New CLS_ReportInfo With {.Name = Name, .Description = "O'Brien's sales", .ReportType = CLS_ReportInfo.eReportType.Jasper, .Configuration = "cfg",
-                                        .SQLStatement = "SELECT 1 AS One", .BookWorkSpaceId = 3, .StoredProcedure = "usp_RPT_" & Name, .GenerateXls = True, .IdMailHelp = 4}
+                                        .SQLStatement = "SELECT 1 AS One", .BookWorkSpaceId = 3, .StoredProcedure = "usp_RPT_" & Name, .GenerateXls = True, .IdMailHelp = 4, .ReporteX = True}
     End Function
 
     <Fact>
@@ -27,6 +27,7 @@ Public Class ReportTests
         Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sal", .BookWorkSpaceId = 3}).Single().Id)
         Assert.Equal("Sales", Reports.SimpleHelpFindBy(New CLS_ReportInfo With {.Id = Id}).Single().Name)
         Assert.Equal(Id, Reports.GetId("Sales"))
+        Assert.Equal(-1, Reports.GetId("Nobody"))
         Assert.True(Reports.HasQuestion(Id))
 
         Reports.DeleteLogic(Id)
@@ -43,8 +44,8 @@ Public Class ReportTests
         Dim Id = Reports.Insert(NewReport("Stock"))
         Assert.Throws(Of Exception)(Function() Reports.Insert(NewReport("Stock")))
         Assert.Throws(Of Exception)(Function() Reports.Insert(New CLS_ReportInfo With {.Name = " "}))
-        Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sto", .Description = "O'Brien"}).Single().Id)
-        Assert.Equal("Stock", Reports.SimpleHelp_findBy(New CLS_ReportInfo With {.Description = "O'Brien's", .Name = "Stock"}).Single().Name)
+        Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sto", .Description = "O'Brien", .ReporteX = True}).Single().Id)
+        Assert.Equal("Stock", Reports.SimpleHelp_findBy(New CLS_ReportInfo With {.Description = "O'Brien's", .Name = "Stock", .ReporteX = True}).Single().Name)
         Assert.Contains(Reports.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("ID")) = Id)
 
         SQLDisconectedSchema.ExecuteNonQuery(String.Format("INSERT INTO TRP_REPORTS_QUESTIONS (REPORT_ID, FIELD_NAME, FIELD_TYPE, FIELD_TABLE) VALUES ({0}, 'Since', 'date', ''), ({0}, 'Store', 'DropList', 'Stores')", Id), Cnn)
@@ -89,6 +90,8 @@ Public Class ReportTests
 
         Assert.False(Loaded.HasQuestion())
         SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO TIPOP_TIPO_PREGUNTAS (TIPOP_REPORTE) VALUES (" & Id & "); INSERT INTO PREG_PREGUNTAS (Preg_TipoPreg_Id) VALUES (SCOPE_IDENTITY())", Cnn)
+        Assert.True(Loaded.HasQuestion())
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO PREG_PREGUNTAS (Preg_TipoPreg_Id) SELECT TIPOP_ID FROM TIPOP_TIPO_PREGUNTAS WHERE TIPOP_REPORTE = " & Id, Cnn)
         Assert.True(Loaded.HasQuestion())
 
         Loaded.DeleteLogic()
@@ -136,6 +139,8 @@ Public Class ReportTests
         Assert.Equal(2, Loaded.Processes.Count)
         Assert.Equal(Id, Subsets.FindBy(New CLS_SubsetInfo With {.EmailTemplate = 0, .Code = "SS1"}).Single().Id)
         Assert.Contains(Subsets.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CInt(r("Id_Subset")) = Id)
+        SQLDisconectedSchema.ExecuteNonQuery("UPDATE iSubSet SET Id_Libro = Id_Subset, Par_Fte_Libro_Det = 1 WHERE Id_Subset = " & Id, Cnn)
+        Assert.Contains(Subsets.GetSimpleHelpTableActualizarProyectobyBiblioteca().Rows.Cast(Of DataRow), Function(r) CInt(r("Id_Libro")) = Id)
 
         Subsets.DeleteProcess(CInt(SQLDisconectedSchema.ExecuteScalar("SELECT MIN(Id_Subset_Proceso) FROM iSubSet_Det WHERE Id_Subset = " & Id, Cnn)))
         Assert.Equal("Print", Subsets.GetSubsetProcessList(Id).Single().ProcessName)
@@ -303,6 +308,19 @@ Public Class ReportTests
         Assert.DoesNotContain(CLS_HEADERDETAIL_IMPORT.GetSimpleReportTable().Rows.Cast(Of DataRow), Function(r) CInt(r("DbeSetfBook")) = Id)
         Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
         Assert.Throws(Of Exception)(Function() CLS_HEADERDETAIL_IMPORT.FindBy(Nothing))
+
+        SQLDisconectedSchema.ExecuteNonQuery("CREATE TABLE tImportSource (Code VARCHAR(10), Name VARCHAR(50), importIsCh INT); INSERT INTO tImportSource VALUES ('N1', 'North', 1), ('S1', 'South', 0);" &
+                                             "CREATE TABLE tImportTemplate (DbeSetfBook INT, DbeInsertador VARCHAR(10), DbeFecha DATETIME, StoreCode VARCHAR(10), StoreName VARCHAR(50))", Cnn)
+        Try
+            Dim Book = Function(Table As String) CInt(SQLDisconectedSchema.ExecuteScalar("INSERT INTO CONF_CTL_BLOQUE (BLOQDS, HEADER_TABLE_NAME) VALUES ('" & Table & "', '" & Table & "'); SELECT SCOPE_IDENTITY()", Cnn))
+            Dim Run As New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = Book("tImportSource"), .ImportBook = Book("tImportTemplate"), .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {Pair("INSERT", "Code", "StoreCode"), Pair("INSERT", "Name", "StoreName")}}
+            Run.UpdateBook(False)
+            Dim Row = SQLDisconectedSchema.ExecuteDatatable("SELECT DbeSetfBook, DbeInsertador, StoreCode, StoreName, DbeFecha FROM tImportTemplate", Cnn).Rows.Cast(Of DataRow).Single()
+            Assert.Equal({CObj(Run.ImportBook), CObj("adm"), CObj("N1"), CObj("North")}, Row.ItemArray.Take(4))
+            Assert.IsType(Of Date)(Row("DbeFecha"))
+        Finally
+            SQLDisconectedSchema.ExecuteNonQuery("DROP TABLE tImportSource; DROP TABLE tImportTemplate", Cnn)
+        End Try
     End Sub
     <Fact>
     Public Sub VirtualBooksAreCreatedInOneTransactionAndListed()

@@ -1243,6 +1243,9 @@ CREATE TABLE iSubSet (
     Cpo_Rel_Enc VARCHAR(100) NULL,
     Erased INT NOT NULL DEFAULT 0
 );
+-- The book columns that CLS_Subset.GetSimpleHelpTableActualizarProyectobyBiblioteca reads.
+IF NOT EXISTS (SELECT * FROM sys.columns WHERE object_id = OBJECT_ID('iSubSet') AND name = 'Id_Libro')
+ALTER TABLE iSubSet ADD Id_Libro INT NULL, Nam_Libro VARCHAR(100) NULL, Tit_Libro VARCHAR(255) NULL, Par_Fte_Libro_Det INT NULL, Ord_Libro INT NULL;
 
 IF OBJECT_ID('iSubSet_Det', 'U') IS NULL
 CREATE TABLE iSubSet_Det (

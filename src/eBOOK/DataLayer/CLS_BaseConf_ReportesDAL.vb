@@ -267,7 +267,7 @@ Public Class CLS_BaseConf_ReportesDAL
     ''' <param name="ReportName">Nombre del reporte a buscar</param>
     ''' <returns>Identificador interno del reporte o -1 si no se encuentra</returns>
     Public Function GetId(ByVal ReportName As String) As Integer
-        Dim Id As Integer = CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format(" SELECT MIN(ID) FROM REPORTES WHERE NOMBRE = '{0}' AND ACTIVO = 1" _
+        Dim Id As Integer = CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format(" SELECT ISNULL(MIN(ID),-1) FROM REPORTES WHERE NOMBRE = '{0}' AND ACTIVO = 1" _
                                                                                     , sqlEscape(ReportName)),
                                                                                   Me.ConnectionString))
 

@@ -365,7 +365,7 @@ Public Class CLS_CONF_REPORTES
 #Region "Metodos Publicos"
     Public Function HasQuestion() As Boolean
         Try
-            If 1 = CInt(MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM PREG_PREGUNTAS " _
+            If 0 < CInt(MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM PREG_PREGUNTAS " _
             & "WHERE Preg_TipoPreg_Id IN ( " _
             & "SELECT TIPOP_ID FROM TIPOP_TIPO_PREGUNTAS WHERE TIPOP_REPORTE =" & Me._Id & ")", EVRERA.[GLOBAL].CONFIG.SystemConnectionString)) Then Return True
 

@@ -150,7 +150,7 @@ Public Class CLS_Conf_ReportesDAL
                 swhere += My.Resources.ByReportType & PROCNASA.Funciones.sqlEscape(CType(ReportInfo.ReportType, String)) & My.Resources.AndClause
             End If
             If ReportInfo.ReporteX <> referencerepo.ReporteX Then
-                swhere += My.Resources.ByReporteX & ReportInfo.ReporteX
+                swhere += My.Resources.ByReporteX & -ReportInfo.ReporteX
             End If
             If (ReportInfo.StoredProcedure.Trim.ToUpper <> referencerepo.StoredProcedure.Trim.ToUpper) Then
                 swhere += My.Resources.ByProcedimiento & PROCNASA.Funciones.sqlEscape(ReportInfo.StoredProcedure) & My.Resources.AndClause
@@ -203,9 +203,9 @@ Public Class CLS_Conf_ReportesDAL
 
                 If Report.ReporteX <> referenceProvider.ReporteX Then
                     If (swhere = String.Empty) Then
-                        swhere += My.Resources.ByReporteXw & Report.ReporteX
+                        swhere += My.Resources.ByReporteXw & -Report.ReporteX
                     Else
-                        swhere += My.Resources.ByReporteX & Report.ReporteX
+                        swhere += My.Resources.ByReporteX & -Report.ReporteX
                     End If
 
                 End If

@@ -436,16 +436,16 @@ Namespace eBOOK.DataLayer
                     'Get Max ImportId of the import template
                     If Not ImportHdrTbl Is Nothing AndAlso ImportHdrTbl.Trim <> String.Empty Then
 
-                        sql = "select max(ImportId) as ImportId from eBOOK_ImportHeader where DbeImportTemplateBook = " & Me.ImportBook & " ; "
+                        sql = "select isnull(max(ImportId),0) as ImportId from eBOOK_ImportHeader where DbeImportTemplateBook = " & Me.ImportBook & " ; "
                         Dim LastImpId As Integer = SqlHelper.ExecuteScalar(sql, CONFIG.SystemConnectionString)
 
                         'Insert with defined fields
                         sql = IIf(TruncateTables, " truncate table " & HdrTbl & " truncate table " & DetTbl & " ; ", String.Empty) & vbCrLf _
-                                & " select " & ParamFields & " , " & hIN & " into #Import from " & ImportHdrTbl & " where importIsCh = 1 ; " & vbCrLf _
+                                & " select " & hIN & " into #Import from " & ImportHdrTbl & " where importIsCh = 1 ; " & vbCrLf _
                                 & " ; " & vbCrLf _
                                 & "insert into " & HdrTbl & " (DbeSetfBook, DbeInsertador, DbeFecha, " & dET & ") " & vbCrLf _
                                 & " select " & Me.ImportBook & ", '" & LORVAVEX.PROCNASA.sqlEscape(gUsuario.Login) & "', GETDATE(), " & hIN & " from #Import " & vbCrLf _
-                                & " where DbeImportTemplateBook = " & Me.ImportBook & " ; " & vbCrLf
+                                & " ; " & vbCrLf
 
                         'Update condition fields
                         sql &= IIf(pIN.Trim <> String.Empty, "insert into " & DetTbl & " (DbeSetfBook, DbeHdrBook, DbeHdrDetail, " & Field _
