@@ -694,6 +694,8 @@ CREATE TABLE iFirmaDelDocumento (
     Flagevento BIT NULL,
     DataData4 DATETIME NULL
 );
+IF EXISTS (SELECT * FROM sys.columns WHERE object_id = OBJECT_ID('iFirmaDelDocumento') AND name = 'Flag1' AND system_type_id = 104)
+ALTER TABLE iFirmaDelDocumento ALTER COLUMN Flag1 INT NULL;
 
 IF OBJECT_ID('DestinatariosNotificacion', 'U') IS NULL
 CREATE TABLE DestinatariosNotificacion (
