@@ -14,7 +14,7 @@ Module Program
         Console.WriteLine(SQLFunctions.GetSQLServerName(Server, Login, Password, "master"))
 
         Dim Project As New CLS_Project()
-        For Each Script As String() In New String()() {New String() {"eBook", ModGlobal.eBookCreateDatabaseScript}, New String() {"Pass", ModGlobal.PassCreateDatabaseScript},
+        For Each Script As String() In New String()() {New String() {"eBook", ModGlobal.eBookCreateDatabaseScript}, New String() {"DORVOVIK", ModGlobal.PassCreateDatabaseScript},
                                                        New String() {"Welravia", ModGlobal.WelraviaCreateDatabaseScript}, New String() {"Minetra", ModGlobal.MinetraCreateDatabaseScript}}
             Dim Exists As New SqlClient.SqlCommand("SELECT DB_ID(@Name)")
             Exists.Parameters.AddWithValue("@Name", Script(0))
@@ -24,8 +24,8 @@ Module Program
         Next
         With [GLOBAL].CONFIG
             .SystemConnectionString = SqlHelper.BuildSQLConnectionString(Server, Login, Password, "eBook")
-            .PassConnectionString = SqlHelper.BuildSQLConnectionString(Server, Login, Password, "Pass")
-            .DbPass = "Pass"
+            .PassConnectionString = SqlHelper.BuildSQLConnectionString(Server, Login, Password, "DORVOVIK")
+            .DbPass = "DORVOVIK"
             .WelraviaConnectionString = SqlHelper.BuildSQLConnectionString(Server, Login, Password, "Welravia")
         End With
         [GLOBAL].CONFIG_CORP.DbMinetraConnectionString = SqlHelper.BuildSQLConnectionString(Server, Login, Password, "Minetra")

@@ -43,7 +43,7 @@ Public Class ChkTests
         Assert.True(Project.FinaleBookVerificationStruct(Fixture.ConnectionString("eBook")))
         Fixture.NewDatabase("OldChkPass")
         Assert.True(Project.PassVerificationScript(Fixture.Server, "OldChkPass", ServerFixture.Login, ServerFixture.Password))
-        Assert.Equal(Schema("Pass"), Schema("OldChkPass"))
+        Assert.Equal(Schema("DORVOVIK"), Schema("OldChkPass"))
         Assert.Throws(Of Exception)(Function() Project.PassVerificationScript(Fixture.Server, "NoSuchDatabase", ServerFixture.Login, ServerFixture.Password))
     End Sub
 

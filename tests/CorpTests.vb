@@ -18,6 +18,7 @@ Public Class CorpTests
             Dim Entry = Log.GetBitacora(Top.Rows(0))
             Assert.Equal({"it's done", "O'Brien", "LIC-1", "Sales"}, {Entry.Message, Entry.UsrNameBita, Entry.License, Entry.ModuBita})
             Assert.Equal({5, 3, 1, 0}, {Entry.UserId, Entry.ProjectId, Entry.LogType, Entry.SendAttempts})
+            Assert.Equal(Today, Entry.CreationDate.Date)
             Log.UpdateSentAttempt(Top)
             Assert.Equal(CObj(1), SqlHelper.ExecuteScalar("SELECT SendAttempts FROM BITA WHERE Enviado = 0 AND Id = " & Entry.Id, Minetra))
             Top.Rows(0)("Enviado") = True

@@ -5,10 +5,6 @@ Public Class DorvovikTests
     Private ReadOnly Minetra As String = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString
 
     Public Sub New(fixture As ServerFixture)
-        ' The group links name the Pass database DORVOVIK in three-part names.
-        If SqlHelper.ExecuteScalar("SELECT DB_ID('DORVOVIK')", fixture.ConnectionString("master")) Is DBNull.Value Then
-            Assert.True(New CLS_Project().CreateProjectDatabase(fixture.Server, "DORVOVIK", ServerFixture.Login, ServerFixture.Password, ModGlobal.PassCreateDatabaseScript))
-        End If
     End Sub
 
     <Fact>
@@ -144,15 +140,9 @@ Public Class DorvovikTests
         Links.Update(Link)
         Assert.Equal(8, Links.GetEntityObject(CInt(Link.Id)).GroupId)
         Assert.Equal(2, Links.FindBy(New CLS_RelGroupUserInfo With {.CreateUser = 1}).Count)
-        Assert.Equal(CObj("LIC'1"), SqlHelper.ExecuteScalar("SELECT LICENSE FROM REL_GROUP_USER WHERE USER_ID = 71", Fixture_DORVOVIK))
+        Assert.Equal(CObj("LIC'1"), SqlHelper.ExecuteScalar("SELECT LICENSE FROM REL_GROUP_USER WHERE USER_ID = 71", Pass))
         Assert.Null(Links.FindBy(New CLS_RelGroupUserInfo With {.UserId = 999}))
     End Sub
-
-    Private ReadOnly Property Fixture_DORVOVIK As String
-        Get
-            Return New SqlConnectionStringBuilder(Pass) With {.InitialCatalog = "DORVOVIK"}.ConnectionString
-        End Get
-    End Property
 
     <Fact>
     Public Sub SuperUsersKeepTheirEncodedPasswords()
@@ -169,6 +159,7 @@ Public Class DorvovikTests
         Assert.Equal(1, Supers.Update(Saved))
         Assert.Equal("Root user", Supers.FindBy(New CLS_SuperUserInfo With {.Id = User.Id}).Single().Name)
         Assert.True(Supers.Insert(New CLS_SuperUserInfo With {.Login = "aes", .Password = "x"}) > User.Id)
+        Assert.Equal("x", Supers.FindBy(New CLS_SuperUserInfo With {.Login = "aes"}).Single().Password)
     End Sub
 
     <Fact>
@@ -197,6 +188,7 @@ Public Class DorvovikTests
         Users.Update(Saved)
         Assert.Equal("jd@example.com", Users.GetEntityObject("jdoe").Email)
         Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id))
+        Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Login = "jdoe", .Password = "pw"}).Single().Id))
         Assert.Contains(Users.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) "jdoe".Equals(r("USUARIO")))
         Assert.Null(Users.GetEntityObject(-1))
     End Sub

@@ -18,7 +18,7 @@ Public Class ProjectTests
 
     <Fact>
     Public Sub UpgradeScriptsBringOldDatabasesToTheSchemaAndRunAgainHarmlessly()
-        For Each Pair As String() In New String()() {New String() {"eBook", ModGlobal.eBookUpgradeScript}, New String() {"Pass", ModGlobal.PassUpgradeScript},
+        For Each Pair As String() In New String()() {New String() {"eBook", ModGlobal.eBookUpgradeScript}, New String() {"DORVOVIK", ModGlobal.PassUpgradeScript},
                                       New String() {"Welravia", ModGlobal.WelraviaUpgradeScript}, New String() {"Minetra", ModGlobal.MinetraUpgradeScript}}
             Dim Current = Fixture.ConnectionString(Pair(0))
             Dim Old = Fixture.NewDatabase("Old" & Pair(0))

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Starts the SQL Server stand-in inside the test process, on a free loopback port with a fresh data
-''' folder, makes the four databases with the library's own scripts, as the maker's programs do, and points
-''' GLOBAL.CONFIG at them.
+''' folder, makes the four databases with the library's own scripts, as the maker's programs do (the Pass
+''' database under the name DORVOVIK, which CLS_RelGroupUser names), and points GLOBAL.CONFIG at them.
 ''' </summary>
 Public Class ServerFixture
     Implements IDisposable
@@ -23,14 +23,14 @@ Public Class ServerFixture
             .Password = Password
         End With
         Dim Project As New CLS_Project()
-        For Each Script As String() In New String()() {New String() {"eBook", ModGlobal.eBookCreateDatabaseScript}, New String() {"Pass", ModGlobal.PassCreateDatabaseScript},
+        For Each Script As String() In New String()() {New String() {"eBook", ModGlobal.eBookCreateDatabaseScript}, New String() {"DORVOVIK", ModGlobal.PassCreateDatabaseScript},
                                         New String() {"Welravia", ModGlobal.WelraviaCreateDatabaseScript}, New String() {"Minetra", ModGlobal.MinetraCreateDatabaseScript}}
             If Not Project.CreateProjectDatabase(Server, Script(0), Login, Password, Script(1)) Then Throw New Exception("Could not make " & Script(0))
         Next
         With [GLOBAL].CONFIG
             .SystemConnectionString = ConnectionString("eBook")
-            .PassConnectionString = ConnectionString("Pass")
-            .DbPass = "Pass"
+            .PassConnectionString = ConnectionString("DORVOVIK")
+            .DbPass = "DORVOVIK"
             .WelraviaConnectionString = ConnectionString("Welravia")
         End With
         [GLOBAL].CONFIG_CORP.DbMinetraConnectionString = ConnectionString("Minetra")

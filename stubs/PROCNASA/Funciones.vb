@@ -8,13 +8,13 @@ Namespace LORVAVEX.PROCNASA
             Return If(Text, String.Empty).Replace("'", "''")
         End Function
 
-        ' A plain reversible encoding (Base64 of UTF-8) of a stored password.
+        ' A stored password: the same cipher as CLS_Encryption and CLS_AES, which the library's callers search and read it with.
         Public Function Codifica_(ByVal Text As String) As String
-            Return Convert.ToBase64String(Encoding.UTF8.GetBytes(If(Text, String.Empty)))
+            Return BusinessLayer.CLS_Encryption.Encrypt(Text)
         End Function
 
         Public Function Decodifica_(ByVal Text As String) As String
-            Return Encoding.UTF8.GetString(Convert.FromBase64String(Text))
+            Return BusinessLayer.CLS_Encryption.Decrypt(Text)
         End Function
 
         ' The activity log: one line for what the user ran, in the event log file of CLS_EventLog.

@@ -135,7 +135,7 @@ Namespace SqlServerStandIn
                     sql &= " DEFAULT " & Lit(Conv(Eval(c.DefaultConstraint.Expression), t))
                 End If
             End If
-            If IsString(t) OrElse BaseType(t) = "uniqueidentifier" Then sql &= " COLLATE NOCASE"
+            If IsString(t) OrElse BaseType(t) = "uniqueidentifier" Then sql &= " COLLATE CI_AS"
             If full AndAlso pk IsNot Nothing Then sql &= If(pk.IsPrimaryKey AndAlso ident Is Nothing, " PRIMARY KEY", " UNIQUE")
             Return sql
         End Function
@@ -145,7 +145,7 @@ Namespace SqlServerStandIn
             Dim name = Translator.ObjName(n)
             Dim temp = name.StartsWith("#")
             If ObjectExists(name) Then Throw New SqlServerError(2714, $"There is already an object named '{name}' in the database.")
-            Dim defs = cols.Select(Function(c) Q(c.Name) & " " & c.SqlType.Replace("(max)", "(-1)") & If(IsString(c.SqlType), " COLLATE NOCASE", ""))
+            Dim defs = cols.Select(Function(c) Q(c.Name) & " " & c.SqlType.Replace("(max)", "(-1)") & If(IsString(c.SqlType), " COLLATE CI_AS", ""))
             Run("CREATE " & If(temp, "TEMP ", "") & "TABLE " & Q(name) & " (" & String.Join(", ", defs) & ")")
             For Each r In rows
                 Dim p = r.Select(Function(v, i) New KeyValuePair(Of String, Object)("@p" & i, v)).ToDictionary(Function(kv) kv.Key, Function(kv) kv.Value)
@@ -218,7 +218,7 @@ Namespace SqlServerStandIn
                     Dim a = CType(st, AlterTableAlterColumnStatement)
                     If a.DataType Is Nothing Then Return
                     Dim name = Qualified("main", Translator.ObjName(a.SchemaObjectName)), col = a.ColumnIdentifier.Value, t = Translator.TypeName(a.DataType)
-                    Run($"ALTER TABLE {name} RENAME COLUMN {Q(col)} TO {Q(col & "__old")}; ALTER TABLE {name} ADD COLUMN {Q(col)} {t.Replace("(max)", "(-1)")}{If(IsString(t), " COLLATE NOCASE", "")};" &
+                    Run($"ALTER TABLE {name} RENAME COLUMN {Q(col)} TO {Q(col & "__old")}; ALTER TABLE {name} ADD COLUMN {Q(col)} {t.Replace("(max)", "(-1)")}{If(IsString(t), " COLLATE CI_AS", "")};" &
                         $"UPDATE {name} SET {Q(col)} = tsql('cv', {Q(col & "__old")}, {Lit(t)}); ALTER TABLE {name} DROP COLUMN {Q(col & "__old")}")
                 Case TypeOf st Is AlterTableStatement, TypeOf st Is AlterIndexStatement
                 Case DropKinds.ContainsKey(st.GetType())
@@ -231,6 +231,7 @@ Namespace SqlServerStandIn
                     CheckCreate(st, name, exists)
                     Dim cols = If(v.Columns.Count > 0, "(" & String.Join(", ", v.Columns.Select(Function(c) Q(c.Value))) & ")", "")
                     Dim sql = New Translator(Me).SelectSql(v.SelectStatement)
+                    Query("EXPLAIN " & sql) ' a missing object or column is refused now (208, 207), not at the view's first use
                     If exists Then Run("DROP VIEW main." & Q(name))
                     Run("CREATE VIEW " & Q(name) & cols & " AS " & sql)
                     Register(name, "V", SourceText(st))

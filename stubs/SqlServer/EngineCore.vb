@@ -12,6 +12,7 @@ Namespace SqlServerStandIn
 
         Shared Sub New()
             SqliteFunction.RegisterFunction(GetType(TsqlFunction))
+            SqliteFunction.RegisterFunction(GetType(CaseInsensitiveCollation))
         End Sub
 
         Public Sub New(dataFolder As String)

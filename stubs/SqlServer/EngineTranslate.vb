@@ -469,7 +469,7 @@ Namespace SqlServerStandIn
                 Case TypeOf b Is BooleanComparisonExpression
                     Dim c = CType(b, BooleanComparisonExpression)
                     Dim op = {"=", ">", "<", ">=", "<=", "<>", "<>", ">=", "<=", "*=", "=*", "IS NOT", "IS", "NOT LIKE"}(CInt(c.ComparisonType))
-                    Return "(" & Operand(c.FirstExpression, c.SecondExpression) & ") COLLATE NOCASE " & op & " " & Operand(c.SecondExpression, c.FirstExpression)
+                    Return "(" & Operand(c.FirstExpression, c.SecondExpression) & ") COLLATE CI_AS " & op & " " & Operand(c.SecondExpression, c.FirstExpression)
                 Case TypeOf b Is BooleanBinaryExpression
                     Dim c = CType(b, BooleanBinaryExpression)
                     Return "(" & Bool(c.FirstExpression) & If(c.BinaryExpressionType = BooleanBinaryExpressionType.And, " AND ", " OR ") & Bool(c.SecondExpression) & ")"
@@ -479,17 +479,12 @@ Namespace SqlServerStandIn
                     Dim n = CType(b, BooleanIsNullExpression)
                     Return Expr(n.Expression) & If(n.IsNot, " IS NOT NULL", " IS NULL")
                 Case TypeOf b Is LikePredicate
-                    Dim l = CType(b, LikePredicate)
-                    Dim pattern = TryCast(l.SecondExpression, StringLiteral)
-                    If pattern Is Nothing OrElse pattern.Value.Contains("[") Then ' T-SQL's [a-z] classes: SQLite's LIKE has none
-                        Return If(l.NotDefined, "NOT ", "") & Tsql("like", {Expr(l.FirstExpression), Expr(l.SecondExpression), If(l.EscapeExpression Is Nothing, "NULL", Expr(l.EscapeExpression))})
-                    End If
-                    Return Expr(l.FirstExpression) & If(l.NotDefined, " NOT LIKE ", " LIKE ") & Expr(l.SecondExpression) &
-                        If(l.EscapeExpression Is Nothing, "", " ESCAPE " & Expr(l.EscapeExpression))
+                    Dim l = CType(b, LikePredicate) ' T-SQL's [a-z] classes and case of every letter: SQLite's LIKE has neither
+                    Return If(l.NotDefined, "NOT ", "") & Tsql("like", {Expr(l.FirstExpression), Expr(l.SecondExpression), If(l.EscapeExpression Is Nothing, "NULL", Expr(l.EscapeExpression))})
                 Case TypeOf b Is InPredicate
                     Dim i = CType(b, InPredicate)
                     Dim list = If(i.Subquery IsNot Nothing, QuerySql(i.Subquery.QueryExpression), String.Join(", ", i.Values.Select(Function(v) Operand(v, i.Expression))))
-                    Return "(" & Expr(i.Expression) & ") COLLATE NOCASE" & If(i.NotDefined, " NOT IN (", " IN (") & list & ")"
+                    Return "(" & Expr(i.Expression) & ") COLLATE CI_AS" & If(i.NotDefined, " NOT IN (", " IN (") & list & ")"
                 Case TypeOf b Is ExistsPredicate : Return "EXISTS (" & QuerySql(CType(b, ExistsPredicate).Subquery.QueryExpression) & ")"
                 Case TypeOf b Is BooleanTernaryExpression
                     Dim t = CType(b, BooleanTernaryExpression)

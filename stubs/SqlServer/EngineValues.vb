@@ -145,7 +145,9 @@ Namespace SqlServerStandIn
             End If
             Dim unseparated As DateTime
             If DateTime.TryParseExact(s, {"yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff"}, Inv, DateTimeStyles.None, unseparated) Then Return unseparated
-            Return DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces)
+            Dim parsed = DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces Or DateTimeStyles.NoCurrentDateDefault)
+            ' A time alone falls on 1900-01-01, as in SQL Server (not on today, nor on year 1, where NoCurrentDateDefault leaves it).
+            Return If(parsed.Year = 1 AndAlso DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces).Year > 1, parsed.AddYears(1899), parsed)
         End Function
 
         ''' <summary>A value as text, as CONVERT(varchar, v, style) writes it.</summary>
@@ -241,6 +243,16 @@ Namespace SqlServerStandIn
             Throw New SqlServerError(155, $"'{part}' is not a recognized datediff option.")
         End Function
     End Module
+
+    ''' <summary>CI_AS: text compared, sorted and grouped as SQL_Latin1_General_CP1_CI_AS does, without regard to case for every letter, accents significant.</summary>
+    <SqliteFunction(Name:="CI_AS", FuncType:=FunctionType.Collation)>
+    Friend Class CaseInsensitiveCollation
+        Inherits SqliteFunction
+
+        Public Overrides Function Compare(param1 As String, param2 As String) As Integer
+            Return String.Compare(param1, param2, CultureInfo.InvariantCulture, CompareOptions.IgnoreCase)
+        End Function
+    End Class
 
     ''' <summary>tsql('name', args…): the T-SQL built-ins SQLite lacks, registered on every connection.</summary>
     <SqliteFunction(Name:="tsql", Arguments:=-1, FuncType:=FunctionType.Scalar)>
