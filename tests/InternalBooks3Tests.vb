@@ -120,6 +120,7 @@ Public Class InternalBooks3Tests
         Dim Titles = SQLDisconectedSchema.ExecuteDatatable("SELECT Title FROM v_TK ORDER BY Title", Cnn).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0)))
         Assert.Equal({"clean", "paint"}, Titles)
         Configs.CreateView(Config)
+        Assert.Throws(Of Exception)(Function() Configs.CreateView(New CLS_ScheduleConfigInfo With {.Code = "NB", .BookId = -1}))
     End Sub
 
     <Fact>
