@@ -28,7 +28,7 @@ Namespace SqlServerStandIn
                 {"sys.foreign_keys", "SELECT NULL AS name, NULL AS object_id, NULL AS parent_object_id, NULL AS referenced_object_id WHERE 0"},
                 {"sys.default_constraints", "SELECT NULL AS name, NULL AS object_id, NULL AS parent_object_id, NULL AS parent_column_id, NULL AS definition WHERE 0"},
                 {"sys.check_constraints", "SELECT NULL AS name, NULL AS object_id, NULL AS parent_object_id, NULL AS definition WHERE 0"},
-                {"sys.schemas", "SELECT 1 AS schema_id, 'dbo' AS name, 1 AS principal_id"},
+                {"sys.schemas", "SELECT 1 AS schema_id, 'dbo' AS name, 1 AS principal_id UNION ALL SELECT rowid + 4, name, 1 FROM main.__schemas"},
                 {"sys.columns", "SELECT o.id AS object_id, c.name, c.cid + 1 AS column_id, tsql('typeid', c.type) AS system_type_id, tsql('typeid', c.type) AS user_type_id, tsql('maxlen', c.type) AS max_length, " &
                     "tsql('precision', c.type) AS precision, tsql('scale', c.type) AS scale, 1 - (c.""notnull"" OR (upper(c.type) = 'INTEGER' AND c.pk)) AS is_nullable, upper(c.type) = 'INTEGER' AND c.pk AS is_identity, 0 AS is_computed " &
                     "FROM main.__objects o, pragma_table_info(o.name) c WHERE o.type IN ('U', 'V')"},
@@ -46,7 +46,8 @@ Namespace SqlServerStandIn
             Return String.Concat(views.Select(Function(kv) $"CREATE TEMP VIEW IF NOT EXISTS {Q(kv.Key)} AS {kv.Value};"))
         End Function
 
-        Friend Const ObjectsTable = "CREATE TABLE IF NOT EXISTS main.__objects(id INTEGER PRIMARY KEY, name nvarchar(128) COLLATE NOCASE, type char(2) COLLATE NOCASE, parent nvarchar(128), definition nvarchar(-1), created datetime);"
+        Friend Const ObjectsTable = "CREATE TABLE IF NOT EXISTS main.__objects(id INTEGER PRIMARY KEY, name nvarchar(128) COLLATE NOCASE, type char(2) COLLATE NOCASE, parent nvarchar(128), definition nvarchar(-1), created datetime);" &
+            "CREATE TABLE IF NOT EXISTS main.__schemas(name nvarchar(128) COLLATE NOCASE PRIMARY KEY);"
 
         Private Sub EnsureCatalog()
             Run(ObjectsTable & CatalogViews())
@@ -99,6 +100,7 @@ Namespace SqlServerStandIn
 
         ''' <summary>CREATE TABLE: identity as INTEGER PRIMARY KEY AUTOINCREMENT, strings compared case-insensitively as SQL Server does.</summary>
         Friend Sub CreateTable(name As String, def As TableDefinition, temp As Boolean)
+            CheckSchema(name)
             If ObjectExists(name) Then Throw New SqlServerError(2714, $"There is already an object named '{name}' in the database.")
             Dim tr As New Translator(Me)
             Dim ident = def.ColumnDefinitions.FirstOrDefault(Function(c) c.IdentityOptions IsNot Nothing)
@@ -305,10 +307,29 @@ Namespace SqlServerStandIn
             Next
         End Sub
 
-        Private Shared Sub CheckCreate(st As TSqlStatement, name As String, exists As Boolean)
+        Private Sub CheckCreate(st As TSqlStatement, name As String, exists As Boolean)
             Dim kind = st.GetType().Name
+            If kind.StartsWith("Create") Then CheckSchema(name)
             If kind.StartsWith("Create") AndAlso Not kind.StartsWith("CreateOrAlter") AndAlso exists Then Throw New SqlServerError(2714, $"There is already an object named '{name}' in the database.")
             If kind.StartsWith("Alter") AndAlso Not exists Then Throw New SqlServerError(208, $"Invalid object name '{name}'.")
+        End Sub
+
+        ''' <summary>CREATE SCHEMA: recorded in the database, as the schema that objects other than dbo's are made in.</summary>
+        Friend Sub CreateSchema(name As String)
+            If name.Equals("dbo", StringComparison.OrdinalIgnoreCase) OrElse SchemaExists(name) Then Throw New SqlServerError(2714, $"There is already an object named '{name}' in the database.")
+            Run("INSERT INTO main.__schemas(name) VALUES (@n)", New Dictionary(Of String, Object) From {{"@n", name}})
+        End Sub
+
+        Private Function SchemaExists(name As String) As Boolean
+            Return Scalar("SELECT 1 FROM main.__schemas WHERE name = @n", New Dictionary(Of String, Object) From {{"@n", name}}) IsNot DBNull.Value
+        End Function
+
+        ''' <summary>An object is made only in dbo or in a schema that CREATE SCHEMA made (2760).</summary>
+        Private Sub CheckSchema(name As String)
+            Dim dot = name.IndexOf("."c)
+            If dot > 0 AndAlso Not name.StartsWith("#") AndAlso Not SchemaExists(name.Substring(0, dot)) Then
+                Throw New SqlServerError(2760, $"The specified schema name ""{name.Substring(0, dot)}"" either does not exist or you do not have permission to use it.")
+            End If
         End Sub
 
         Private Sub Detach(name As String)

@@ -162,8 +162,9 @@ Namespace SqlServerStandIn
                 Case TypeOf st Is SetIdentityInsertStatement
                     Dim s = CType(st, SetIdentityInsertStatement)
                     If s.IsOn Then identityInsert.Add(Translator.ObjName(s.Table)) Else identityInsert.Remove(Translator.ObjName(s.Table))
-                Case st.GetType().Name.StartsWith("Set"), TypeOf st Is AlterDatabaseStatement, TypeOf st Is SecurityStatement, TypeOf st Is CreateSchemaStatement
+                Case st.GetType().Name.StartsWith("Set"), TypeOf st Is AlterDatabaseStatement, TypeOf st Is SecurityStatement
                     Return Flow.Normal
+                Case TypeOf st Is CreateSchemaStatement : CreateSchema(CType(st, CreateSchemaStatement).Name.Value)
                 Case TypeOf st Is BeginTransactionStatement : BeginTransaction()
                 Case TypeOf st Is CommitTransactionStatement : CommitTransaction()
                 Case TypeOf st Is SaveTransactionStatement
