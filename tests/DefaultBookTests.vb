@@ -126,14 +126,15 @@ Public Class DefaultBookTests
     <Fact>
     Public Sub EndUserAccountsAreSavedSearchedAndListed()
         Dim Users As New CLS_EndUserEmployeeDAL()
-        Dim Id = Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "ACME.JDOE", .Password = "s3cret", .Name = "John O'Doe", .City = "Monterrey", .ClientId = 5, .IsActive = True, .DirectoryCode = "ACME"})
+        Dim Id = Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "ACME.JDOE", .Password = "s3cret", .Name = "John O'Doe", .City = "Monterrey", .ClientId = 5, .IsActive = True, .DirectoryCode = "ACME", .PostCode = "06600"})
         Users.Insert(New CLS_EmployeeUserInfo With {.UserName = "ACME.ANA", .Name = "Ana", .City = "Monterrey"})
         Dim Saved = Users.GetContactInfo(Id)
         Assert.Equal({"John O'Doe", "Monterrey", "ACME"}, {Saved.Name, Saved.City, Saved.DirectoryCode})
         Assert.True(Saved.IsActive)
         Saved.Position = "Gerente"
         Assert.Equal(1, Users.Update(Saved))
-        Assert.Equal("Gerente", Users.GetContactInfo(Id, New CLS_Conf_Bloq().GetBookId(CLS_EndUserEmployeeDAL.BookName)).Position)
+        Saved = Users.GetContactInfo(Id, New CLS_Conf_Bloq().GetBookId(CLS_EndUserEmployeeDAL.BookName))
+        Assert.Equal({"Gerente", "06600"}, {Saved.Position, Saved.PostCode})
         Assert.Equal(Id, Users.GetContactInfo("ACME.JDOE").Id)
         Assert.Equal(Id, Users.GetContactInfoByClaveSupplier(5).Id)
         Assert.Equal(Id, Users.FindBy(New CLS_EmployeeUserInfo With {.City = "Monterrey", .Name = "John O'Doe"}).Single().Id)
@@ -211,10 +212,11 @@ Public Class DefaultBookTests
 
     <Fact>
     Public Sub InvertLinesAreFoundByUUIDAndPeriod()
-        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO INVERT (Uuid, cFolioPoliza, nEjerc, CMes) VALUES ('U-7', '5', 2026, 1), ('U-7', '8', 2026, 1), ('U-8', NULL, 2026, 2)", Cnn)
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO INVERT (Uuid, cFolioPoliza, nEjerc, CMes) VALUES ('U-7', '5', 2026, 1), ('U-7', '8', 2026, 1), ('U-8', NULL, 2026, 2), ('U-8', '3', 2026, 2)", Cnn)
         Dim Entries As New CLS_PolizaDAL()
         Assert.Equal("8", Entries.GetPolizaDelUUID("5", "U-7"))
         Assert.Null(Entries.GetPolizaDelUUID("5", "U-0"))
+        Assert.Equal("", Entries.GetPolizaDelUUID("3", "U-8"))
         Assert.Equal(2, CType(Entries.getPolizasInvert("INVERT", 2026, 1), DataTable).Rows.Count)
     End Sub
     Private Function NewDatasetBook(Name As String) As Integer
@@ -297,6 +299,8 @@ Public Class DefaultBookTests
         Assert.Equal(1, Accounts.Update(Saved))
         Assert.Equal("Caja chica", Accounts.GetCuentaInfo(Child).Descripcion)
         Assert.Throws(Of Exception)(Function() Accounts.DeleteCuenta("7000"))
+        SQLDisconectedSchema.ExecuteNonQuery("UPDATE eCuentaContable SET TipoCuenta = 8 WHERE Id = " & Parent, Cnn)
+        Assert.Throws(Of Exception)(Function() Accounts.DeleteCuenta("7000"))
         Assert.Throws(Of Exception)(Function() Accounts.DeleteCuentaCatalogo("7000", False))
         Assert.Equal(1, Accounts.DeleteCuentaCatalogo("7000-01", False))
         Assert.Equal(1, Accounts.DeleteCuenta("7000"))
@@ -337,6 +341,7 @@ Public Class DefaultBookTests
         Grid.Rows.Add("6100", True, False) : Grid.Rows.Add("6200", True, True)
         Dim Accounts As New CLS_CuentaContableDAL()
         Assert.True(Accounts.SaveRelacionCuentaDepto(Grid.Select(), BookId))
+        Accounts.SaveRelacionCuentaDepto(Grid.Select(), BookId)
         Assert.Equal(3, Accounts.GetRelacionCuentaDepto(BookId).Rows.Count)
         Assert.Equal(CObj(3), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM eBookTables WHERE BookID = " & BookId, Cnn))
         Grid.Rows(0)("VENTAS") = False
@@ -400,6 +405,28 @@ Public Class DefaultBookTests
         Assert.Throws(Of Exception)(Function() Clients.FindBy(Nothing))
     End Sub
 
+    <Fact>
+    Public Sub ClientsAreFoundByRFCAndWithoutAccount()
+        Dim Clients As New CLS_ClientDAL()
+        Dim Before = CLS_ClientDAL.cxc_ObtenClientesSinCuenta().Rows.Count
+        Clients.Insert(New CLS_ClientInfo With {.Clave = "CB-1", .RFC = "BRA010101AB1", .CtaDestSAT = "0123", .IsActive = True})
+        Clients.Insert(New CLS_ClientInfo With {.Clave = "CB-2", .RFC = "BRA010101AB2", .ClaveCliente = "U-2", .IsActive = True})
+        Dim Row = Clients.GetClientsByClave("BRA010101AB1").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"CB-1", "0123"}, {Row("CLAVE").ToString, Row("Cxp_CD_CUENTA_destino_SAT").ToString})
+        Assert.Equal(Before + 1, CLS_ClientDAL.cxc_ObtenClientesSinCuenta().Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ClientTreeTakesNewParents()
+        Dim Clients As New CLS_ClientDAL()
+        Dim Id = Clients.Insert(New CLS_ClientInfo With {.Clave = "CT-1", .RFC = "CTR010101AB1", .IsActive = True})
+        Dim Tree As New DataTable
+        Tree.Columns.Add("EmpresaPadreId") : Tree.Columns.Add("ClienteRFC")
+        Tree.Rows.Add(7, "CTR010101AB1")
+        Clients.UpdateClientTree(Tree.Select())
+        Assert.Equal(7, CInt(Clients.GetClient(CLng(Id)).EmpresaPadre))
+    End Sub
+
     ''' <summary>The general configuration and the books the production and statistics reports read: liquidation, statistics configuration and origin.</summary>
     Private Sub ReportBooks()
         SQLDisconectedSchema.ExecuteNonQuery("IF OBJECT_ID('Liquidacion', 'U') IS NULL BEGIN " &
@@ -416,14 +443,15 @@ Public Class DefaultBookTests
     <Fact>
     Public Sub ClientProductionAndStatisticsReportsSumTheLiquidations()
         ReportBooks()
-        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO U104_MT_n_Cliente (CLAVE, NOMBRE_COMERCIAL, EmpresaPadre, CLIENTE_ID) VALUES ('H-1', 'Hotel Uno', 5, 901), ('H-2', 'Hotel Dos', 5, 902); " &
+        Dim Clients As New CLS_ClientDAL()
+        Clients.Insert(New CLS_ClientInfo With {.Clave = "H-1", .NombreComercial = "Hotel Uno", .EmpresaPadre = 5, .IsActive = True})
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO U104_MT_n_Cliente (CLAVE, NOMBRE_COMERCIAL, EmpresaPadre) VALUES ('H-2', 'Hotel Dos', 5); " &
             "INSERT INTO eEmpresa (Empresa_id, Presupuesto) VALUES (5, 1000); INSERT INTO ePath (Path_ENTIDADESADMON, Descripcion) VALUES ('P1', 'Norte'); " &
             "INSERT INTO StatConf (StatCountOrder, DESCRIPTION, BOARD_INNS) VALUES (1, 'AGENCIAS', 7); " &
             "INSERT INTO Origen (Codigo, Clave, BOARD_INNS) VALUES ('AG-1', 'H-1', 7), ('AG-2', 'H-2', 7); " &
             "INSERT INTO Liquidacion (ComercialId, BOARD_INNS, CloseDate, Clave, NombreComercial, RFCType, CountOrder, Importe, RoomTax, Rooms, Pax, Path_ENTIDADESADMON) VALUES " &
             "(7, 7, '20260310', 'H-1', 'Hotel Uno', 2, 1, 100, 100, 1, 2, 'P1'), (7, 7, '20260311', 'H-1', 'Hotel Uno', 2, 1, 50, 50, 1, 1, 'P1'), " &
             "(7, 7, '20260311', 'H-2', 'Hotel Dos', 2, 1, 70, 70, 2, 2, 'P1'), (7, 7, '20260311', 'H-9', 'Sin cliente', 2, 1, 30, 30, 1, 1, 'P1')", Cnn)
-        Dim Clients As New CLS_ClientDAL()
         Dim Tree = Clients.GetClientTreeProduction(7, New Date(2026, 3, 1), New Date(2026, 3, 31))
         Assert.Equal({"H-9:30", "H-1:150", "H-2:70"}, Tree.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE").ToString & ":" & CDec(r("Importe")).ToString("0")))
         Dim Stats = Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "AGENCIAS", "")
@@ -434,11 +462,12 @@ Public Class DefaultBookTests
     <Fact>
     Public Sub ProductsAreSavedFoundAndListed()
         Dim Products As New CLS_ProductDAO()
-        Dim Id = Products.Insert(New eBook.EntityObjects.DefaultBooks.CLS_ProductInfo With {.Code = "P-01", .Name = "Tornillo O'Neil", .Price = 2.5D, .CategoryId = 3, .CurrencyId = 1, .ValidaCtaContable = True, .AfectaExistencia = "1"})
+        Dim Id = Products.Insert(New eBook.EntityObjects.DefaultBooks.CLS_ProductInfo With {.Code = "P-01", .Name = "Tornillo O'Neil", .Price = 2.5D, .CategoryId = 3, .CurrencyId = 1, .ValidaCtaContable = True, .AfectaExistencia = "1", .Descuento = "5%"})
         Products.Insert(New eBook.EntityObjects.DefaultBooks.CLS_ProductInfo With {.Code = "P-02", .Name = "Tuerca", .Price = 1D, .CategoryId = 3})
         Dim Saved = Products.GetEntityObject(CLng(Id))
-        Assert.Equal({"P-01", "Tornillo O'Neil", "1"}, {Saved.Code, Saved.Name, Saved.AfectaExistencia})
+        Assert.Equal({"P-01", "Tornillo O'Neil", "1", "5%"}, {Saved.Code, Saved.Name, Saved.AfectaExistencia, Saved.Descuento})
         Assert.Equal(2.5D, Saved.Price)
+        Assert.True(Saved.ValidaCtaContable)
         Saved.Description = "Acero"
         Assert.Equal(1, Products.Update(Saved))
         Assert.Equal("Acero", Products.GetEntityObject("P-01").Description)
@@ -483,6 +512,25 @@ Public Class DefaultBookTests
         Assert.Contains(Workers.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("DisplayField").ToString = "OGJ800101 - Juan")
         Assert.Throws(Of Exception)(Function() Workers.GetTrabajador(-1))
         Assert.Throws(Of Exception)(Function() Workers.Insert(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub WorkersAreFoundByClave()
+        Dim Workers As New CLS_TrabajadorDAL()
+        Dim Id = Workers.Insert(New CLS_ClientInfo With {.Clave = "TC-1", .RazonSocial = "Rosa", .RFCType = 2, .IsActive = True})
+        Assert.Equal(CObj(Id), Workers.GetClientsByClave("TC-1").Rows.Cast(Of DataRow).Single()("IdTrab"))
+    End Sub
+
+    <Fact>
+    Public Sub WorkerTreeTakesNewParents()
+        Dim Workers As New CLS_TrabajadorDAL()
+        Dim Parent = Workers.Insert(New CLS_ClientInfo With {.Clave = "TT-P", .RFCType = 2, .IsActive = True})
+        Dim Child = Workers.Insert(New CLS_ClientInfo With {.Clave = "TT-1", .RFCType = 2, .IsActive = True})
+        Dim Tree As New DataTable
+        Tree.Columns.Add("Id") : Tree.Columns.Add("ParentId")
+        Tree.Rows.Add(Child, Parent)
+        Workers.UpdateTrabajadorTree(Tree.Select())
+        Assert.Equal(Parent, CInt(Workers.GetTrabajador(Child).EmpresaPadre))
     End Sub
 
     <Fact>

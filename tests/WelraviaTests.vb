@@ -244,9 +244,8 @@ Public Class WelraviaTests
         Assert.Equal("10", Ribbon.FindProgramCodeItem(Ids(2)))
         Assert.Equal("False", Ribbon.FindProgramCodeItem(0))
         Assert.Null(Ribbon.RibbonGetElementById(-1))
-        Assert.False(Ribbon.PageAlreadyExists("Home"))
-        SqlHelper.ExecuteNonQuery("UPDATE F_CFG_RIBBON_ITEM SET ParentId = NULL WHERE ItemType = 1", Wel)
         Assert.True(Ribbon.PageAlreadyExists("Home"))
+        Assert.False(Ribbon.PageAlreadyExists("Tools'"))
     End Sub
 
     <Fact>

@@ -40,7 +40,7 @@ Namespace Welravia.DataLayer
             ' non-empty ProgramCode.
             Query.AppendLine(String.Format("SELECT count(*) FROM " & TABLE_NAME & " Where {0}='{1}'", FieldNames.Descripcion, SqlText(PageName), FieldNames.ProgramCode, SqlText(PageName), FieldNames.ItemType, 0))
             Query.AppendLine(String.Format("And {2}<>'{3}'", FieldNames.Descripcion, SqlText(PageName), FieldNames.ItemType, 0))
-            Query.AppendLine("and ParentId is null")
+            Query.AppendLine("and isnull(ParentId,0)=0")
             Query.AppendLine("and isnull(PROGRAMCODE,'')<>''")
 
             Dim Result As Object = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query.ToString, Me.ConnectionString)

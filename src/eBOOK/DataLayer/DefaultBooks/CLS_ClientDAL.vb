@@ -814,11 +814,11 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 "CLIENTE.DESCRIPCION_DE_CUENTA_CONTABLE, " +
                 "CLIENTE.CLAVE_CLTE_EN_UNL, " +
                 "CLIENTE.CLAVE_PROV_EN_UNL, " +
-                "CLIENTE.CUENTA_DEST_SAT, " +
-                "CLIENTE.BANCO_DEST_NAL_SAT, " +
-                "CLIENTE.BANCO_DEST_EXT_SAT, " +
-                "CLIENTE.NUM_CTA_PAGO, " +
-                "CLIENTE.VALIDA_CTA_CONTA, " +
+                "CLIENTE.Cxp_CD_CUENTA_destino_SAT, " +
+                "CLIENTE.Cxp_BANCO_de_destino_servnac_SAT, " +
+                "CLIENTE.cxp_banco_extranjero_destino_SAT, " +
+                "CLIENTE.Cxp_num_cuenta_pagos_SAT, " +
+                "CLIENTE.ValidaCtaContable, " +
                 "CLIENTE.Grupo, " +
                 "CLIENTE.ValInterna, " +
                 "CLIENTE.CLAVE_EJECUTIVO, " +
@@ -854,8 +854,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 "P.PaisNom AS PAIS_NOM, " +
                 "CLIENTE.DiasCredito, " +
                 "CLIENTE.MarketSegmentId, " +
-                "CLIENTE.RFCType, " +
-                "CLIENTE.Grupo " +
+                "CLIENTE.RFCType " +
                 "FROM( " +
                 "SELECT  Codigo_Postal, " +
                 "       Descripcion_Departamento, " +
@@ -898,9 +897,9 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 "       Status, " +
                 "       ComercialId, " +
                 "       EjecutivoId, " +
+                "       DiasCredito, " +
                 "       MarketSegmentId, " +
-                "       RFCType, " +
-                "       Grupo " +
+                "       RFCType " +
                 "       FROM U104_MT_n_Cliente) AS CLIENTE " +
                 "LEFT JOIN U104_MTE_Estado AS ST ON CLIENTE.IdEstado=st.IdEstado " +
                 "LEFT JOIN U111_MTE_Pais AS P ON CLIENTE.Cxc_Pais_Id=P.PaisId " +

@@ -264,7 +264,7 @@ Namespace eBook.DataLayer.DefaultBooks
             Try
                 Dim HeaderTableName As String = eBOOK.DataLayer.Functions.GetHeaderTableName(IIf(Me.BookId > 0, Me.BookId, CLS_CuentaContableDAL.BookName), [GLOBAL].CONFIG.SystemConnectionString)
                 If CInt(SqlHelper.ExecuteScalar(String.Format("select TipoCuenta from eCuentaContable where CveCtaContable = '{0}'", EscapeSql(CveCtaContable)), [GLOBAL].CONFIG.SystemConnectionString)) = 8 Then
-                    Dim dr As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM [eCuentaContable] WHERE [IdCuentaPadre] = '{0}'", EscapeSql(CveCtaContable)), [GLOBAL].CONFIG.SystemConnectionString)
+                    Dim dr As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM [eCuentaContable] WHERE [IdCuentaPadre] IN (SELECT [Id] FROM [eCuentaContable] WHERE [CveCtaContable] = '{0}')", EscapeSql(CveCtaContable)), [GLOBAL].CONFIG.SystemConnectionString)
                     If dr Is Nothing Or dr.Rows.Count <= 0 Then
                         i = SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM [eCuentaContable] WHERE [CveCtaContable] = '{0}'", EscapeSql(CveCtaContable)), [GLOBAL].CONFIG.SystemConnectionString)
                     Else
@@ -494,7 +494,7 @@ Namespace eBook.DataLayer.DefaultBooks
                         Sentence.AppendLine("DECLARE @Id int")
                         Sentence.AppendLine(String.Format("DECLARE @BookId int = {0}", BookRelacionCuentaDepto))
                         Sentence.AppendLine(String.Format("SET @Id = (SELECT [Id] FROM [{0}] WHERE [CveCtaPadre] = '{2}')", HeaderTableName, BookRelacionCuentaDepto, EscapeSql(dr("CveCtaPadre").ToString.Trim)))
-                        Sentence.AppendLine(String.Format("DELETE FROM eBookTables WHERE BookID = {0} AND ParentTableDetailId = @Id", BookRelacionCuentaDepto))
+                        Sentence.AppendLine(String.Format("DELETE FROM eBookTables WHERE BookID = {0} AND ParentTableDetailId = @Id DELETE [{1}] WHERE [IdHeader] = @Id", BookRelacionCuentaDepto, DetailTableName))
                         Sentence.AppendLine("SELECT @Id")
                         Sentence.AppendLine(vbCrLf & "Commit")
 

@@ -337,7 +337,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("Nombre", .Name, FieldType.Texto))
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("Pass", .Password, FieldType.Texto))
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("Puesto", .Position, FieldType.Texto))
-                    Fields.Add(New Common.DataLayer.CLS_FieldValues("CP", .PostCode, FieldType.Numero))
+                    Fields.Add(New Common.DataLayer.CLS_FieldValues("CP", .PostCode, FieldType.Texto))
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("clavestate", CStr(.StateId), FieldType.Numero))
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("Calle", .Street, FieldType.Texto))
                     Fields.Add(New Common.DataLayer.CLS_FieldValues("Telefono", .Telephone, FieldType.Texto))

@@ -91,7 +91,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
         End Function
 
         Public Function GetPolizaDelUUID(PolizaAIgnorar As String, UUID As String) As String
-            GetPolizaDelUUID = CStr(SqlHelper.ExecuteScalar(String.Format("SELECT TOP 1 cFolioPoliza " &
+            GetPolizaDelUUID = CStr(SqlHelper.ExecuteScalar(String.Format("SELECT TOP 1 ISNULL(cFolioPoliza, '') " &
                                                                             "FROM INVERT WHERE Uuid = '{1}' " &
                                                                             "AND ISNULL(cFolioPoliza, '') <> '{0}'",
                                                                                Funciones.sqlEscape(PolizaAIgnorar), Funciones.sqlEscape(UUID)),

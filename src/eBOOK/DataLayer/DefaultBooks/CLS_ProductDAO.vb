@@ -130,6 +130,8 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     If Not IsDBNull(Row(ModProduct.AfectaExistencia)) Then .AfectaExistencia = CType(Row(ModProduct.AfectaExistencia), String)
                     .ClaveProdServ = Row(ModProduct.ClaveProdServ).ToString.Trim()
                     .ClaveUnidad = Row(ModProduct.ClaveUnidad).ToString.Trim()
+                    .Descuento = Row(ModProduct.Descuento).ToString.Trim()
+                    If Not IsDBNull(Row("valida_cta_contable")) Then .ValidaCtaContable = CType(Row("valida_cta_contable"), Boolean)
                     If Not IsDBNull(Row(ModProduct.CostoFijo)) Then .CostoFijo = CType(Row(ModProduct.CostoFijo), Integer)
                     If Not IsDBNull(Row(ModProduct.CuentaCompaq)) Then .CuentaCompaq = CType(Row(ModProduct.CuentaCompaq), Integer)
                     ' Esrecurrente is converted to Boolean here and written back with FieldType
