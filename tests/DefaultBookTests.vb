@@ -397,6 +397,8 @@ Public Class DefaultBookTests
         Assert.Equal("CL-2", Clients.GetClient("OBR010101AB", Id).Clave)
         Assert.Contains(Clients.GetClients(), Function(c) c.Clave = "CL-2")
         Assert.Equal(2, Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "o'brien"}).Count)
+        Clients.Insert(New CLS_ClientInfo With {.Clave = "CL-3", .RazonSocial = "Ferretería Ñandú SA", .NombreComercial = "Ñandú", .RFC = "FNA010101AB3", .IsActive = True})
+        Assert.Equal("CL-3", Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "ñandú"}).Single().Clave)
         Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
         Assert.Equal(CObj(Id), Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "O'Brien", .CodigoPostal = 64000}, Tx).Single().Id)
         Tx.RollBackTransaction()
