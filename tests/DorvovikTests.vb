@@ -4,9 +4,6 @@ Public Class DorvovikTests
     Private ReadOnly Pass As String = [GLOBAL].CONFIG.PassConnectionString
     Private ReadOnly Minetra As String = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString
 
-    Public Sub New(fixture As ServerFixture)
-    End Sub
-
     <Fact>
     Public Sub FailedLoginsAreCountedPerMachine()
         Assert.True(CLS_LockTable.ExitsTable())
