@@ -57,9 +57,10 @@ Namespace CHK_NET.DataLayer
                     ConnectionDatabaseTemp.ConnectionString = String.Format("Database=""{0}"";Server=""{1}"";Integrated Security=SSPI;", Database, Server)
                 End If
                 Dim Open = False
-                ' The loop exits only through Exit While, after the new database accepts a
-                ' connection; a failed open retries at once, with no delay or attempt limit,
-                ' because Open is never set to True.
+                Dim OpenTimer = Global.System.Diagnostics.Stopwatch.StartNew()
+                ' The loop exits through Exit While, after the new database accepts a
+                ' connection, or by rethrowing once failed opens have gone on longer than the
+                ' probe connection's timeout; Open is never set to True.
                 While Open = False
                     Try
 
@@ -68,6 +69,7 @@ Namespace CHK_NET.DataLayer
                         Exit While
                     Catch ex As Exception
                         ConnectionDatabaseTemp.Close()
+                        If OpenTimer.Elapsed.TotalSeconds >= ConnectionDatabaseTemp.ConnectionTimeout Then Throw
                     Finally
                         If ConnectionDatabaseTemp.State = ConnectionState.Open Then
                             ConnectionDatabaseTemp.Close()
@@ -121,6 +123,7 @@ Namespace CHK_NET.DataLayer
 
                 ConnectionDatabaseTemp.ConnectionString = String.Format("Database=""{0}"";Server=""{1}"";Integrated Security=True;", Database, Server)
                 Dim Open = False
+                Dim OpenTimer = Global.System.Diagnostics.Stopwatch.StartNew()
                 While Open = False
                     Try
 
@@ -129,6 +132,7 @@ Namespace CHK_NET.DataLayer
                         Exit While
                     Catch ex As Exception
                         ConnectionDatabaseTemp.Close()
+                        If OpenTimer.Elapsed.TotalSeconds >= ConnectionDatabaseTemp.ConnectionTimeout Then Throw
                     Finally
                         If ConnectionDatabaseTemp.State = ConnectionState.Open Then
                             ConnectionDatabaseTemp.Close()
@@ -356,7 +360,7 @@ Namespace CHK_NET.DataLayer
                 ' becomes '1''2'.
                 stbQuery.AppendFormat("Set Version = '{0}' ", Replace(Version, "'", "''"))
                 ' ProjectId is an Integer, so it is formatted without quotes or escaping.
-                stbQuery.AppendFormat("where Id = {0}", ProjectId)
+                stbQuery.AppendFormat("where Id = {0}; Select @@ROWCOUNT", ProjectId)
                 Dim Id = SqlHelper.ExecuteScalar(stbQuery.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
                 Return CInt(Id)
             Catch ex As Exception
