@@ -15,13 +15,16 @@ Public Class CLS_BaseDataObject
         cnn.Open()
 
         Dim cmd As New SqlCommand(CommandText, cnn)
+        Dim result As Integer
+        Try
         ' Non-query and scalar calls allow 120 seconds, while ExecuteDatatable allows 480.
         cmd.CommandTimeout = 120
         If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
 
-        ' If the command throws, the close and dispose calls below are skipped.
-        Dim result As Integer = cmd.ExecuteNonQuery()
+        ' If the command throws, the Finally block below still closes and disposes.
+        result = cmd.ExecuteNonQuery()
 
+        Finally
         cnn.Close()
         If cnn IsNot Nothing Then
             cnn.Dispose()
@@ -29,6 +32,7 @@ Public Class CLS_BaseDataObject
         If cmd IsNot Nothing Then
             cmd.Dispose()
         End If
+        End Try
         Return result
     End Function
     Public Function ExecuteScalar(ByVal CommandText As String, ByVal ParamNames As String(), ByVal ParamValues As Object()) As Object
@@ -36,11 +40,14 @@ Public Class CLS_BaseDataObject
         cnn.Open()
 
         Dim cmd As New SqlCommand(CommandText, cnn)
+        Dim result As Object = Nothing
+        Try
         cmd.CommandTimeout = 120
         If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
 
-        Dim result As Object = cmd.ExecuteScalar()
+        result = cmd.ExecuteScalar()
 
+        Finally
         cnn.Close()
         If cnn IsNot Nothing Then
             cnn.Dispose()
@@ -48,6 +55,7 @@ Public Class CLS_BaseDataObject
         If cmd IsNot Nothing Then
             cmd.Dispose()
         End If
+        End Try
         Return result
     End Function
     Public Function ExecuteDatatable(ByVal CommandText As String, ByVal ParamNames As String(), ByVal ParamValues As Object()) As DataTable
@@ -58,8 +66,10 @@ Public Class CLS_BaseDataObject
         cmd.CommandTimeout = 480
         If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
         Dim dpt As New SqlDataAdapter(cmd)
+        Try
         ' Fill returns an empty table, not Nothing, when the query yields no rows.
         dpt.Fill(dtb)
+        Finally
         cnn.Close()
         If cnn IsNot Nothing Then
             cnn.Dispose()
@@ -70,6 +80,7 @@ Public Class CLS_BaseDataObject
         If dpt IsNot Nothing Then
             dpt.Dispose()
         End If
+        End Try
         Return dtb
     End Function
 

@@ -25,6 +25,12 @@ Public Class CommonTests
         Assert.Equal(GetType(Decimal), Table.Columns("Price").DataType)
         ' Names and values of different lengths: the command runs without parameters.
         Assert.Throws(Of SqlException)(Function() Data.ExecuteScalar("SELECT @Name", {"@Name", "@Other"}, {"pen"}))
+        ' A failed command gives its connection back: with a pool of one, the next call still opens.
+        Data.ConnectionString = Cnn & ";Max Pool Size=1;Connect Timeout=2"
+        Assert.Throws(Of SqlException)(Function() Data.ExecuteNonQuery("DELETE FROM NoSuchTable", Nothing, Nothing))
+        Assert.Throws(Of SqlException)(Function() Data.ExecuteScalar("SELECT Id FROM NoSuchTable", Nothing, Nothing))
+        Assert.Throws(Of SqlException)(Function() Data.ExecuteDatatable("SELECT Id FROM NoSuchTable", Nothing, Nothing))
+        Assert.Equal(CObj(3), Data.ExecuteScalar("SELECT COUNT(*) FROM Items", Nothing, Nothing))
     End Sub
 
     <Fact>
