@@ -209,7 +209,7 @@ Namespace CRM.DataLayer
                             If Not String.IsNullOrEmpty(wClause.ToString.Trim) Then
                                 wClause.Append(ag.ec(1335842519))
                             End If
-                            wClause.Append(String.Format(ag.ec(1335842507), ag.ec(1335820903), .RelationType))
+                            wClause.Append(String.Format(ag.ec(1335842507), ag.ec(1335820903), CInt(.RelationType)))
                         End If
 
                     End With
