@@ -79,7 +79,7 @@ Public Class DBF
             ' read.
             ProgressMaximum = ExecuteScalar(Connection, sQry) : ProgressValue = 0
             Using cmd As New OleDbCommand(Query, Connection)
-                Dim rdr As OleDbDataReader = cmd.ExecuteReader
+                Using rdr As OleDbDataReader = cmd.ExecuteReader
                 mSchemaTable = rdr.GetSchemaTable
                 If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
                     mTable = New DataTable()
@@ -106,6 +106,7 @@ Public Class DBF
                     Loop
                 End If
                 rdr.Close()
+                End Using
             End Using
         Catch ex As Exception
             Dim sMsg As String = String.Format(ag.ec(1335827939), ex.Message)
@@ -167,8 +168,9 @@ Public Class DBF
     Public Shared Function GetSchemaTable(ByVal Connection As OleDbConnection, ByVal Query As String) As DataTable
         Dim mMAXTable As DataTable = Nothing : Try
             Using cmd As New OleDbCommand(Query, Connection)
-                Dim rdr As OleDbDataReader = cmd.ExecuteReader
-                mMAXTable = rdr.GetSchemaTable
+                Using rdr As OleDbDataReader = cmd.ExecuteReader
+                    mMAXTable = rdr.GetSchemaTable
+                End Using
             End Using
         Catch ex As Exception
             Dim sMsg As String = String.Format(ag.ec(1335827601), ex.Message)
