@@ -145,7 +145,7 @@ Public Class MSAccess
                 ProgressMaximum = ExecuteScalar(Connection, sQry) : ProgressValue = 0
             Catch : End Try
             Using cmd As New OleDbCommand(Query, Connection)
-                Dim rdr As OleDbDataReader = cmd.ExecuteReader
+                Using rdr As OleDbDataReader = cmd.ExecuteReader
                 mSchemaTable = rdr.GetSchemaTable
                 If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
                     mTable = New DataTable()
@@ -167,6 +167,7 @@ Public Class MSAccess
                     Loop
                 End If
                 rdr.Close()
+                End Using
             End Using
         Catch ex As Exception
             Dim sMsg As String = String.Format(ag.ec(1335828057), ex.Message)
