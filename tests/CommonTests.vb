@@ -99,5 +99,9 @@ Public Class CommonTests
         Assert.Equal({3, 3, 4}, {Value, Maximum, Table.Columns.Count})
         Assert.Equal(GetType(Integer), LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Id FROM Items", Cnn).Columns("Id").DataType)
         Assert.Throws(Of Exception)(Function() LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("", Cnn))
+        Dim Pool = Cnn & ";Max Pool Size=1;Connect Timeout=2"
+        Assert.Throws(Of SqlException)(Function() LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Id FROM NoSuchTable", Pool))
+        Table = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Name FROM Items ORDER BY Name", Pool, Value, Maximum)
+        Assert.Equal({"ink", "pad", "pen"}, Table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
     End Sub
 End Class

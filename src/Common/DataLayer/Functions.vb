@@ -66,12 +66,16 @@ Public Module Functions
             If SQLStatement IsNot Nothing AndAlso SQLStatement.Trim() <> String.Empty AndAlso
              ConnectionString IsNot Nothing AndAlso ConnectionString.Trim <> String.Empty Then
 
-                Dim objConn As New SqlConnection(ConnectionString)
+                Using objConn As New SqlConnection(ConnectionString)
 
                 objConn.Open()
 
                 Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SQLStatement.Trim, InStr(SQLStatement.Trim.ToUpper(), "FROM")), objConn)
-                ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                Try
+                    ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                Catch exCount As SqlException
+                    ProgressMaximum = 0
+                End Try
                 ProgressValue = 0
 
                 objCommand = New SqlCommand(SQLStatement, objConn)
@@ -116,6 +120,7 @@ Public Module Functions
                 objConn.Dispose()
 
                 objTable = objTableTemp
+                End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
             End If
@@ -137,7 +142,7 @@ Public Module Functions
             If SQLStatement IsNot Nothing AndAlso SQLStatement.Trim() <> String.Empty AndAlso
              ConnectionString IsNot Nothing AndAlso ConnectionString.Trim <> String.Empty Then
                 Dim objTableTemp As DataTable
-                Dim objConn As New SqlConnection(ConnectionString)
+                Using objConn As New SqlConnection(ConnectionString)
 
                 objConn.Open()
 
@@ -175,6 +180,7 @@ Public Module Functions
                 objConn.Dispose()
 
                 objTable = objTableTemp
+                End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
             End If
