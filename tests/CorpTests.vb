@@ -49,6 +49,7 @@ Public Class CorpTests
     Public Sub CorporateProjectsAreReadByIdAndKey()
         Dim Id = CInt(SqlHelper.ExecuteScalar("INSERT INTO PROYECTOS (PROYECTO) VALUES ('P''X'); SELECT SCOPE_IDENTITY()", Minetra))
         Assert.Null(CLS_Projects_DAL.GetProjects())
+        Assert.Contains(CLS_Projects_DAL.GetProjects(Minetra).Rows.Cast(Of DataRow), Function(r) CInt(r("Proyecto_id")) = Id)
         Assert.Null(CLS_Projects_DAL.GetProjectByClave("P'X"))
         Assert.Equal(CObj("P'X"), CLS_Projects_DAL.GetProject(Id).Rows(0)("PROYECTO"))
         Assert.Equal(CObj("P'X"), CLS_Projects_DAL.GetProject(Id, Minetra).Rows(0)("PROYECTO"))

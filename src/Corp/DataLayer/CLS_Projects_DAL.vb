@@ -8,7 +8,9 @@ Namespace Corp.DataLayer
 			Try
 				Dim SqlQuery = "SELECT *	FROM PROYECTOS"
 				Dim dt As New DataTable
-				If [GLOBAL].ConnectionExistsDbMinetra <> CLS_ENUMERATORS.eBoolean.FALSE Then
+				If Not String.IsNullOrWhiteSpace(connectionString) Then
+					dt = DataAccess.SqlHelper.ExecuteDatatable(SqlQuery, connectionString)
+				ElseIf [GLOBAL].ConnectionExistsDbMinetra <> CLS_ENUMERATORS.eBoolean.FALSE Then
 					dt = DataAccess.SqlHelper.ExecuteDatatable(SqlQuery, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
 				End If
 				If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
