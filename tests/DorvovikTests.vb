@@ -75,6 +75,10 @@ Public Class DorvovikTests
         Permission.Description = "Open books"
         Assert.Equal(1, Permissions.Update(Permission))
         Assert.Equal("Open books", Permissions.GetEntityObject(Id).Description)
+        Assert.Equal("O'Brien's", Permissions.GetEntityObject(Permissions.Insert(New CLS_PermissionInfo With {.SystemId = 3, .Index = 2, .Description = "O'Brien's"})).Description)
+        Permission.Description = "Open O'Brien's books"
+        Permissions.Update(Permission)
+        Assert.Equal("Open O'Brien's books", Permissions.GetEntityObject(Id).Description)
         Assert.Null(Permissions.GetEntityObject(-1))
         Assert.Throws(Of Exception)(Function() Permissions.Insert(Nothing))
     End Sub

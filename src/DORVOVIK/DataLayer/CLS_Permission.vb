@@ -102,7 +102,7 @@ Public Class CLS_Permission
 
                 sql.Append(String.Format(DORVOVIK.VALUES.FORMAT_INSERT_PERMISSION,
                                          PermissionInfo.Index,
-                                         PermissionInfo.Description,
+                                         Replace(PermissionInfo.Description, "'", "''"),
                                          PermissionInfo.SystemId))
                 ' Retonra el script.
                 Return sql.ToString
@@ -125,7 +125,7 @@ Public Class CLS_Permission
                 sql.Append(String.Format(DORVOVIK.SQL.X_SENTENCE_FOR_UPDATE,
                                          DORVOVIK.SCRIPTS.F_Index, PermissionInfo.Index))
                 sql.Append(String.Format(DORVOVIK.SQL.Y_SENTENCE_FOR_UPDATE,
-                                         DORVOVIK.SCRIPTS.F_Description, PermissionInfo.Description))
+                                         DORVOVIK.SCRIPTS.F_Description, Replace(PermissionInfo.Description, "'", "''")))
                 sql.Append(String.Format(DORVOVIK.SQL.Y_SENTENCE_FOR_UPDATE,
                                          DORVOVIK.SCRIPTS.F_SystemId, PermissionInfo.SystemId))
                 sql.Append(String.Format(DORVOVIK.SQL.Z_SENTENCE_FOR_UPDATE,
