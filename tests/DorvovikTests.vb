@@ -104,6 +104,8 @@ Public Class DorvovikTests
         Permits.SaveProjectPermitions("JPR", New Hashtable From {{2, True}})
         Dim Read = Permits.GetProjectPermitions("JPR")
         Assert.Equal({True, True}, {CBool(Read(1)), CBool(Read(2))})
+        Permits.SaveProjectPermitions("O'B", New Hashtable From {{3, True}})
+        Assert.True(CBool(Permits.GetProjectPermitions("O'B")(3)))
         Assert.Equal({("1", True, 99), ("2", True, 99)}, Permits.GetProjectPermitionsDbMinetra("JPR").OrderBy(Function(p) p.PermisionIndex).ToArray())
         Assert.Empty(Permits.GetProjectPermissions("JPR"))
         [GLOBAL].ConnectionExistsDbMinetra = LORVAVEX.CLS_ENUMERATORS.eBoolean.TRUE

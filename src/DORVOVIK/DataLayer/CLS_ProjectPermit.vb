@@ -29,7 +29,7 @@ Public Class CLS_ProjectPermit
     Private Function GetProjectPermitionsDBOBSOLETO(ByVal iniciales As String) As Hashtable
         Dim permissions As New Hashtable
         Dim dt As DataTable = SqlHelper.ExecuteDatatable(
-            String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, iniciales), Me.ConnectionString)
+            String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, Replace(iniciales, "'", "''")), Me.ConnectionString)
         ' Verificacion
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
             For Each row As DataRow In dt.Rows
@@ -47,7 +47,7 @@ Public Class CLS_ProjectPermit
     Public Function GetProjectPermitionsDbMinetra(ByVal Iniciales As String) As List(Of (PermisionIndex As String, Permit As Boolean, SystemMinetra As Integer))
         Dim permissions As New List(Of (String, Boolean, Integer))
         Dim dt As DataTable = SqlHelper.ExecuteDatatable(
-            String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, Iniciales), Me.ConnectionString)
+            String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, Replace(Iniciales, "'", "''")), Me.ConnectionString)
 
         ' Verificacion
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -70,7 +70,7 @@ Public Class CLS_ProjectPermit
                 Not String.IsNullOrWhiteSpace(iniciales) Then
 
                 Dim dt As DataTable = SqlHelper.ExecuteDatatable(
-                    String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, iniciales), Me.ConnectionString)
+                    String.Format(CORP.SQL.SELECT_PROJECT_PERMISSIONS, Replace(iniciales, "'", "''")), Me.ConnectionString)
 
                 ' Verificacion
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -93,12 +93,12 @@ Public Class CLS_ProjectPermit
                                           ByVal ProjectPermitions As Hashtable) As Boolean
         Dim sql As New StringBuilder
         For Each item As Integer In ProjectPermitions.Keys
-            sql.AppendLine(String.Format(DORVOVIK.SQL.X_DELETE_PROJECT_PERMISSA, Iniciales, item))
+            sql.AppendLine(String.Format(DORVOVIK.SQL.X_DELETE_PROJECT_PERMISSA, Replace(Iniciales, "'", "''"), item))
             sql.AppendLine(String.Format(DORVOVIK.SQL.Y_INSERT_PROJECT_PERMISA,
-                                         IIf(CBool(ProjectPermitions(item)), 1, 0), Iniciales, item))
+                                         IIf(CBool(ProjectPermitions(item)), 1, 0), Replace(Iniciales, "'", "''"), item))
             sql.AppendLine(String.Format(DORVOVIK.SQL.Z_COMMIT_PROJECT_PERMISA))
             sql.AppendLine(String.Format(DORVOVIK.SQL.A_BEGIN_UPDATE_PROJECT_PERMISA,
-                                         Iniciales, item, IIf(CBool(ProjectPermitions(item)), 1, 0)))
+                                         Replace(Iniciales, "'", "''"), item, IIf(CBool(ProjectPermitions(item)), 1, 0)))
         Next
         SqlHelper.ExecuteNonQuery(sql.ToString, Me.ConnectionString)
         Return True
