@@ -28,7 +28,7 @@ Public Class CLS_ProjectPermitGroup
         Dim dt As DataTable = SqlHelper.ExecuteDatatable(
             String.Format(
                 DORVOVIK.SQL.SELECT_PROJECT_PERMISSIONS_BY_GROUP,
-                GroupCode),
+                Replace(GroupCode, "'", "''")),
             Me.ConnectionString)
 
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
@@ -55,7 +55,7 @@ Public Class CLS_ProjectPermitGroup
         Try
 
         Dim oDataRow As DataRow
-        Dim oDataTable = SqlHelper.ExecuteDatatable(String.Format(DORVOVIK.SQL.SELECT_PERMISSIONS_BY_PROJECTKEY, ProjectKey), ConnectionString)
+        Dim oDataTable = SqlHelper.ExecuteDatatable(String.Format(DORVOVIK.SQL.SELECT_PERMISSIONS_BY_PROJECTKEY, Replace(ProjectKey, "'", "''")), ConnectionString)
 
         If oDataTable IsNot Nothing AndAlso oDataTable.Rows.Count > 0 Then
             For Each oDataRow In oDataTable.Rows
