@@ -192,6 +192,7 @@ Public Class DorvovikTests
         Assert.Equal("jd@example.com", Users.GetEntityObject("jdoe").Email)
         Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id))
         Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Login = "jdoe", .Password = "pw"}).Single().Id))
+        Assert.Contains(Users.FindBy(New CLS_UserInfo), Function(u) u.Id = Id)
         Assert.Contains(Users.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) "jdoe".Equals(r("USUARIO")))
         Assert.Null(Users.GetEntityObject(-1))
     End Sub

@@ -262,7 +262,7 @@ Namespace DORVOVIK.DataLayer
 
                     End With
 
-                    Dim Dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM USUARIOS WHERE {0}", Where.ToString), _ConnectionString)
+                    Dim Dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM USUARIOS WHERE {0}", If(Where.ToString.Trim <> String.Empty, Where.ToString, "1=1")), _ConnectionString)
 
                     If Dt IsNot Nothing AndAlso Dt.Rows.Count > 0 Then
                         Dim Users As New List(Of CLS_UserInfo)
