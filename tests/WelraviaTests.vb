@@ -24,7 +24,7 @@ Public Class WelraviaTests
         Assert.Equal(New Byte() {9, 8}, Config.GetLogoFileData())
         Info.ClientName = "Acme Ltd"
         Info.SmtpSSL = False
-        Config.Update(Info)
+        Assert.Equal(1, Config.Update(Info))
         Info = Config.GetConfig("ana")
         Assert.Equal("Acme Ltd", Info.ClientName)
         Assert.False(Info.SmtpSSL)
@@ -44,7 +44,7 @@ Public Class WelraviaTests
         Assert.Equal(1, Config.GetOptionType())
         Config.UpdateOptionTypeId()
         Assert.Equal(2, Config.GetOptionType())
-        Config.UpdateTrainingProject(42)
+        Assert.True(Config.UpdateTrainingProject(42))
         Assert.Equal(CObj(42), Scalar("SELECT LastProductionProjectId FROM CONFIG99 WHERE IsTraining = 1"))
     End Sub
 

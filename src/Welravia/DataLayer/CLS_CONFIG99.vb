@@ -409,17 +409,19 @@ Namespace Welravia.DataLayer
                     .Parameters(ApiKeyColumn).Value = If(Not String.IsNullOrWhiteSpace(ConfigurationInfo.ApiKey), CLS_Encryption.AES256_Encrypt(ConfigurationInfo.ApiKey), String.Empty)
                     .Parameters(SenderColumn).Value = ConfigurationInfo.Sender
 
-                    .ExecuteNonQuery()
+                    Result = .ExecuteNonQuery()
                 End With
             Catch ex As Exception
-                Throw (New Exception(String.Format("Error al crear el registro de configuracion de usuario . ", ex.Message)))
+                Throw (New Exception(String.Format("Error al crear el registro de configuracion de usuario . {0}", ex.Message), ex))
             Finally
                 ' Cleanup runs only for a connection opened in this method; a shared transactional
                 ' connection must stay open for the rest of its transaction.
                 If Not withintransaction Then
-                    Connection.Close()
-                    sqlComm.Dispose()
-                    Connection.Dispose()
+                    If (sqlComm IsNot Nothing) Then sqlComm.Dispose()
+                    If (Connection IsNot Nothing) Then
+                        Connection.Close()
+                        Connection.Dispose()
+                    End If
                 End If
             End Try
 
@@ -567,17 +569,19 @@ Namespace Welravia.DataLayer
                     .Parameters(ApiKeyColumn).Value = If(Not String.IsNullOrWhiteSpace(ConfigurationInfo.ApiKey), CLS_Encryption.AES256_Encrypt(ConfigurationInfo.ApiKey), String.Empty)
                     .Parameters(SenderColumn).Value = ConfigurationInfo.Sender
 
-                    .ExecuteNonQuery()
+                    Result = .ExecuteNonQuery()
                 End With
             Catch ex As Exception
-                Throw (New Exception(String.Format("Error al actualizar el registro de configuracion de usuario. ", ex.Message)))
+                Throw (New Exception(String.Format("Error al actualizar el registro de configuracion de usuario. {0}", ex.Message), ex))
             Finally
                 ' Only a connection opened here is closed; a shared one stays open for its
                 ' transaction.
                 If Not withintransaction Then
-                    Connection.Close()
-                    sqlComm.Dispose()
-                    Connection.Dispose()
+                    If (sqlComm IsNot Nothing) Then sqlComm.Dispose()
+                    If (Connection IsNot Nothing) Then
+                        Connection.Close()
+                        Connection.Dispose()
+                    End If
                 End If
             End Try
 
@@ -636,6 +640,7 @@ Namespace Welravia.DataLayer
             ' an optional sign.
             Dim strQuery As String = String.Format("UPDATE " & TableName & " SET " & IsTrainingColumn & "=1," & LastProductionProjectIdColumn & "={0}", LastProductionProjectId)
             SqlHelper.ExecuteNonQuery(strQuery, ConnectionString)
+            Return True
         End Function
 
         Public Function GetOptionType() As Integer
