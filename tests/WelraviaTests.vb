@@ -57,7 +57,7 @@ Public Class WelraviaTests
         Dim Info = Product.GetEntityObject()
         Assert.Equal("1.0", Info.WelraviaVersion)
         Info.WelraviaVersion = "2.0"
-        Product.Update(Info)
+        Assert.Equal(1, Product.Update(Info))
         Assert.Equal("2.0", Product.GetEntityObject().WelraviaVersion)
     End Sub
 

@@ -76,7 +76,7 @@ Namespace Welravia.DataLayer
                     ' With no column list, this single value has to line up with the table's only
                     ' writable column. Adding a column to the table breaks this statement.
                     Query.Append(String.Format("VALUES('{0}')", LORVAVEX.PROCNASA.Funciones.sqlEscape(Params.WelraviaVersion)))
-                    Query.Append(String.Empty)
+                    Query.Append("; SELECT @@ROWCOUNT")
 
                     Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query.ToString, Me.ConnectionString)
 
@@ -100,6 +100,7 @@ Namespace Welravia.DataLayer
                     ' from the table carries the default Id and matches no row unless one has that
                     ' Id.
                     Query.Append(String.Format(" WHERE {0}={1}", FieldNames.Id, Params.Id))
+                    Query.Append("; SELECT @@ROWCOUNT")
                     Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query.ToString, Me.ConnectionString)
                 Else
                     Throw New Exception("Invalid Parameter: ProductInfo")
