@@ -315,5 +315,14 @@ Public Class WelraviaTests
         Assert.Equal(At, Loaded.Event_Date)
         Assert.Equal(At, CLS_TASKLIST_LOG.findBy(New CLS_TASKLIST_LOG() With {.TaskList_id = 7}).Single().Event_Date)
         Assert.Null(CLS_TASKLIST_LOG.findBy(New CLS_TASKLIST_LOG() With {.TaskList_id = 8}))
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Try
+            Dim Later = New Date(2026, 3, 14, 5, 6, 7, 250)
+            Assert.NotEqual(-1, New CLS_TASKLIST_LOG() With {.TaskList_id = 9, .Event_Date = Later}.Insert())
+            Assert.Equal(Later, New CLS_TASKLIST_LOG(9, Later).Event_Date)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
     End Sub
 End Class

@@ -125,7 +125,7 @@ Namespace Welravia.DataLayer
 
 				Insert = ExecuteScalar("INSERT INTO TRAMITES_TRD.TL_TASKLIST_LOG " &
 				 "(TaskList_id,TaskList_Name,Item_Id,Item_Desc,Item_Order,Event_Type,Event_Date,Event_Desc,Event_Result,Event_User) " &
-									  "VALUES (" & CStr(m_TaskList_id) & ",'" & sqlEscape(m_TaskList_Name) & "'," & CStr(m_Item_Id) & ",'" & sqlEscape(m_Item_Desc) & "'," & CStr(m_Item_Order) & "," & CStr(Me.m_Event_Type) & ",'" & CStr(m_Event_Date) & "','" & sqlEscape(m_Event_Desc) & "'," & CStr(m_Event_Result) & ",'" & sqlEscape(m_Event_User) & "')", CONFIG.WelraviaConnectionString)
+									  "VALUES (" & CStr(m_TaskList_id) & ",'" & sqlEscape(m_TaskList_Name) & "'," & CStr(m_Item_Id) & ",'" & sqlEscape(m_Item_Desc) & "'," & CStr(m_Item_Order) & "," & CStr(Me.m_Event_Type) & ",'" & sqlDate(m_Event_Date) & "','" & sqlEscape(m_Event_Desc) & "'," & CStr(m_Event_Result) & ",'" & sqlEscape(m_Event_User) & "')", CONFIG.WelraviaConnectionString)
 
 			Catch e As Exception
 				Console.WriteLine("Insert: {0}:{1}", e.TargetSite.Name, e.Message)
@@ -133,13 +133,13 @@ Namespace Welravia.DataLayer
 			End Try
 		End Function
 		''' <summary>
-		''' The event is matched on its list and on the date text that CStr produces. Only the first
+		''' The event is matched on its list and on the date text that sqlDate produces. Only the first
 		''' matching row is read.
 		''' </summary>
 		Private Sub Load(TaskList_Id As Integer, Event_Date As Date)
 			Try
 				Dim dt As DataTable = ExecuteDatatable("SELECT * FROM TRAMITES_TRD.TL_TASKLIST_LOG " &
-					 "WHERE TaskList_Id=" & CStr(TaskList_Id) & " AND Event_Date='" & CStr(Event_Date) & "'", CONFIG.WelraviaConnectionString)
+					 "WHERE TaskList_Id=" & CStr(TaskList_Id) & " AND Event_Date='" & sqlDate(Event_Date) & "'", CONFIG.WelraviaConnectionString)
 
 				' When no row matches, every field keeps the value it already had, so the caller
 				' cannot tell a miss from a hit by the fields alone.
@@ -174,6 +174,9 @@ Namespace Welravia.DataLayer
 				Console.WriteLine("Load: {0}:{1}", e.TargetSite.Name, e.Message)
 			End Try
 		End Sub
+		Private Shared Function sqlDate(d As Date) As String
+			Return d.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
+		End Function
 		Public Shared Function findBy(TaskListLog As CLS_TASKLIST_LOG) As CLS_TASKLIST_LOG()
 			Dim listaTaskLog As CLS_TASKLIST_LOG() = Nothing
 
@@ -188,9 +191,9 @@ Namespace Welravia.DataLayer
 					' these checks.
 					If TaskListLog.Event_Date <> defaultTaskList_Log.Event_Date Then
 						If sql.Trim = String.Empty Then
-							sql &= "Event_Date='" & CStr(TaskListLog.Event_Date) & "'"
+							sql &= "Event_Date='" & sqlDate(TaskListLog.Event_Date) & "'"
 						Else
-							sql &= " AND Event_Date='" & CStr(TaskListLog.Event_Date) & "'"
+							sql &= " AND Event_Date='" & sqlDate(TaskListLog.Event_Date) & "'"
 						End If
 					End If
 					' The string fields are trimmed and upper-cased only for this comparison; the
@@ -308,10 +311,11 @@ Namespace Welravia.DataLayer
 				End If
 			Catch e As Exception
 				Console.WriteLine("FindBy: {0}:{1}", e.TargetSite.Name, e.Message)
+				Throw
 			End Try
 
-			' Returns Nothing when the argument is Nothing, when no row matches, or when an
-			' exception was caught; it is never an empty array.
+			' Returns Nothing when the argument is Nothing or when no row matches; an exception
+			' is rethrown after being logged. It is never an empty array.
 			Return listaTaskLog
 		End Function
 #End Region
