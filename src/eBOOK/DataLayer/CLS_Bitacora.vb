@@ -162,9 +162,8 @@ Namespace eBOOK.DataLayer
             Try
                 Dim sb As New Text.StringBuilder
 
-                ' LogDate goes through String.Format's default date formatting here, unlike the
-                ' fixed pattern in GetInsertScript.
-                sb.Append(String.Format(ag.ec(1335771606), ag.ec(1335869073), Bitacora.LogDate))
+                ' LogDate is written with the same fixed format pattern as in GetInsertScript.
+                sb.Append(String.Format(ag.ec(1335771606), ag.ec(1335869073), Format(Bitacora.LogDate, ag.ec(1335838185))))
                 sb.Append(String.Format(ag.ec(1335771182), ag.ec(1335869172), Funciones.sqlEscape(Bitacora.Message)))
                 sb.Append(String.Format(ag.ec(1335771182), ag.ec(1335869059), Bitacora.LogType))
                 sb.Append(String.Format(ag.ec(1335771182), ag.ec(1335830906), Bitacora.UserId))
