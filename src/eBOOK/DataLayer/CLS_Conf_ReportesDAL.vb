@@ -103,6 +103,7 @@ Public Class CLS_Conf_ReportesDAL
             sqlcnx.Open()
             sqlts = sqlcnx.BeginTransaction(IsolationLevel.ReadCommitted)
         End If
+        count = -1
         Try
             Using cmdDef As New SqlClient.SqlCommand(sbSPDefinition.ToString, sqlcnx, sqlts)
                 cmdDef.ExecuteNonQuery()
