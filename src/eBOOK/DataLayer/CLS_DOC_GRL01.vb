@@ -707,7 +707,7 @@ Public Class CLS_DOC_GRL01
             ",FunctionInParameters='" & ModFunciones.sqlEscape(FunctionInParameters) & "'" & _
             ",FunctionOutParameters='" & ModFunciones.sqlEscape(FunctionOutParameters) & "'" & _
             " WHERE Plantilla=" & TemplateId & " AND Tipo_Sec='" & ModFunciones.sqlEscape(SectionType) & "' AND Nom_Col='" & ModFunciones.sqlEscape(FieldName) & "'" & _
-            " AND (byCheckaModule='0' OR byCheckaModule='' OR byCheckaModule IS Null)" & ";SELECT @@ROWCOUNT;" & vbCrLf & _
+            IIf(byCheckaModule, " AND (ActualizaChecka IS Null OR UPPER(LTRIM(RTRIM(ActualizaChecka)))<>'TRUE')", "") & ";SELECT @@ROWCOUNT;" & vbCrLf & _
             "UPDATE DATO_GRL_01 SET Dato_Gen='" & ModFunciones.sqlEscape(Dato_Gen) & "'" & _
             ",Longitud='" & Longitud & "'" & _
             ",O_Dato='" & O_Dato & "'" & _
@@ -733,7 +733,7 @@ Public Class CLS_DOC_GRL01
             " WHERE Nombre='" & ModFunciones.sqlEscape(m_Nombre) & "'" & _
             " AND Tipo_Sec='" & m_Tipo_Sec & "'" & _
             " AND Plantilla<>" & TemplateId & " AND Tipo_Sec='" & ModFunciones.sqlEscape(SectionType) & "' AND Nom_Col='" & ModFunciones.sqlEscape(FieldName) & "'" & _
-            " AND (byCheckaModule='0' OR byCheckaModule='' OR byCheckaModule IS Null)" & ";" & vbCrLf
+            IIf(byCheckaModule, " AND (ActualizaChecka IS Null OR UPPER(LTRIM(RTRIM(ActualizaChecka)))<>'TRUE')", "") & ";" & vbCrLf
 
         Catch ex As Exception
             Dim MsgError As String = String.Format("LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01.GetUpdateScript():{0}", ex.Message)
