@@ -11,7 +11,7 @@ Public Class CLS_EXCEL_SUPPORT_DATA
     ''' </summary>
     Public Shared Function sqlEscape(ByVal s As String) As String
         Dim curIndex As Integer = 0
-        If (IsDBNull(s)) Then
+        If (s Is Nothing OrElse IsDBNull(s)) Then
             Return String.Empty
         End If
         Dim cs As String = s
@@ -87,7 +87,7 @@ Public Class CLS_EXCEL_SUPPORT_DATA
         End If
 
         Try
-            Dim conexi As OleDbConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" + Trim(path) + ";Extended Properties = ""xBase 4""")
+            Using conexi As OleDbConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" + Trim(path) + ";Extended Properties = ""xBase 4""")
             ' A closing bracket would end the bracketed table name early, so such names are
             ' rejected before the query is built.
             If Trim(TablaDBF).IndexOf("]"c) >= 0 Then
@@ -101,6 +101,7 @@ Public Class CLS_EXCEL_SUPPORT_DATA
             If Not table Is Nothing Then
                 table.TableName = Trim(TablaDBF)
             End If
+            End Using
 
         Catch ex As Exception
             ' Errors return Nothing instead of throwing, so callers must check for Nothing.
@@ -121,8 +122,9 @@ Public Class CLS_EXCEL_SUPPORT_DATA
         OLEDB_getQueryTable = Nothing
 
         Try
-            Dim command As OleDbDataAdapter = New OleDbDataAdapter(sSQL, conexi)
-            command.Fill(dt)
+            Using command As OleDbDataAdapter = New OleDbDataAdapter(sSQL, conexi)
+                command.Fill(dt)
+            End Using
 
             ret = dt
 
