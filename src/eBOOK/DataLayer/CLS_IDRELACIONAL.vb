@@ -117,6 +117,7 @@ Namespace eBOOK.DataLayer
                 COMANDO.ExecuteNonQuery()
             Catch ex As Exception
                 Console.WriteLine("Error al ejecutar la consulta >>>" & ex.Message)
+                Throw ex
             Finally
                 If CONEXION IsNot Nothing Then CONEXION.Close()
                 If COMANDO IsNot Nothing Then COMANDO.Dispose()
@@ -143,6 +144,7 @@ Namespace eBOOK.DataLayer
                 COMANDO.ExecuteNonQuery()
             Catch ex As Exception
                 Console.WriteLine("Error al ejecutar la consulta >>>" & ex.Message)
+                Throw ex
             Finally
                 If CONEXION IsNot Nothing Then CONEXION.Close()
                 If COMANDO IsNot Nothing Then COMANDO.Dispose()
