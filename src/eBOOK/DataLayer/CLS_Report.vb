@@ -112,6 +112,7 @@ Namespace eBOOK.DataLayer
                 Using cn As New SqlClient.SqlConnection(CONFIG.SystemConnectionString)
                     cn.Open()
                     Dim trn As SqlClient.SqlTransaction = cn.BeginTransaction(System.Data.IsolationLevel.ReadCommitted)
+                    v = -1
                     Try
                         Using cmd As New SqlClient.SqlCommand(sb.ToString, cn, trn)
                             cmd.ExecuteNonQuery()
