@@ -326,13 +326,16 @@ Public Class CLS_BookDataset
                 ActualizarOperacionesDetalle(tmpConnection, tmpTransaction)
             Else
                 Try
+                    _HeaderDA.AcceptChangesDuringUpdate = False
                     _HeaderDA.Update(HeaderTable)
                     ActualizarOperacionesDetalle(tmpConnection, tmpTransaction)
                     tmpTransaction.Commit()
+                    HeaderTable.AcceptChanges()
                 Catch ex As Exception
                     tmpTransaction.Rollback()
                     msgError = ex.Message
                 Finally
+                    _HeaderDA.AcceptChangesDuringUpdate = True
                     tmpTransaction.Dispose()
                     tmpConnection.Close()
                 End Try
