@@ -120,6 +120,8 @@ Public Class DefaultBookTests
         Assert.Equal(Id, Employees.GetEmployeeByNumEmpleado("E-7").Id)
         Assert.True(Employees.EmployeeExists("PEGJ800101AB1"))
         Assert.False(Employees.EmployeeExists("NOBODY"))
+        Employees.Insert(New CLS_EmployeeInfo With {.RFC = "PEGJ800101AB1", .Nombre = "Juan Pérez", .NumEmpleado = "E-8"})
+        Assert.True(Employees.EmployeeExists("PEGJ800101AB1"))
         Assert.Throws(Of Exception)(Function() Employees.Insert(Nothing))
     End Sub
 

@@ -512,9 +512,9 @@ Namespace eBOOK.DataLayer.DefaultBooks
             ' The RFC gets the same Nothing-to-empty and quote-doubling treatment as in
             ' GetEmployee(RFC).
             Dim Obj As Object = SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0} WHERE " & ModEnums.C_PROC18 & " = '{1}'", TableName, If(RFC, String.Empty).Replace("'", "''")), Me.ConnectionString)
-            ' The result is True only when the count is exactly 1. A count of 0 returns False, and
-            ' so does a count of 2 or more, which happens when the RFC appears on several records.
-            If Obj IsNot Nothing AndAlso Not IsDBNull(Obj) AndAlso IsNumeric(Obj) AndAlso CInt(Obj) = 1 Then
+            ' The result is True when the count is 1 or more, which includes an RFC that appears on
+            ' several records. A count of 0 returns False.
+            If Obj IsNot Nothing AndAlso Not IsDBNull(Obj) AndAlso IsNumeric(Obj) AndAlso CInt(Obj) > 0 Then
                 Result = True
             Else
                 Result = False
