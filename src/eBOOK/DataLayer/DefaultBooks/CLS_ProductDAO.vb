@@ -388,7 +388,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 
                         If .AfectaExistencia <> LocalComparer.AfectaExistencia Then
                             If LocalFilters.ToString.Trim <> String.Empty Then LocalFilters.Append(SqlLiterals.LogicalOperatorAND)
-                            LocalFilters.AppendFormat(ModMASTERSQL.FilterByAddressNumber, ModProduct.AfectaExistencia, .AfectaExistencia)
+                            LocalFilters.AppendFormat(ModMASTERSQL.FilterByString, ModProduct.AfectaExistencia, PROCNASA.Funciones.sqlEscape(.AfectaExistencia))
                         End If
 
                         If .ObjetoImpuesto <> LocalComparer.ObjetoImpuesto Then
@@ -538,7 +538,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 
                         If .AfectaExistencia <> LocalComparer.AfectaExistencia Then
                             If LocalFilters.ToString.Trim <> String.Empty Then LocalFilters.Append(SqlLiterals.LogicalOperatorAND)
-                            LocalFilters.AppendFormat(ModMASTERSQL.FilterByAddressNumber, ModProduct.AfectaExistencia, .AfectaExistencia)
+                            LocalFilters.AppendFormat(ModMASTERSQL.FilterByString, ModProduct.AfectaExistencia, PROCNASA.Funciones.sqlEscape(.AfectaExistencia))
                         End If
 
                         If .ObjetoImpuesto <> LocalComparer.ObjetoImpuesto Then
@@ -578,11 +578,11 @@ Namespace eBOOK.DataLayer.DefaultBooks
         ''' <returns>DataTable con la informacion del reporte</returns>
         Public Function GetReport() As DataTable
             Dim ReportDataTable As DataTable = Nothing
-            ' These lookups do not pass Me.ConnectionString, unlike FindBy. Only the product table
+            ' These lookups pass Me.ConnectionString, as FindBy does. Only the product table
             ' name is checked; the category and currency names go into the joins as returned.
-            Dim LocalProductTableName As String = Functions.GetHeaderTableName(ModProduct.TableName)
-            Dim LocalCategoryTableName As String = Functions.GetHeaderTableName(ModCategory.TableName)
-            Dim LocalCurrencyTableName As String = Functions.GetHeaderTableName(ModCurrency.TableName)
+            Dim LocalProductTableName As String = Functions.GetHeaderTableName(ModProduct.TableName, Me.ConnectionString)
+            Dim LocalCategoryTableName As String = Functions.GetHeaderTableName(ModCategory.TableName, Me.ConnectionString)
+            Dim LocalCurrencyTableName As String = Functions.GetHeaderTableName(ModCurrency.TableName, Me.ConnectionString)
 
             If Not String.IsNullOrEmpty(LocalProductTableName) Then
                 Dim SqlQuery As String = String.Format(ModProductSQL.SelectProducto.Select, ModProduct.UnitPrice, ModMAESTRA.Name, ModProduct.Code)
@@ -612,7 +612,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
         ''' <returns>DataTable con la informacion del reporte</returns>
         Public Function GetSimpleHelpTable() As DataTable
             Dim ReportDataTable As DataTable = Nothing
-            Dim LocalProductTableName As String = Functions.GetHeaderTableName(ModProduct.TableName)
+            Dim LocalProductTableName As String = Functions.GetHeaderTableName(ModProduct.TableName, Me.ConnectionString)
 
             If Not String.IsNullOrEmpty(LocalProductTableName) Then
                 ' Code, name and category columns are passed in that order, followed by the table
@@ -696,9 +696,9 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 Dim oMaestra As New CLS_MAESTRA
                 oMaestra.ConnectionString = ConnectionString
 
-                ' The table name is looked up without a connection string, so this lookup does not
-                ' use the ConnectionString argument.
-                Dim NameTableProductos = Functions.GetHeaderTableName(ModProduct.TableName)
+                ' The table name is looked up through oMaestra, which uses the ConnectionString
+                ' argument.
+                Dim NameTableProductos = oMaestra.GetHeaderTableName(ModProduct.TableName)
                 Dim ProductosEntity As New CLS_ProductInfo
                 If String.IsNullOrEmpty(NameTableProductos) = False Then
 
