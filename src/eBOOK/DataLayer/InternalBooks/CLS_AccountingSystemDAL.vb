@@ -213,7 +213,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                 Dim listEntity As New List(Of CLS_AccountingSystemInfo)
 
-                If Header IsNot Nothing Then
+                If Not String.IsNullOrEmpty(Header) Then
 
                     Dim oDataTable As DataTable = SqlHelper.ExecuteDatatable(String.Format(CLS_Comandos.CLS_AccountingSystem_getEntityObjects, Header), ConnectionString)
 
