@@ -37,7 +37,7 @@ Public Class InternalBooks1Tests
         Assert.Equal(1, Sessions.Update(Saved))
         Assert.Equal("Purchases", Sessions.GetEntityObjects().Single(Function(s) s.Id = Id).Seccion)
         Assert.Equal(1, Sessions.GetSimpleHelpTable().Select("UsuarioActivo = 'O''Neil'").Length)
-        Sessions.Delete("O'Neil")
+        Assert.Equal(Id, Sessions.Delete("O'Neil"))
         Assert.Null(Sessions.GetEntityObjects(Id))
     End Sub
 

@@ -238,7 +238,7 @@ Namespace eBook.DataLayer.InternalBooks
                     ' A Nothing user name is treated as an empty string. Single quotes are doubled
                     ' so a name like O'Neil stays inside the SQL string literal. Every row with
                     ' that user name is removed, not only one.
-                    Dim Id As Integer = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE UsuarioActivo='{1}'", m_HeaderTableName, If(UserName, String.Empty).Replace("'", "''")), Me.ConnectionString, 0))
+                    Dim Id As Integer = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} OUTPUT DELETED.{2} WHERE UsuarioActivo='{1}'", m_HeaderTableName, If(UserName, String.Empty).Replace("'", "''"), BaseEntity.FIELD_ID), Me.ConnectionString, 0))
                     Return Id
                 End If
             Catch ex As Exception
