@@ -46,6 +46,7 @@ Public Class InternalBooks1Tests
         Dim Alerts As New CLS_AlertasConfigDAL()
         Alerts.Insert(New CLS_AlertasConfigInfo With {.Titulo = "Late", .Valor = "3", .Activo = True, .IdProceso = 5})
         Dim Id = Alerts.GetId("Late")
+        Assert.Equal(0, Alerts.GetId("Early"))
         Dim Saved = Alerts.GetEntityObject(Id)
         Assert.Equal({"Late", "3"}, {Saved.Titulo, Saved.Valor})
         Assert.True(Saved.Activo)

@@ -152,7 +152,10 @@ Namespace eBOOK.DataLayer.InternalBooks
             Dim TableName As String = dal.GetHeaderTableName(AlertasConfig.BookName)
             If Not (String.IsNullOrEmpty(TableName)) Then
                 Dim sql = String.Format("SELECT MIN(" & AlertasConfig.pId & ") FROM {0} WHERE {1}='{2}'", TableName, AlertasConfig.ptitulo, Replace(titulo, "'", "''"))
-                Id = SqlHelper.ExecuteScalar(sql, Me.ConnectionString)
+                Dim Result = SqlHelper.ExecuteScalar(sql, Me.ConnectionString)
+                If Result IsNot Nothing AndAlso Not IsDBNull(Result) Then
+                    Id = Result
+                End If
             Else
                 Throw New Exception(String.Format("El Libro {0} no existe en el Sistema", AlertasConfig.BookName))
             End If
