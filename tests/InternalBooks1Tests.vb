@@ -185,7 +185,7 @@ Public Class InternalBooks1Tests
         Assert.Contains(Catalogs.GetEntityObject().Rows.Cast(Of DataRow), Function(r) CStr(r("Name")) = "Sales zones")
         Assert.True(Catalogs.VerifyCodeField("cat'1"))
         Assert.False(Catalogs.VerifyCodeField("CAT2"))
-        Catalogs.Delete(Id)
+        Assert.Equal(Id, Catalogs.Delete(Id))
         Assert.Null(Catalogs.GetEntityObject(Id))
     End Sub
 

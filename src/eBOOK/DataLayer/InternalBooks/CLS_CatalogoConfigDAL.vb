@@ -214,7 +214,7 @@ Namespace eBook.DataLayer.InternalBooks
 
             Try
                 ' No check for an empty table name is made before the delete.
-                ItemId = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE FIELD_ID = {1}", m_HeaderTableName, Id), Me.ConnectionString))
+                ItemId = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE FIELD_ID = {1}; SELECT {1} WHERE @@ROWCOUNT > 0", m_HeaderTableName, Id), Me.ConnectionString))
                 Return ItemId
             Catch ex As Exception
                 Dim ms As String
