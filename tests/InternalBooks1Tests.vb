@@ -203,8 +203,9 @@ Public Class InternalBooks1Tests
         Assert.Equal(CObj(Id), Cycles.getEntityObjectByBookId(21).Rows(0)("Id"))
         Assert.Equal(CObj("CF1"), Cycles.GetSimpleHelpTable().Select("Id = " & Id)(0)("Clave"))
         Assert.Contains(Cycles.GetEntityObject().Rows.Cast(Of DataRow), Function(r) CInt(r("Id")) = Id)
-        Cycles.Delete(Id)
+        Assert.Equal(1, Cycles.Delete(Id))
         Assert.Null(Cycles.GetEntityObject("CF1"))
+        Assert.Null(Cycles.GetEntityObject(Id))
     End Sub
 
     <Fact>

@@ -138,6 +138,9 @@ Namespace eBook.DataLayer.InternalBooks
             Dim rsTemp As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE Id = {1}", _TableName, Id), ConnectionString)
 
             ' Only the first row of the result is mapped.
+            If rsTemp Is Nothing OrElse rsTemp.Rows.Count = 0 Then
+                Return Nothing
+            End If
             Return GetEntityObject(rsTemp.Rows(0))
 
         End Function
@@ -216,7 +219,7 @@ Namespace eBook.DataLayer.InternalBooks
         Public Function Delete(Id As Integer) As Integer
             Dim result As Integer
 
-            result = SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}", _TableName, Id), ConnectionString)
+            result = SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}; SELECT @@ROWCOUNT", _TableName, Id), ConnectionString)
 
             Return result
 
@@ -250,7 +253,7 @@ Namespace eBook.DataLayer.InternalBooks
             crk.ConnectionString = ConnectionString
 
             Dim ProcesosDeFirmaTable As String = eBOOK.DataLayer.Functions.GetHeaderTableName(iProcesoDeFirmaInfo.BookName)
-            If Not String.IsNullOrEmpty(_TableName) Then
+            If Not String.IsNullOrEmpty(ProcesosDeFirmaTable) Then
                 ' Gives Id, Clave and Descripcion of the signing processes, sorted by Descripcion.
                 TablaProcessCiclosDeFirmas = SqlHelper.ExecuteDatatable(String.Format("SELECT t.{0}, t.{1}, t.{2} FROM {3} t ORDER BY t.{2}", "Id", "Clave", "Descripcion", ProcesosDeFirmaTable), ConnectionString)
             End If
