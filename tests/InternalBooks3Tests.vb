@@ -103,7 +103,7 @@ Public Class InternalBooks3Tests
         Assert.Contains(Configs.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) CStr(r("sfield")) = "AG2")
         Assert.Contains(Configs.GetSchedulesConfig().Rows.Cast(Of DataRow), Function(r) CInt(r("iln_field")) = Config.Id)
 
-        Configs.Delete(Config.Id)
+        Assert.Equal(1, Configs.Delete(Config.Id))
         Assert.Null(Configs.GetScheduleConfig(Config.Id))
         Assert.Equal(0, Configs.GetId("AG2"))
     End Sub

@@ -194,9 +194,8 @@ Namespace eBook.DataLayer.InternalBooks
             Delete = Nothing
             Dim TableName As String = (New eBOOK.DataLayer.CLS_MAESTRA() With {.ConnectionString = Me.ConnectionString}).GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(TableName) Then
-                ' This statement runs on the global system connection string, not on
-                ' ConnectionString.
-                Delete = CType(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE {1} = {2};", TableName, "iln_field", ConfigurationID), PROCNASA.GLOBAL.CONFIG.SystemConnectionString), Integer)
+                ' This statement runs on ConnectionString and returns the number of rows deleted.
+                Delete = CType(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE {1} = {2}; SELECT @@ROWCOUNT;", TableName, "iln_field", ConfigurationID), Me.ConnectionString), Integer)
             End If
         End Function
 
@@ -433,12 +432,11 @@ Namespace eBook.DataLayer.InternalBooks
             Try
                 Dim BookName As String = "iScheduleConfig"
 
-                ' This CLS_MAESTRA is not given ConnectionString, and the query uses the global
-                ' system connection string.
-                Dim TableName As String = (New eBOOK.DataLayer.CLS_MAESTRA()).GetHeaderTableName(BookName)
+                ' This CLS_MAESTRA is given ConnectionString, and the query uses it too.
+                Dim TableName As String = (New eBOOK.DataLayer.CLS_MAESTRA() With {.ConnectionString = Me.ConnectionString}).GetHeaderTableName(BookName)
 
                 ' Rows are ordered by column cb, not by the code column that the other lists use.
-                GetSchedulesConfig = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} ORDER BY cb;", TableName), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                GetSchedulesConfig = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} ORDER BY cb;", TableName), Me.ConnectionString)
             Catch Ex As Exception
                 Throw New Exception(String.Format("Error al obtener las configuraciones de procesos (CLS_ScheduleConfigDAL.GetSchedulesConfig): {0}", Ex.Message))
             End Try
