@@ -84,6 +84,7 @@ Public Class BookTests
         Dim Saved = Semaphores.GetEntityObject(Config.Id)
         Assert.Equal({"S1", "Late orders", "late"}, {Saved.Code, Saved.Name, Saved.DescriptionRed})
         Assert.Equal({3, 4}, {Saved.ScheduleId, Saved.ReportRedId})
+        Assert.Equal({11, 12, 13}, {Saved.GreenFilterId, Saved.YellowFilterId, Saved.RedFilterId})
         Assert.True(Saved.UsarAgenda)
         Assert.Equal(Config.Id, Semaphores.GetId("S1"))
         Assert.Equal(Config.Id, Semaphores.GetEntityObject("S1").Id)

@@ -100,6 +100,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                         .Name = Row("sname").ToString.Trim
                         .Description = Row("sdescripcion").ToString.Trim
                         If Not IsDBNull(Row("id_programacion")) Then .ScheduleId = CInt(Row("id_programacion"))
+                        If Not IsDBNull(Row(ModEnums.MasterFieldName.masterInternalID_5)) Then .WorkspaceId = CInt(Row(ModEnums.MasterFieldName.masterInternalID_5))
+                        If Not IsDBNull(Row(ModEnums.MasterFieldName.masterInternalID_6)) Then .YellowFilterId = CInt(Row(ModEnums.MasterFieldName.masterInternalID_6))
+                        If Not IsDBNull(Row(ModEnums.MasterFieldName.masterInternalID_7)) Then .GreenFilterId = CInt(Row(ModEnums.MasterFieldName.masterInternalID_7))
+                        If Not IsDBNull(Row(ModEnums.MasterFieldName.masterInternalID_8)) Then .RedFilterId = CInt(Row(ModEnums.MasterFieldName.masterInternalID_8))
                         If Not IsDBNull(Row("id_informe_verde")) Then .ReportGreenId = CInt(Row("id_informe_verde"))
                         If Not IsDBNull(Row("id_informe_amarillo")) Then .ReportYellowId = CInt(Row("id_informe_amarillo"))
                         If Not IsDBNull(Row("id_informe_rojo")) Then .ReportRedId = CInt(Row("id_informe_rojo"))
@@ -216,7 +220,7 @@ Namespace eBOOK.DataLayer.InternalBooks
             ' When the header table name is empty, nothing is deleted and 0 is returned without an
             ' exception, unlike the read methods.
             If Not String.IsNullOrEmpty(HeaderTable) Then
-                Result = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE {1}={2}", HeaderTable, "id", ConfigurationID), PROCNASA.[GLOBAL].CONFIG.SystemConnectionString))
+                Result = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE {1}={2}; SELECT @@ROWCOUNT", HeaderTable, "id", ConfigurationID), ConnectionString))
             End If
             Return Result
         End Function
