@@ -147,6 +147,7 @@ Public Class CLS_TemplateFilters
             End If
         Catch ex As Exception
             Console.WriteLine("" & ex.TargetSite.Name & "" & ex.Message)
+            Throw
         End Try
     End Sub
     Public Shared Function GetFilterEnc(filter_id As Integer) As DataTable
