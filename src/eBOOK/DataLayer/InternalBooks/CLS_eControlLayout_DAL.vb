@@ -117,9 +117,8 @@ Public Class CLS_eControlLayout_DAL
         ' changed_date is read by position as the first selected column, so the SELECT column
         ' order must stay as written.
         If Not IsDBNull(dt.Rows(0).Item(0)) Then Return CDate(dt.Rows(0).Item(0))
-        ' When changed_date is null, the second selected column is passed to CDate instead. CDate
-        ' throws if that value cannot be read as a date.
-        Return CDate(dt.Rows(0).Item(1))
+        ' When changed_date is null, the same fixed date used for no match is returned.
+        Return New Date(1900, 1, 1)
       End If
 
       ' No match gives the fixed date 1900-01-01 instead of Nothing, so callers always get a Date
