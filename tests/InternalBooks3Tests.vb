@@ -355,8 +355,8 @@ Public Class InternalBooks3Tests
         Dim Appointments = Calendars.GetAppointments(Config, "ActivityTypeName = 'Visit CAL'")
         Assert.Equal(CObj(Inside), Appointments.Rows.Cast(Of DataRow).Single()("Id"))
         Assert.Equal(New Date(2026, 4, 3, 9, 30, 0), CDate(Appointments.Rows(0)("Start")))
-        Assert.Equal({"Id", "Id1", "DisplayName", "Color"}, Calendars.GetAppointmentStatuses(Config).Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
-        Assert.Equal({"DONE", "OPEN"}, Calendars.GetAppointmentLabels(Config).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Id1"))).OrderBy(Function(c) c))
+        Assert.Equal({"Id", "DisplayName", "Color"}, Calendars.GetAppointmentStatuses(Config).Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal({"DONE", "OPEN"}, Calendars.GetAppointmentLabels(Config).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Id"))).OrderBy(Function(c) c))
         Assert.Equal(CObj("Open"), Calendars.GetResources(Config, "Code = 'OPEN'").Rows.Cast(Of DataRow).Single()("DisplayName"))
         Assert.Equal(2, Calendars.GetResourceStatuses(Config).Rows.Count)
 

@@ -318,7 +318,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                             Dim iEU = iRow("EU").ToString.ToUpper.Trim()
                             If Not String.IsNullOrWhiteSpace(iEU) Then
                                 If SchedulesConfigInfo.FlyoutHtmlText.ToUpper.Contains(String.Format("#{0}#", iEU)) Then
-                                    If Not SelectList.ToString.ToUpper.Contains(String.Format("] As [{0}]", iEU)) Then
+                                    If Not SelectList.ToString.ToUpper.Contains(String.Format("] AS [{0}]", iEU)) Then
                                         If SelectList.Length > 0 Then SelectList.Append(",")
                                         SelectList.Append(String.Format("#{0}#", iEU))
                                     End If
@@ -402,7 +402,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
                 Dim GroupByStr As String = String.Empty
-                Dim SelectList As New Text.StringBuilder("Id")
+                Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.AppointmentStatusMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -442,7 +442,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
                 Dim GroupByStr As String = String.Empty
-                Dim SelectList As New Text.StringBuilder("Id")
+                Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.AppointmentLabelMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -482,7 +482,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
                 Dim GroupByStr As String = String.Empty
-                Dim SelectList As New Text.StringBuilder("Id")
+                Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.ResourceMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -526,7 +526,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
                 Dim GroupByStr As String = String.Empty
-                Dim SelectList As New Text.StringBuilder("Id")
+                Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.ResourceStatusMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
