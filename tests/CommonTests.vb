@@ -42,6 +42,9 @@ Public Class CommonTests
         Dim Maximum, Value As Integer
         Table = SQLDisconectedSchema.ExecuteDatatable("SELECT Name FROM Items WHERE Kind = 1", Cnn, Maximum, Value)
         Assert.Equal({2, 2, 2}, {Table.Rows.Count, Maximum, Value})
+        Dim Pool = Cnn & ";Max Pool Size=1;Connect Timeout=2"
+        Assert.Throws(Of Exception)(Function() SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM NoSuchTable", Pool))
+        Assert.Equal(3, SQLDisconectedSchema.ExecuteDatatable("SELECT Name FROM Items ORDER BY Name", Pool, Maximum, Value).Rows.Count)
         Assert.Equal(CObj(3), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM Items", Cnn))
         Assert.Equal(0, SQLDisconectedSchema.ExecuteNonQuery("DELETE FROM Items WHERE Kind = 9", Cnn, 30))
         Assert.True(SQLDisconectedSchema.TableExists("Items", Cnn))

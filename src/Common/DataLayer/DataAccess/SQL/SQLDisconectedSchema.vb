@@ -13,7 +13,7 @@ Public Class SQLDisconectedSchema
             If SelectStatement IsNot Nothing AndAlso SelectStatement.Trim() <> String.Empty AndAlso
              ConnectionString IsNot Nothing AndAlso ConnectionString.Trim <> String.Empty Then
 
-                Dim objConn As New SqlConnection(ConnectionString)
+                Using objConn As New SqlConnection(ConnectionString)
 
                 objConn.Open()
 
@@ -55,6 +55,7 @@ Public Class SQLDisconectedSchema
                 objConn.Dispose()
 
                 Return objTable
+                End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
             End If
@@ -74,11 +75,15 @@ Public Class SQLDisconectedSchema
             If SelectStatement IsNot Nothing AndAlso SelectStatement.Trim() <> String.Empty AndAlso
              ConnectionString IsNot Nothing AndAlso ConnectionString.Trim <> String.Empty Then
 
-                Dim objConn As New SqlConnection(ConnectionString)
+                Using objConn As New SqlConnection(ConnectionString)
 
                 objConn.Open()
                 Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SelectStatement.Trim, InStr(SelectStatement.Trim.ToUpper(), "FROM")), objConn)
-                ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                Try
+                    ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                Catch exCount As SqlException
+                    ProgressMaximum = 0
+                End Try
                 ProgressValue = 0
 
                 objCommand = New SqlCommand(SelectStatement, objConn)
@@ -124,6 +129,7 @@ Public Class SQLDisconectedSchema
                 objConn.Dispose()
 
                 Return objTable
+                End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
             End If
@@ -267,7 +273,7 @@ Public Class SQLDisconectedSchema
 
             If (Not String.IsNullOrEmpty(SPName)) AndAlso (Not String.IsNullOrEmpty(ConnectionString)) Then
 
-                Dim dbConnection As New SqlConnection(ConnectionString)
+                Using dbConnection As New SqlConnection(ConnectionString)
                 dbConnection.Open()
 
                 Dim objCommand As New SqlCommand(SPName, dbConnection)
@@ -322,6 +328,7 @@ Public Class SQLDisconectedSchema
                 dbConnection.Dispose()
 
                 Return objTable
+                End Using
 
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
@@ -352,6 +359,7 @@ Public Class SQLDisconectedSchema
             If (Not String.IsNullOrEmpty(SPName)) AndAlso (Not String.IsNullOrEmpty(ConnectionString)) Then
 
                 Connection = New SqlConnection(ConnectionString)
+                Using Connection
 
                 Connection.Open()
 
@@ -379,6 +387,7 @@ Public Class SQLDisconectedSchema
                 Connection.Dispose()
 
                 Return Value
+                End Using
 
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
