@@ -225,8 +225,7 @@ Namespace DORVOVIK.DataLayer
         ''' <summary>
         ''' Query by example. A field becomes a filter only when it differs from the value in a new
         ''' CLS_RelGroupUserInfo, so a search for that default value is not possible. CreateDate is
-        ''' never used as a filter. If every field is left at its default, the text becomes "WHERE "
-        ''' with no condition and the query fails.
+        ''' never used as a filter. If every field is left at its default, every link is returned.
         ''' </summary>
         Public Function FindBy(RelGroupUser As CLS_RelGroupUserInfo) As List(Of CLS_RelGroupUserInfo)
             Try
@@ -257,7 +256,7 @@ Namespace DORVOVIK.DataLayer
                             ScriptBuilder.Append(String.Format("{0} = {1}", "USER_ID", .UserId))
                         End If
                     End With
-                    Dim Data As DataTable = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT * FROM DORVOVIK.dbo.REL_GROUP_USER WHERE {0}", ScriptBuilder.ToString()), _connString)
+                    Dim Data As DataTable = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT * FROM DORVOVIK.dbo.REL_GROUP_USER WHERE {0}", If(ScriptBuilder.ToString().Trim() <> String.Empty, ScriptBuilder.ToString(), "1=1")), _connString)
                     If Data IsNot Nothing Then
                         If Data.Rows.Count > 0 Then
                             Dim ListRelGroupUser As New List(Of CLS_RelGroupUserInfo)()

@@ -239,7 +239,7 @@ Namespace DORVOVIK.DataLayer
                             sql.Append(String.Format("{0} = {1}", "id_position", .PositionId))
                         End If
                     End With
-                    Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM TuserSuper WHERE {0}", sql.ToString), ConnectionString)
+                    Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM TuserSuper WHERE {0}", If(sql.ToString.Trim <> String.Empty, sql.ToString, "1=1")), ConnectionString)
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         Dim Users As New List(Of CLS_SuperUserInfo)
                         For Each Row As DataRow In dt.Rows
