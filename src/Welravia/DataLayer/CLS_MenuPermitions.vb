@@ -155,7 +155,7 @@ Public Class CLS_MenuPermitions
             oUser = CLS_USUARIO.GetUsuaurioByIniciales_(Initials)
             criteria = "WHERE XINITIALS IN ("
             For Each oGroupItem In oUser.GroupsInfo
-                criteria &= $"'{oGroupItem.Clave}',"
+                criteria &= $"'{SqlText(oGroupItem.Clave)}',"
             Next
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
@@ -193,7 +193,7 @@ Public Class CLS_MenuPermitions
 
             Dim criteria As String = "WHERE XINITIALS IN ("
             For Each x_row As DataRow In dtGroup.Rows
-                criteria &= $"'{x_row("group6")}',"
+                criteria &= $"'{SqlText(x_row("group6").ToString())}',"
             Next
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
@@ -217,7 +217,7 @@ Public Class CLS_MenuPermitions
 
             Dim criteria As String = "WHERE XINITIALS IN ("
             For Each x_row As DataRow In dtGroup.Rows
-                criteria &= $"'{x_row("group6")}',"
+                criteria &= $"'{SqlText(x_row("group6").ToString())}',"
             Next
             criteria = criteria.TrimEnd(",")
             criteria &= $")"
