@@ -54,7 +54,7 @@ Public Class CLS_SESS_VARS_CAT
         Dim resultado As Integer
         Try
             resultado = CInt(sqlHelper.executeScalar("insert into SESS_VARS_CAT (Module_Name, Var_Name, Var_Desc, Var_Type, Create_Date, Var_Mode) Values('" + sqlEscape(Module_Name) + "','" + sqlEscape(Var_Name) + "','" _
-                                                + sqlEscape(Var_Desc) + "','" + sqlEscape(Var_Type) + "','" + Create_Date + "','" + sqlEscape(Var_Mode) + "')", WelraviaConnectionString))
+                                                + sqlEscape(Var_Desc) + "','" + sqlEscape(Var_Type) + "','" + Create_Date.ToString("s") + "','" + sqlEscape(Var_Mode) + "')", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
@@ -75,7 +75,7 @@ Public Class CLS_SESS_VARS_CAT
         Dim resultado As Integer
         Try
             resultado = CInt(sqlHelper.executeScalar("update SESS_VARS_CAT set Module_Name='" + sqlEscape(Module_Name) + "',Var_Name='" + sqlEscape(Var_Name) _
-                                                       + "',Var_Desc='" + sqlEscape(Var_Desc) + "', Var_Type='" + sqlEscape(Var_Type) + "', Create_Date='" + Create_Date + "', Var_Mode='" + sqlEscape(Var_Mode) _
+                                                       + "',Var_Desc='" + sqlEscape(Var_Desc) + "', Var_Type='" + sqlEscape(Var_Type) + "', Create_Date='" + Create_Date.ToString("s") + "', Var_Mode='" + sqlEscape(Var_Mode) _
                                                        + "' Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'", WelraviaConnectionString))
 
         Catch ex As Exception
@@ -156,9 +156,9 @@ Public Class CLS_SESS_VARS_CAT
                 If Var.Create_Date <> Varx.Create_Date Then
 
                     If where.Trim = String.Empty Then
-                        where = where + " Create_Date='" + Var.Create_Date + "'"
+                        where = where + " Create_Date='" + Var.Create_Date.ToString("s") + "'"
                     Else
-                        where = where + " and Create_Date='" + Var.Create_Date + "'"
+                        where = where + " and Create_Date='" + Var.Create_Date.ToString("s") + "'"
                     End If
 
                 End If
