@@ -318,6 +318,7 @@ Public Class CLS_ModuleVariablesDAL
 
         Catch ex As Exception
             Console.WriteLine("Error en " + ex.TargetSite.Name + " => " + ex.Message)
+            Throw
         End Try
 
     End Function

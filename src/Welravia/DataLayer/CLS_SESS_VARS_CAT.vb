@@ -245,10 +245,11 @@ Public Class CLS_SESS_VARS_CAT
         Catch ex As Exception
 
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
+            Throw
 
         End Try
 
-        ' Reached for null input, zero rows or an error. An empty array is never returned.
+        ' Reached for null input or zero rows; an error is rethrown. An empty array is never returned.
         Return Nothing
 
     End Function
