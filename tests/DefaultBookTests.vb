@@ -266,7 +266,7 @@ Public Class DefaultBookTests
         Dim Id = CInt(Header("Id"))
         Assert.Equal(CObj("admin"), SQLDisconectedSchema.ExecuteScalar("SELECT UserIns FROM Orders2Hdr WHERE Cliente = 'O''Hara' AND Book_Id = " & BookId & " AND Id = " & Id, Cnn))
         Assert.Equal(CObj(4), SQLDisconectedSchema.ExecuteScalar("SELECT Mes FROM Orders2Det WHERE Producto = 'Tornillo' AND RowFlag = 1 AND Header_Id = " & Id, Cnn))
-        Header("Cliente") = "Zeta"
+        Header("Cliente") = "Zeta" : Line("Producto") = "Tuerca"
         Dim LongLine = Book.DetailsTable.NewRow()
         LongLine("Producto") = New String("x"c, 60) : LongLine.SetParentRow(Header, Book.BookDataSet.Relations("Det"))
         Book.DetailsTable.Rows.Add(LongLine)
@@ -274,6 +274,7 @@ Public Class DefaultBookTests
         LongLine.Delete()
         Book.Update()
         Assert.Equal(CObj("Zeta"), SQLDisconectedSchema.ExecuteScalar("SELECT Cliente FROM Orders2Hdr WHERE Id = " & Id, Cnn))
+        Assert.Equal(CObj("Tuerca"), SQLDisconectedSchema.ExecuteScalar("SELECT Producto FROM Orders2Det WHERE Header_Id = " & Id, Cnn))
 
         Book = New CLS_BookDataset(BookId, "Mes = 4", "Cliente", True)
         Assert.Equal(1, Book.DetailsTable.Rows.Count)

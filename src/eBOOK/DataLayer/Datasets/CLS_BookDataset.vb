@@ -327,15 +327,18 @@ Public Class CLS_BookDataset
             Else
                 Try
                     _HeaderDA.AcceptChangesDuringUpdate = False
+                    If DetailsTable IsNot Nothing Then _DetailsDA.AcceptChangesDuringUpdate = False
                     _HeaderDA.Update(HeaderTable)
                     ActualizarOperacionesDetalle(tmpConnection, tmpTransaction)
                     tmpTransaction.Commit()
                     HeaderTable.AcceptChanges()
+                    If DetailsTable IsNot Nothing Then DetailsTable.AcceptChanges()
                 Catch ex As Exception
                     tmpTransaction.Rollback()
                     msgError = ex.Message
                 Finally
                     _HeaderDA.AcceptChangesDuringUpdate = True
+                    If DetailsTable IsNot Nothing Then _DetailsDA.AcceptChangesDuringUpdate = True
                     tmpTransaction.Dispose()
                     tmpConnection.Close()
                 End Try
