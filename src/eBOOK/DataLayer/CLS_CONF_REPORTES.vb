@@ -276,9 +276,9 @@ Public Class CLS_CONF_REPORTES
                     Me._Id = CInt(row(CnfReportesDataset.REP_ID))
 
                 Me._Nombre = row(CnfReportesDataset.REP_NOMBRE).ToString.Trim
-                Me._Cadena = row(CnfReportesDataset.REP_CADENA).ToString.Trim _
-                & row(CnfReportesDataset.REP_CADENA2).ToString.Trim _
-                & row(CnfReportesDataset.REP_CADENA3).ToString.Trim
+                Me._Cadena = (row(CnfReportesDataset.REP_CADENA).ToString _
+                & row(CnfReportesDataset.REP_CADENA2).ToString _
+                & row(CnfReportesDataset.REP_CADENA3).ToString).Trim
 
                 If Not IsDBNull(row(CnfReportesDataset.REP_BASICO)) Then _
                     Me._Basico = CBool(row(CnfReportesDataset.REP_BASICO))
