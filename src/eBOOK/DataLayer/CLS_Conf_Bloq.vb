@@ -195,7 +195,7 @@ Public Class CLS_Conf_Bloq
             Script.AppendLine("UPDATE CONF_CTL_DOCSTOFILL_VIEWS_COLS_MAP SET isDeleted = -1 WHERE bookId = " & BookId & ";")
             Script.AppendLine("UPDATE CONF_CTL_DOCSTOFILL_VIEWS SET isDeleted = -1 WHERE bookId = " & BookId & ";")
 
-            Dim Table As String = Functions.GetHeaderTableName(BookId)
+            Dim Table As String = Functions.GetHeaderTableName(BookId, ConnectionString)
             Functions.GetDetailTableName(BookId)
             Script.AppendLine(String.Format("UPDATE INFO_RADICADO_MADRE SET STATUS = '-1' WHERE Radicado IN ( SELECT IDTRAMITE FROM {0} WHERE IDNEXO IN (SELECT IDDOCELEC FROM INFO_NEXOS WHERE IDNEXO = {1}))", Table, BookId))
 
@@ -953,7 +953,7 @@ Public Class CLS_Conf_Bloq
     End Function
 
     Public Function GetNumDocFromFilter(ByVal BookId As Integer, ByVal FilterString As String) As Integer
-        Dim Table As String = Functions.GetHeaderTableName(BookId)
+        Dim Table As String = Functions.GetHeaderTableName(BookId, ConnectionString)
 
         If String.IsNullOrEmpty(Table) Then
             Throw New Exception(String.Format("El bloque {0} no existe por lo tanto no se puede obtener la tabla de cabecero", BookId))
