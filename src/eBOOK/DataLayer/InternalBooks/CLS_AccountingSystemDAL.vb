@@ -385,8 +385,8 @@ Namespace eBOOK.DataLayer.InternalBooks
         End Function
 
         ''' <summary>
-        ''' Returns 0 without querying when Header is empty. Otherwise it returns the scalar from
-        ''' the delete template converted to Integer, so a Nothing result also becomes 0.
+        ''' Returns 0 without querying when Header is empty. Otherwise it returns the number of
+        ''' rows the delete template removed.
         ''' </summary>
         Public Function Delete(Id As Integer) As Integer
 

@@ -388,7 +388,7 @@ Namespace eBOOK.DataLayer.InternalBooks
         Public Function Delete(Id As Integer) As Integer
 
             Dim HeaderTableName As String = Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
-            Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE " & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & "={1}", HeaderTableName, Id), ConnectionString)
+            Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE " & CFE.CLS_PasosFlujoDeTrabajoInfo.IdFieldName & "={1}; SELECT @@ROWCOUNT", HeaderTableName, Id), ConnectionString)
 
         End Function
 

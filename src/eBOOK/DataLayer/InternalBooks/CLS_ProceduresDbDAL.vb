@@ -219,7 +219,7 @@ Public Class CLS_ProceduresDbDAL
         Try
 
             If Not String.IsNullOrEmpty(headname) Then
-                Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE PK_PROCEDURES_DB = {1}", headname, Id), ConnectionString)
+                Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE PK_PROCEDURES_DB = {1}; SELECT @@ROWCOUNT", headname, Id), ConnectionString)
             Else
                 Throw New Exception(String.Format("No se encontro el nombre de la tabla asociada a {0}!", "ProceduresDb"))
             End If

@@ -250,7 +250,7 @@ Namespace eBook.DataLayer.InternalBooks
         Dim Result As Integer
         Try
             If Not String.IsNullOrEmpty(HeaderTableName) Then
-                Result = SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE ID ={1}", HeaderTableName, Id), ConnectionString)
+                Result = SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE ID ={1}; SELECT @@ROWCOUNT", HeaderTableName, Id), ConnectionString)
             Else
                 Throw New Exception(String.Format("Header table not available: {0}", "ProgramParameters"))
             End If

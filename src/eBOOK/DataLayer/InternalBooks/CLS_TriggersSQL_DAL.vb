@@ -343,7 +343,7 @@ Public Class CLS_TriggersSQL_DAL
 
             If Not String.IsNullOrEmpty(HeaderTableName) Then
 
-                Return SqlHelper.ExecuteScalar(String.Format("Delete from {0} where Id ={1}", HeaderTableName, Id), CONFIG.CONN_STRING_BOOK)
+                Return SqlHelper.ExecuteScalar(String.Format("Delete from {0} where Id ={1}; SELECT @@ROWCOUNT", HeaderTableName, Id), CONFIG.CONN_STRING_BOOK)
 
             Else
 
