@@ -271,7 +271,7 @@ Public Class CLS_DashboardDAL
                 Dim sb As New StringBuilder
                 ' MAX picks the highest id when several dashboards share the name. For example,
                 ' ids 4 and 9 named "Ventas" give 9.
-                sb.AppendLine(String.Format("SELECT MAX({0})", CLS_DashboardInfo.FldId))
+                sb.AppendLine(String.Format("SELECT ISNULL(MAX({0}), 0)", CLS_DashboardInfo.FldId))
                 sb.AppendLine(String.Format("FROM {0} WHERE {1}='{2}'", HeaderTable, CLS_DashboardInfo.FldDashboardName, LORVAVEX.PROCNASA.Funciones.sqlEscape(DashboardName)))
                 ' With no table name the function ends without a Return and yields 0, the Integer
                 ' default.

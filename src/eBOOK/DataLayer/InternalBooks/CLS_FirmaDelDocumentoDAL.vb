@@ -108,8 +108,8 @@ Namespace eBook.DataLayer.InternalBooks
         '''--- 
 
         Public Function GetEntityObject(ByVal Id As Integer) As CLS_FirmaDelDocumentoInfo
-            ' Rows(0) throws IndexOutOfRangeException when no record has this Id.
             Dim ObjDT As DataTable = SqlHelper.ExecuteDatatable(String.Format(My.Resources.iFirmaDelDocumentoGetEntityObjectId, _strTableName, Id), ConnectionString)
+            If ObjDT Is Nothing OrElse ObjDT.Rows.Count = 0 Then Return Nothing
             Return Me.GetEntityObject(ObjDT.Rows(0))
         End Function
 
