@@ -137,7 +137,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        ' InternalBooks part 2 (issue 15)
+        ' Internal books
         Friend ReadOnly Property GetSimpleHelp() As String
             Get
                 Return ResourceManager.GetString("GetSimpleHelp")
@@ -150,7 +150,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        ' Internal books, part 1 (issue 14): CLS_DatabaseConnection and CLS_FirmaDelDocumentoDAL
+        ' Internal books: CLS_DatabaseConnection and CLS_FirmaDelDocumentoDAL
         Friend ReadOnly Property SELECT_FROM_WHERE() As String
             Get
                 Return ResourceManager.GetString("SELECT_FROM_WHERE")
@@ -408,7 +408,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        ' eBOOK reports (issue 12): the SQL and texts of CLS_Conf_ReportesDAL.
+        ' eBOOK reports: the SQL and texts of CLS_Conf_ReportesDAL.
         Friend ReadOnly Property ValidaDato_ReporteNombre() As String
             Get
                 Return ResourceManager.GetString("ValidaDato_ReporteNombre")

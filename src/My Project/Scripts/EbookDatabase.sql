@@ -115,7 +115,7 @@ IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'iSemaphoreConfig')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('iSemaphoreConfig', 'iSemaphoreConfig', 0, '1', 1, 'iSemaphoreConfig');
 
--- Front and CRM (issue 8): the books iFrontGeneralConfig (Front CLS_GeneralConfigDAL), CRM_Hotels (CLS_HotelDAL) and CRM_RelHotel (CLS_HotelCompanyRelationDAL).
+-- Front and CRM: the books iFrontGeneralConfig (Front CLS_GeneralConfigDAL), CRM_Hotels (CLS_HotelDAL) and CRM_RelHotel (CLS_HotelCompanyRelationDAL).
 IF OBJECT_ID('iFrontGeneralConfig', 'U') IS NULL
 CREATE TABLE iFrontGeneralConfig (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -159,7 +159,7 @@ IF NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = 'CRM_RelHotel')
 INSERT INTO CONF_CTL_BLOQUE (BLOQDS, BLOQDSC, NUMPLANT, BLOQSTATUS, ISINTERNAL, HEADER_TABLE_NAME)
 VALUES ('CRM_RelHotel', 'CRM_RelHotel', 0, '1', 1, 'CRM_RelHotel');
 
--- InternalBooks part 2 (issue 15): the internal books of CLS_ForumQuestionDAL … CLS_ResultadoProceso_DAL, found by name through eBOOK_DataDictionaryBooks,
+-- Internal books: the internal books of CLS_ForumQuestionDAL … CLS_ResultadoProceso_DAL, found by name through eBOOK_DataDictionaryBooks,
 -- and the framework's data dictionary tables DDDICNASA (columns per table, filled from the tables made so far) and DDSPNASA (stored procedures).
 IF OBJECT_ID('iQuestions', 'U') IS NULL
 CREATE TABLE iQuestions (Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Name VARCHAR(500) NULL);
@@ -461,7 +461,7 @@ CREATE TABLE tblDataGrupoDeFirmantexDocumentoDeTrabajo (Id INT IDENTITY(1,1) NOT
 IF OBJECT_ID('dbo.Funcion_Integrante_Grupo_Usuario', 'FN') IS NULL
 EXEC('CREATE FUNCTION dbo.Funcion_Integrante_Grupo_Usuario(@Iniciales VARCHAR(10)) RETURNS VARCHAR(50) AS BEGIN RETURN (SELECT TOP 1 Clave FROM iCatalogoDeIntegrantes WHERE Iniciales = @Iniciales) END');
 
--- Internal books, part 1 (issue 14): each book's table, registered by its book name in eBOOK_DataDictionaryBooks.
+-- Internal books: each book's table, registered by its book name in eBOOK_DataDictionaryBooks.
 IF OBJECT_ID('eAccountingSystem', 'U') IS NULL
 CREATE TABLE eAccountingSystem (
     id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -727,7 +727,7 @@ SELECT b.Name, b.TableName FROM (VALUES
     ('DestinatariosNotificacion', 'DestinatariosNotificacion')) AS b (Name, TableName)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);
 
--- Internal books part 3 (issue 16): agenda, schedule configurations, senders, template pages, movement and
+-- Internal books: agenda, schedule configurations, senders, template pages, movement and
 -- account types, SQL triggers, layouts, calendars and complementary template controls. Each book is found
 -- by its name through eBOOK_DataDictionaryBooks.
 -- Agenda_Sistema and eSchedulesConfig: id_eBook is the book's key; Id, the record's id, is copied from it when a row is made, so that a soft delete can negate it.
@@ -889,7 +889,7 @@ SELECT b.Name, b.TableName, b.DetailTableName FROM (VALUES
     ('CompControls_Sist', 'CompControls_Sist', 'CompControlsDet_Sist')) AS b (Name, TableName, DetailTableName)
 WHERE NOT EXISTS (SELECT * FROM eBOOK_DataDictionaryBooks d WHERE d.DdbName = b.Name);
 
--- eBOOK books, templates and documents (issue 11): attachments, templates and their fields, helps,
+-- eBOOK books, templates and documents: attachments, templates and their fields, helps,
 -- notes, session variables, related keys.
 IF OBJECT_ID('FileAttach', 'U') IS NULL
 CREATE TABLE FileAttach (
@@ -1123,7 +1123,7 @@ CREATE TABLE SESSVARS_DET (
     VAR_VALUE VARCHAR(MAX) NULL
 );
 
--- eBOOK reports, workspaces and imports (issue 12): report definitions (CLS_BaseConf_ReportesDAL, CLS_CONF_REPORTES), report questions, subsets, saved workspaces.
+-- eBOOK reports, workspaces and imports: report definitions (CLS_BaseConf_ReportesDAL, CLS_CONF_REPORTES), report questions, subsets, saved workspaces.
 IF OBJECT_ID('REPORTES', 'U') IS NULL
 CREATE TABLE REPORTES (
     ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1403,7 +1403,7 @@ CREATE TABLE eBOOK_ImportHeader (
     DbeImportTemplateBook INT NULL
 );
 
--- Welravia (issue 10): CLS_MenuPermitions.GetMenuAll lists the menu nodes of the system database with NIVMEN00_FillAll.
+-- Welravia: CLS_MenuPermitions.GetMenuAll lists the menu nodes of the system database with NIVMEN00_FillAll.
 IF OBJECT_ID('NIVMEN00', 'U') IS NULL
 CREATE TABLE NIVMEN00 (
     CODIGONIVMEN INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1423,7 +1423,7 @@ CREATE TABLE NIVMEN00 (
 IF OBJECT_ID('NIVMEN00_FillAll', 'P') IS NULL
 EXEC('CREATE PROCEDURE NIVMEN00_FillAll AS SELECT * FROM NIVMEN00');
 
--- DefaultBooks, Facturak, Datasets (issue 13): the default books' tables, registered under their book names.
+-- DefaultBooks, Facturak, Datasets: the default books' tables, registered under their book names.
 IF OBJECT_ID('eVisit', 'U') IS NULL
 CREATE TABLE eVisit (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1941,7 +1941,7 @@ SELECT Book, Book, 0, '1', 0, TableName FROM (VALUES
     ('eEstadoCuenta', 'eEstadoCuenta')) AS DefaultBooks (Book, TableName)
 WHERE NOT EXISTS (SELECT * FROM CONF_CTL_BLOQUE WHERE BLOQDS = DefaultBooks.Book);
 
--- Virtual books (issue 12, CLS_BookVirtual): a numeric field's place and source column in Num03; the access rows of a new virtual book's template and book.
+-- Virtual books (CLS_BookVirtual): a numeric field's place and source column in Num03; the access rows of a new virtual book's template and book.
 IF NOT EXISTS (SELECT * FROM sys.columns WHERE object_id = OBJECT_ID('Num03') AND name = 'Plantilla')
 ALTER TABLE Num03 ADD Coord_X SMALLINT NULL, Coord_Y SMALLINT NULL, Dato_Num VARCHAR(255) NULL, Idx_Tab SMALLINT NULL, Letra VARCHAR(3) NULL, Nom_Col VARCHAR(100) NULL, Plantilla INT NULL;
 

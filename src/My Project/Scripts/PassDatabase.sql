@@ -1,6 +1,6 @@
 -- Pass database: users, groups, messages, permissions. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreatePassDatabase, UpgradePassDatabase and UpdatePasswordTable). One batch, no GO.
 
--- DORVOVIK (issues 8 and 9): users, systems, group links, messages, permissions and the login lock table of the Pass database.
+-- DORVOVIK: users, systems, group links, messages, permissions and the login lock table of the Pass database.
 IF OBJECT_ID('USUARIOS', 'U') IS NULL
 CREATE TABLE USUARIOS (
     ID_USUARIOS INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -112,7 +112,7 @@ SELECT u.ID_USUARIOS, p.ID FROM USUARIOS u CROSS JOIN PERMISOS p
 WHERE u.ID_USUARIOS = (SELECT MIN(ID_USUARIOS) FROM USUARIOS) AND p.ID_SISTEMA = @ID_SISTEMA AND p.INDICE = @INDICE
 AND NOT EXISTS (SELECT 1 FROM PERMISOS_USUARIO x WHERE x.ID_USUARIOS = u.ID_USUARIOS AND x.ID_PERMISO = p.ID)');
 
--- Welravia (issue 10): the users' groups (the audit log reads ID, Nombre, Puesto and UserName of USUARIOS).
+-- Welravia: the users' groups (the audit log reads ID, Nombre, Puesto and UserName of USUARIOS).
 IF OBJECT_ID('t_permiso07', 'U') IS NULL
 CREATE TABLE t_permiso07 (INICPW NVARCHAR(10) NOT NULL, group6 NVARCHAR(50) NOT NULL);
 IF OBJECT_ID('DME07INIC', 'P') IS NULL

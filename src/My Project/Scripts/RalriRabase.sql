@@ -1,6 +1,6 @@
 -- Minetra (corporate) database. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateRalriRabase and UpgradeRalriRabase). One batch, no GO.
 
--- DORVOVIK and Corp (issues 8 and 9): the login lock table, super users, group project permissions, usage statistics, corporate projects, users and groups of the Minetra database.
+-- DORVOVIK and Corp: the login lock table, super users, group project permissions, usage statistics, corporate projects, users and groups of the Minetra database.
 IF OBJECT_ID('LOCK_TABLE', 'U') IS NULL
 CREATE TABLE LOCK_TABLE (
     MAC_EQUIPO VARCHAR(50) NOT NULL PRIMARY KEY,
@@ -83,7 +83,7 @@ CREATE TABLE ADM_USUARIOS (
     CGRUPO VARCHAR(20) NULL
 );
 
--- Welravia (issue 10): the configuration record, also read from the Minetra database.
+-- Welravia: the configuration record, also read from the Minetra database.
 IF OBJECT_ID('CONFIG99', 'U') IS NULL
 CREATE TABLE CONFIG99 (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -124,7 +124,7 @@ CREATE TABLE CONFIG99 (
     Sender NVARCHAR(100) NULL
 );
 
--- InternalBooks part 2 (issue 15): processes per module (TAE_PROMODU, read through the view ProcesosModulos under the book's column names) and notification definitions.
+-- Internal books: processes per module (TAE_PROMODU, read through the view ProcesosModulos under the book's column names) and notification definitions.
 IF OBJECT_ID('TAE_PROMODU', 'U') IS NULL
 CREATE TABLE TAE_PROMODU (
     Idprmo INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -232,7 +232,7 @@ CREATE TABLE MINETRA_ResultadoProcesosDet (
     DetData0 VARCHAR(500) NULL, DetData1 VARCHAR(500) NULL, DetData2 VARCHAR(500) NULL, DetData3 VARCHAR(500) NULL, DetData4 VARCHAR(500) NULL, DetData5 VARCHAR(500) NULL, DetData6 VARCHAR(500) NULL, DetData7 VARCHAR(500) NULL, DetData8 VARCHAR(500) NULL, DetData9 VARCHAR(500) NULL, DetData10 VARCHAR(500) NULL, DetData11 VARCHAR(500) NULL, DetData12 VARCHAR(500) NULL, DetData13 VARCHAR(500) NULL, DetData14 VARCHAR(500) NULL, DetData15 VARCHAR(500) NULL, DetData16 VARCHAR(500) NULL, DetData17 VARCHAR(500) NULL, DetData18 VARCHAR(500) NULL, DetData19 VARCHAR(500) NULL,
     ProcessId INT NULL
 );
--- CHK_NET (issue 8): the corporate Projects table (CLS_Project); connection fields are stored encrypted.
+-- CHK_NET: the corporate Projects table (CLS_Project); connection fields are stored encrypted.
 IF OBJECT_ID('Projects', 'U') IS NULL
 CREATE TABLE Projects (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -261,7 +261,7 @@ CREATE TABLE Projects (
     Consecutivo INT NULL
 );
 
--- Internal books, part 1 (issue 14): the Minetra tables of the process-run control records and the notification recipients.
+-- Internal books: the Minetra tables of the process-run control records and the notification recipients.
 IF OBJECT_ID('ControlProcesos', 'U') IS NULL
 CREATE TABLE ControlProcesos (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -289,7 +289,7 @@ CREATE TABLE Encabezado.DestinatariosNotificacion (
     Borrado BIT NOT NULL DEFAULT 0
 );
 
--- Internal books part 3 (issue 16): batch senders (CLS_Sender_DAL).
+-- Internal books: batch senders (CLS_Sender_DAL).
 IF OBJECT_ID('Remitentes_Lote', 'U') IS NULL
 CREATE TABLE Remitentes_Lote (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

@@ -1,6 +1,6 @@
 -- Welravia database: configuration, audit log, menus and their permissions. Makes a new database, brings an older one to this schema, and is harmless on a current one (CreateWelraviaDatabase, UpgradeWelraviaReportDatabase and UpdateWelraviaForm). One batch, no GO.
 
--- Welravia (issue 10): the configuration record, audit log, option types, menu files, ribbon, module and session variables, task lists.
+-- Welravia: the configuration record, audit log, option types, menu files, ribbon, module and session variables, task lists.
 IF OBJECT_ID('CONFIG99', 'U') IS NULL
 CREATE TABLE CONFIG99 (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

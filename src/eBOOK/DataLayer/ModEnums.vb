@@ -31,7 +31,7 @@ Namespace eBOOK.DataLayer
             Public Const masterInternalID_8 As String = "masterInternalID_8"
         End Class
 
-        ' Messages of the internal books' errors (issue 15).
+        ' Messages of the internal books' errors.
         Public Const MsgExcepcion As String = "Ocurrió un error:"
         Public Const MsgExcepcion_1 As String = "Ocurrió un error al actualizar:"
         Public Const MsgExcepcion_2 As String = "Ocurrió un error al insertar:"
