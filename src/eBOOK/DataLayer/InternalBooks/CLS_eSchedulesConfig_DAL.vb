@@ -401,13 +401,11 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim HTN = DT.GetHeaderTableName(SchedulesConfigInfo.AppointmentStatusDataSource)
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
-                Dim GroupByStr As String = String.Empty
                 Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.AppointmentStatusMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
                         SelectList.Append(String.Format("[{0}] As [{1}]", .Id, "Id"))
-                        GroupByStr = String.Format("[{0}]", .Id)
                     End If
                     If Not String.IsNullOrWhiteSpace(.DisplayName) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -423,8 +421,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
-                                        SelectList.ToString,
-                                        GroupByStr
+                                        SelectList.ToString
                                     )
 
                 Dim Resultado As DataTable = SqlHelper.ExecuteDatatable(SqlQuery.ToString, ConnectionString)
@@ -441,13 +438,11 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim HTN = DT.GetHeaderTableName(SchedulesConfigInfo.AppointmentLabelDataSource)
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
-                Dim GroupByStr As String = String.Empty
                 Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.AppointmentLabelMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
                         SelectList.Append(String.Format("[{0}] As [{1}]", .Id, "Id"))
-                        GroupByStr = String.Format("[{0}]", .Id)
                     End If
                     If Not String.IsNullOrWhiteSpace(.DisplayName) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -463,8 +458,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
-                                        SelectList.ToString,
-                                        GroupByStr
+                                        SelectList.ToString
                                     )
 
                 Dim Resultado As DataTable = SqlHelper.ExecuteDatatable(SqlQuery.ToString, ConnectionString)
@@ -481,13 +475,11 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim HTN = DT.GetHeaderTableName(SchedulesConfigInfo.ResourceDataSource)
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
-                Dim GroupByStr As String = String.Empty
                 Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.ResourceMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
                         SelectList.Append(String.Format("[{0}] As [{1}]", .Id, "Id"))
-                        GroupByStr = String.Format("[{0}]", .Id)
                     End If
                     If Not String.IsNullOrWhiteSpace(.DisplayName) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -508,8 +500,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                                       "Order By 1",
                                         HTN,
                                         SelectList.ToString,
-                                        If(String.IsNullOrWhiteSpace(Filter), Nothing, " And " & Filter.Trim),
-                                        GroupByStr
+                                        If(String.IsNullOrWhiteSpace(Filter), Nothing, " And " & Filter.Trim)
                                     )
 
                 Dim Resultado As DataTable = SqlHelper.ExecuteDatatable(SqlQuery.ToString, ConnectionString)
@@ -525,13 +516,11 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim HTN = DT.GetHeaderTableName(SchedulesConfigInfo.ResourceStatusDataSource)
                 If String.IsNullOrWhiteSpace(HTN) Then Throw New Exception(String.Format("El libro '{0}' no se encuentra definido en Formatos o no posee tabla física asignada.", BookName))
 
-                Dim GroupByStr As String = String.Empty
                 Dim SelectList As New Text.StringBuilder()
                 With SchedulesConfigInfo.ResourceStatusMapping
                     If Not String.IsNullOrWhiteSpace(.Id) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
                         SelectList.Append(String.Format("[{0}] As [{1}]", .Id, "Id"))
-                        GroupByStr = String.Format("[{0}]", .Id)
                     End If
                     If Not String.IsNullOrWhiteSpace(.DisplayName) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
@@ -551,8 +540,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 SqlQuery.AppendFormat("Select Distinct {1} From [{0}] " &
                                       "Order By 1",
                                         HTN,
-                                        SelectList.ToString,
-                                        GroupByStr
+                                        SelectList.ToString
                                     )
 
                 Dim Resultado As DataTable = SqlHelper.ExecuteDatatable(SqlQuery.ToString, ConnectionString)
