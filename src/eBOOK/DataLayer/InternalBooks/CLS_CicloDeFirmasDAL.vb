@@ -232,8 +232,6 @@ Namespace eBook.DataLayer.InternalBooks
 
         Public Function GetSimpleHelpTable() As DataTable
             Dim TablaCiclosDeFirmas As DataTable = Nothing
-            Dim crk As New CLS_MAESTRA
-            crk.ConnectionString = ConnectionString
 
             ' The table name comes from the cycle book's own BookName rather than the name
             ' resolved in the constructor. The result is Nothing when that name is empty.
@@ -249,8 +247,6 @@ Namespace eBook.DataLayer.InternalBooks
 
         Public Function GetProcessHelpTable() As DataTable
             Dim TablaProcessCiclosDeFirmas As DataTable = Nothing
-            Dim crk As New CLS_MAESTRA
-            crk.ConnectionString = ConnectionString
 
             Dim ProcesosDeFirmaTable As String = eBOOK.DataLayer.Functions.GetHeaderTableName(iProcesoDeFirmaInfo.BookName)
             If Not String.IsNullOrEmpty(ProcesosDeFirmaTable) Then

@@ -294,7 +294,6 @@ Public Class CLS_IntegratorConfig_DAL
         Try
             Dim FieldsValues As New List(Of CLS_FieldValues)
 
-            Dim NoneDate As Date = New Date(1753, 1, 1)
 
             With EntityObject
                 FieldsValues.Add(New CLS_FieldValues(Consts.FieldDataClass, .Key, FieldType.Clave))

@@ -381,7 +381,6 @@ Public Class CLS_Notificacion_DAL
     Private Function CreateFieldValue(ByVal o As EntityObjects.InternalBooks.CLS_Notificacion_Info) As Generic.List(Of CLS_FieldValues)
         Try
             Dim FieldsValues As New Generic.List(Of CLS_FieldValues)
-            Dim DefaultDate As DateTime = New DateTime(1900, 1, 1)
             With o
                 FieldsValues.Add(New CLS_FieldValues("Notificacion_Codigo", .NotificationCode, ModEnums.FieldType.Clave))
                 FieldsValues.Add(New CLS_FieldValues("Proceso_Codigo", .ProcessCode, ModEnums.FieldType.Clave))

@@ -400,7 +400,6 @@ Namespace eBOOK.DataLayer.InternalBooks
 
             Try
                 Dim HeaderTableName As String = Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
-                Dim EntityObject As New CFE.CLS_PasosFlujoDeTrabajoInfo
 
                 ' Returns one cycle's steps sorted by ClavePaso rather than by OrdenDelPaso. The
                 ' helper's result is passed back without the Nothing-on-empty check the GET
@@ -428,8 +427,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' The theme is reached through the course, so the steps returned belong to this
                 ' cycle and to that course's theme only.
                 Dim IdTema As Integer = SqlHelper.ExecuteScalar(String.Format("SELECT TemaId FROM iCursos WHERE iCursos.Id= {0}", CursoId), ConnectionString)
-
-                Dim EntityObject As New CFE.CLS_PasosFlujoDeTrabajoInfo
 
                 ' Steps come from CU012_ConsultaDePasosPorTema joined to iTemas on the theme key,
                 ' ordered by OrdenDelPaso. Tema and TipoCapacitacion are added as extra columns

@@ -32,7 +32,6 @@ Public Class CLS_ScheduleAppointment
             '--
             If ScheduleConfigInfo IsNot Nothing Then
                 ls_TableName = lo_SystemCLS.GetHeaderTableName(ScheduleConfigInfo.BookId)
-                Dim ls_BookName As String = ScheduleConfigInfo.Code
             Else
                 ls_TableName = lo_SystemCLS.GetHeaderTableName(BookName)
             End If

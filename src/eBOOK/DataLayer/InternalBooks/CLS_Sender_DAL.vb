@@ -421,7 +421,6 @@ Public Class CLS_Sender_DAL
         Try
 
             Dim fields As New List(Of CLS_FieldValues)
-            Dim dtfields As New Date(1900, 1, 1)
 
 
             With EntityObject

@@ -277,7 +277,6 @@ Public Class CLS_eControlLayout_DAL
 
       'Llenar la lista de elementos con los valores correspondientes del objeto a mapear
       'NOTA: Si se requiere asignar un valor No numérico y es requerido, no debe ser vacío, sino 'NULL'
-      Dim defaultDate As Date = New Date(1753, 1, 1)
 
       With EntityObject
         values.Add(New CLS_FieldValues(CLS_eControlLayout_Info.EnumFields.FormName.ToString, .FormName, FieldType.Clave))

@@ -96,7 +96,6 @@ Namespace eBook.DataLayer.InternalBooks
     Private Function ConvertEntityObjectToValuesList(ByVal EntityObject As CLS_eLayoutFieldValidation_Info) As List(Of CLS_FieldValues)
       Try
         Dim FieldValues As New List(Of CLS_FieldValues)
-        Dim dcto As New DateTime(1753, 1, 1)
         With EntityObject
           ' Column names must match the ones read in ConvertDataRowToEntityObject. Id is never
           ' part of this list.

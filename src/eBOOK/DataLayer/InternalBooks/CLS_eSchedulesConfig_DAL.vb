@@ -271,7 +271,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     If Not String.IsNullOrWhiteSpace(.AppointmentId) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
                         SelectList.Append(String.Format("[{0}] As [{1}]", .AppointmentId, "AppointmentId"))
-                        Dim MapStr As String = String.Format("[{0}]", .AppointmentId)
                     End If
                     If Not String.IsNullOrWhiteSpace(.Subject) Then
                         If SelectList.Length > 0 Then SelectList.Append(",")
