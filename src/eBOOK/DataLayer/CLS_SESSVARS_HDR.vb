@@ -42,7 +42,7 @@ Namespace eBOOK.DataLayer
         End Sub
 
         ''' <summary>
-        ''' The Create_Date property is ignored here; the database's Sysdate is stored. Session_Id
+        ''' The Create_Date property is ignored here; the database's GETDATE() is stored. Session_Id
         ''' is not set on this object afterwards. -1 means the call threw.
         ''' </summary>
         Public Function Insert() As Integer
