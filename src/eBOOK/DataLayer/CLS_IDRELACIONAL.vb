@@ -78,7 +78,7 @@ Namespace eBOOK.DataLayer
                         Tab_Ayuda = R("TAB_Ayuda").ToString.Trim()
                         Campo_Ayuda = R("Cpo_Ayuda").ToString.Trim()
                         If Not IsDBNull(R("Enc_DetAyuda")) Then Enc_DetAyuda = CInt(R("Enc_DetAyuda"))
-                        If Not IsDBNull(R("Tipo_Ayuda")) AndAlso CType(R("Tipo_Ayuda").ToString.Trim.ToUpper, String) = "M" Then
+                        If Not IsDBNull(R("Tipo_Ayuda")) AndAlso R("Tipo_Ayuda").ToString.Trim.ToUpper = "M" Then
                             Tipo_Ayuda = ModEnums.HelpType.Multiple
                         Else
                             Tipo_Ayuda = ModEnums.HelpType.Unique

@@ -181,7 +181,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 ' without a Return. It then gives the Integer default, 0.
                 If ((VTableName IsNot Nothing) AndAlso (VTableName.Trim <> String.Empty)) Then
 
-                    Return CInt(SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM {0} WHERE " & FO.INT_ID & "={1}", VTableName, CategoryId), Me.ConnectionString))
+                    Return SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM {0} WHERE " & FO.INT_ID & "={1}", VTableName, CategoryId), Me.ConnectionString)
 
                 End If
 
