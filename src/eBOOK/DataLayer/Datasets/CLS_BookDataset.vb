@@ -166,11 +166,11 @@ Public Class CLS_BookDataset
                 HeaderCommBuilder.QuotePrefix = "["
                 HeaderCommBuilder.QuoteSuffix = "]"
 
-                _HeaderDA.SelectCommand.CommandTimeout = CInt("3600")
+                _HeaderDA.SelectCommand.CommandTimeout = 3600
 
                 _HeaderDA.InsertCommand =
                     CLS_BookDataAdapter.GetBookInsertCommand(HeaderCommBuilder.GetInsertCommand(True))
-                _HeaderDA.InsertCommand.CommandTimeout = CInt("3600")
+                _HeaderDA.InsertCommand.CommandTimeout = 3600
 
                 _HeaderDA.DeleteCommand = CLS_BookDataAdapter.GetBookDeleteCommand(TableName,
                                                                                    HeaderCommBuilder.GetDeleteCommand(
@@ -219,12 +219,12 @@ Public Class CLS_BookDataset
                 HeaderCommBuilder.QuotePrefix = "["
                 HeaderCommBuilder.QuoteSuffix = "]"
 
-                _HeaderDA.SelectCommand.CommandTimeout = CInt("3600")
+                _HeaderDA.SelectCommand.CommandTimeout = 3600
                 _HeaderDA.SelectCommand.Transaction = Transaccion.Transaction
 
                 _HeaderDA.InsertCommand =
                     CLS_BookDataAdapter.GetBookInsertCommand(HeaderCommBuilder.GetInsertCommand(True))
-                _HeaderDA.InsertCommand.CommandTimeout = CInt("3600")
+                _HeaderDA.InsertCommand.CommandTimeout = 3600
                 _HeaderDA.InsertCommand.Transaction = Transaccion.Transaction
 
                 _HeaderDA.DeleteCommand = CLS_BookDataAdapter.GetBookDeleteCommand(TableName,
@@ -423,11 +423,11 @@ Public Class CLS_BookDataset
                 tmpCB.QuotePrefix = "["
                 tmpCB.QuoteSuffix = "]"
 
-                _DetailsDA.SelectCommand.CommandTimeout = CInt("3600")
+                _DetailsDA.SelectCommand.CommandTimeout = 3600
 
                 _DetailsDA.InsertCommand =
                     CLS_BookDataAdapter.GetBookDetInsertCommand(tmpCB.GetInsertCommand(True))
-                _DetailsDA.InsertCommand.CommandTimeout = CInt("3600")
+                _DetailsDA.InsertCommand.CommandTimeout = 3600
 
                 _DetailsDA.DeleteCommand = CLS_BookDataAdapter.GetBookDetDeleteCommand(TableNameDet,
                                                                                        tmpCB.GetDeleteCommand(True))
