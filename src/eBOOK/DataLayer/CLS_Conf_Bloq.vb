@@ -146,7 +146,7 @@ Public Class CLS_Conf_Bloq
                                                                 ("'," & vbCrLf & "BLOQPARAMPRE = '") & sqlEscape(.OptionalParameters) & _
                                                                 ("'," & vbCrLf & "BLOQNPREPRO = '") & sqlEscape(.MandatoryProcess) & _
                                                                 ("'," & vbCrLf & "BLOQNPARAMPRE = '") & sqlEscape(.MandatoryParameters) & _
-                                                                ("'," & vbCrLf & "ISVIRTUAL = '") & IIf(.IsVirtualBook, 1, 0) & _
+                                                                ("'," & vbCrLf & "ISVIRTUAL = '") & IIf(.IsVirtualBook, FLGVIRTUAL, FLGNOVIRTUAL) & _
                                                                 ("'," & vbCrLf & "ISWORKSPACE = ") & IIf(.IsWorkSpace, 1, 0) & _
                                                                 ("," & vbCrLf & "ISINTERNAL = ") & IIf(.IsInternalBook, 1, 0) & _
                                                                 ("," & vbCrLf & "ISEXCEL = ") & IIf(.IsExcelBook, 1, 0) & _
@@ -303,7 +303,7 @@ Public Class CLS_Conf_Bloq
                 If Not IsDBNull(Row.Item("BLOQPOS")) Then
                     .Position = CInt(Row.Item("BLOQPOS"))
                 End If
-                If Not IsDBNull(Row.Item("BLOQEST")) AndAlso Row.Item("BLOQEST").ToString.Trim.ToUpper = "M" Then
+                If Not IsDBNull(Row.Item("BLOQEST")) AndAlso Row.Item("BLOQEST").ToString.Trim.ToUpper = FLGMONTHLYBOOK Then
                     .isMonthlyBook = True
                 End If
                 .Report2 = Row.Item("BLOQREP2").ToString.Trim
@@ -311,7 +311,7 @@ Public Class CLS_Conf_Bloq
                 .OptionalParameters = Row.Item("BLOQPARAMPRE").ToString.Trim
                 .MandatoryProcess = Row.Item("BLOQNPREPRO").ToString.Trim
                 .MandatoryParameters = Row.Item("BLOQNPARAMPRE").ToString.Trim
-                If Not IsDBNull(Row.Item("ISVIRTUAL")) AndAlso Row.Item("ISVIRTUAL") = 1 Then
+                If Not IsDBNull(Row.Item("ISVIRTUAL")) AndAlso Row.Item("ISVIRTUAL") = FLGVIRTUAL Then
                     .IsVirtualBook = True
                 End If
                 If Not IsDBNull(Row.Item("ISWORKSPACE")) Then
@@ -391,7 +391,7 @@ Public Class CLS_Conf_Bloq
                 If Not IsDBNull(Row.Item("BLOQPOS")) Then
                     .Position = CInt(Row.Item("BLOQPOS"))
                 End If
-                If Not IsDBNull(Row.Item("BLOQEST")) AndAlso Row.Item("BLOQEST").ToString.Trim.ToUpper = "M" Then
+                If Not IsDBNull(Row.Item("BLOQEST")) AndAlso Row.Item("BLOQEST").ToString.Trim.ToUpper = FLGMONTHLYBOOK Then
                     .isMonthlyBook = True
                 End If
                 .Report2 = Row.Item("BLOQREP2").ToString.Trim
@@ -399,7 +399,7 @@ Public Class CLS_Conf_Bloq
                 .OptionalParameters = Row.Item("BLOQPARAMPRE").ToString.Trim
                 .MandatoryProcess = Row.Item("BLOQNPREPRO").ToString.Trim
                 .MandatoryParameters = Row.Item("BLOQNPARAMPRE").ToString.Trim
-                If Not IsDBNull(Row.Item("ISVIRTUAL")) AndAlso Row.Item("ISVIRTUAL") = 1 Then
+                If Not IsDBNull(Row.Item("ISVIRTUAL")) AndAlso Row.Item("ISVIRTUAL") = FLGVIRTUAL Then
                     .IsVirtualBook = True
                 End If
                 If Not IsDBNull(Row.Item("ISWORKSPACE")) Then
