@@ -201,9 +201,7 @@ Namespace eBOOK.DataLayer
 
 
                         'Updates the entry of the Header table
-                        sql = ""
-
-                        sql &= "update " & HdrTbl & " set " _
+                        sql = "update " & HdrTbl & " set " _
                                 & "DbeInsertador = '" & LORVAVEX.PROCNASA.sqlEscape(User) & "', DbeFecha = GETDATE()" _
                                 & ", DbeHdrBook = " & Me.HeaderBook & ", DbeHdrDetail = " & Me.DetailBook & ", DbeImportTemplateBook = " & Me.ImportBook _
                                 & " where DbeSetfBook = " & Math.Abs(Me.Id) _
