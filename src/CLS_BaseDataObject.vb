@@ -17,21 +17,21 @@ Public Class CLS_BaseDataObject
         Dim cmd As New SqlCommand(CommandText, cnn)
         Dim result As Integer
         Try
-        ' Non-query and scalar calls allow 120 seconds, while ExecuteDatatable allows 480.
-        cmd.CommandTimeout = 120
-        If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
+            ' Non-query and scalar calls allow 120 seconds, while ExecuteDatatable allows 480.
+            cmd.CommandTimeout = 120
+            If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
 
-        ' If the command throws, the Finally block below still closes and disposes.
-        result = cmd.ExecuteNonQuery()
+            ' If the command throws, the Finally block below still closes and disposes.
+            result = cmd.ExecuteNonQuery()
 
         Finally
-        cnn.Close()
-        If cnn IsNot Nothing Then
-            cnn.Dispose()
-        End If
-        If cmd IsNot Nothing Then
-            cmd.Dispose()
-        End If
+            cnn.Close()
+            If cnn IsNot Nothing Then
+                cnn.Dispose()
+            End If
+            If cmd IsNot Nothing Then
+                cmd.Dispose()
+            End If
         End Try
         Return result
     End Function
@@ -42,19 +42,19 @@ Public Class CLS_BaseDataObject
         Dim cmd As New SqlCommand(CommandText, cnn)
         Dim result As Object = Nothing
         Try
-        cmd.CommandTimeout = 120
-        If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
+            cmd.CommandTimeout = 120
+            If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
 
-        result = cmd.ExecuteScalar()
+            result = cmd.ExecuteScalar()
 
         Finally
-        cnn.Close()
-        If cnn IsNot Nothing Then
-            cnn.Dispose()
-        End If
-        If cmd IsNot Nothing Then
-            cmd.Dispose()
-        End If
+            cnn.Close()
+            If cnn IsNot Nothing Then
+                cnn.Dispose()
+            End If
+            If cmd IsNot Nothing Then
+                cmd.Dispose()
+            End If
         End Try
         Return result
     End Function
@@ -67,19 +67,19 @@ Public Class CLS_BaseDataObject
         If (ParamNames IsNot Nothing) Then ExecuteParams(cmd, ParamNames, ParamValues)
         Dim dpt As New SqlDataAdapter(cmd)
         Try
-        ' Fill returns an empty table, not Nothing, when the query yields no rows.
-        dpt.Fill(dtb)
+            ' Fill returns an empty table, not Nothing, when the query yields no rows.
+            dpt.Fill(dtb)
         Finally
-        cnn.Close()
-        If cnn IsNot Nothing Then
-            cnn.Dispose()
-        End If
-        If cmd IsNot Nothing Then
-            cmd.Dispose()
-        End If
-        If dpt IsNot Nothing Then
-            dpt.Dispose()
-        End If
+            cnn.Close()
+            If cnn IsNot Nothing Then
+                cnn.Dispose()
+            End If
+            If cmd IsNot Nothing Then
+                cmd.Dispose()
+            End If
+            If dpt IsNot Nothing Then
+                dpt.Dispose()
+            End If
         End Try
         Return dtb
     End Function

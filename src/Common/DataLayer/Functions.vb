@@ -68,58 +68,58 @@ Public Module Functions
 
                 Using objConn As New SqlConnection(ConnectionString)
 
-                objConn.Open()
+                    objConn.Open()
 
-                Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SQLStatement.Trim, InStr(SQLStatement.Trim.ToUpper(), "FROM")), objConn)
-                Try
-                    ProgressMaximum = CInt(objCommand.ExecuteScalar())
-                Catch exCount As SqlException
-                    ProgressMaximum = 0
-                End Try
-                ProgressValue = 0
+                    Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SQLStatement.Trim, InStr(SQLStatement.Trim.ToUpper(), "FROM")), objConn)
+                    Try
+                        ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                    Catch exCount As SqlException
+                        ProgressMaximum = 0
+                    End Try
+                    ProgressValue = 0
 
-                objCommand = New SqlCommand(SQLStatement, objConn)
-                Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
+                    objCommand = New SqlCommand(SQLStatement, objConn)
+                    Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
 
-                Dim dtSchema As DataTable = DataReader.GetSchemaTable()
-                Dim objTableTemp As DataTable
-                Dim objNewRow As DataRow
+                    Dim dtSchema As DataTable = DataReader.GetSchemaTable()
+                    Dim objTableTemp As DataTable
+                    Dim objNewRow As DataRow
 
-                If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
+                    If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
 
-                    objTableTemp = New DataTable()
+                        objTableTemp = New DataTable()
 
-                    For Each drow As DataRow In dtSchema.Rows
-                        objTableTemp.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
-                    Next
+                        For Each drow As DataRow In dtSchema.Rows
+                            objTableTemp.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
+                        Next
 
-                Else
-                    Throw New Exception("Problema al obtener el esquema de la tabla")
+                    Else
+                        Throw New Exception("Problema al obtener el esquema de la tabla")
 
-                End If
-
-
-                Do While DataReader.Read()
-
-                    objNewRow = objTableTemp.NewRow
-                    Dim FieldValues(objTableTemp.Columns.Count - 1) As Object
-
-                    DataReader.GetValues(FieldValues)
-
-                    objNewRow.ItemArray = FieldValues
-
-                    objTableTemp.Rows.Add(objNewRow)
-
-                    If ProgressValue < ProgressMaximum Then
-                        ProgressValue += 1
                     End If
-                Loop
 
-                DataReader.Close()
-                objConn.Close()
-                objConn.Dispose()
 
-                objTable = objTableTemp
+                    Do While DataReader.Read()
+
+                        objNewRow = objTableTemp.NewRow
+                        Dim FieldValues(objTableTemp.Columns.Count - 1) As Object
+
+                        DataReader.GetValues(FieldValues)
+
+                        objNewRow.ItemArray = FieldValues
+
+                        objTableTemp.Rows.Add(objNewRow)
+
+                        If ProgressValue < ProgressMaximum Then
+                            ProgressValue += 1
+                        End If
+                    Loop
+
+                    DataReader.Close()
+                    objConn.Close()
+                    objConn.Dispose()
+
+                    objTable = objTableTemp
                 End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
@@ -144,42 +144,42 @@ Public Module Functions
                 Dim objTableTemp As DataTable
                 Using objConn As New SqlConnection(ConnectionString)
 
-                objConn.Open()
+                    objConn.Open()
 
-                Dim objCommand As New SqlCommand(SQLStatement, objConn)
-                Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
+                    Dim objCommand As New SqlCommand(SQLStatement, objConn)
+                    Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
 
-                Dim dtSchema As DataTable = DataReader.GetSchemaTable()
-                Dim objNewRow As DataRow
+                    Dim dtSchema As DataTable = DataReader.GetSchemaTable()
+                    Dim objNewRow As DataRow
 
-                If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
+                    If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
 
-                    objTableTemp = New DataTable()
+                        objTableTemp = New DataTable()
 
-                    For Each drow As DataRow In dtSchema.Rows
-                        objTableTemp.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
-                    Next
-                Else
-                    Throw New Exception("Problema al obtener el esquema de la tabla")
-                End If
+                        For Each drow As DataRow In dtSchema.Rows
+                            objTableTemp.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
+                        Next
+                    Else
+                        Throw New Exception("Problema al obtener el esquema de la tabla")
+                    End If
 
-                Do While DataReader.Read()
-                    objNewRow = objTableTemp.NewRow
+                    Do While DataReader.Read()
+                        objNewRow = objTableTemp.NewRow
 
-                    Dim FieldValues(objTableTemp.Columns.Count - 1) As Object
+                        Dim FieldValues(objTableTemp.Columns.Count - 1) As Object
 
-                    DataReader.GetValues(FieldValues)
+                        DataReader.GetValues(FieldValues)
 
-                    objNewRow.ItemArray = FieldValues
+                        objNewRow.ItemArray = FieldValues
 
-                    objTableTemp.Rows.Add(objNewRow)
-                Loop
+                        objTableTemp.Rows.Add(objNewRow)
+                    Loop
 
-                DataReader.Close()
-                objConn.Close()
-                objConn.Dispose()
+                    DataReader.Close()
+                    objConn.Close()
+                    objConn.Dispose()
 
-                objTable = objTableTemp
+                    objTable = objTableTemp
                 End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)

@@ -80,32 +80,32 @@ Public Class DBF
             ProgressMaximum = ExecuteScalar(Connection, sQry) : ProgressValue = 0
             Using cmd As New OleDbCommand(Query, Connection)
                 Using rdr As OleDbDataReader = cmd.ExecuteReader
-                mSchemaTable = rdr.GetSchemaTable
-                If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
-                    mTable = New DataTable()
-                    ' Each column's name and type come from a field of the reader's schema row.
-                    ' The type is resolved from its name by Type.GetType.
-                    For Each row As DataRow In mSchemaTable.Rows
-                        mTable.Columns.Add(row.Item(ag.ec(1335827487)).ToString, _
-                                           Type.GetType(row.Item(ag.ec(1335827470)).ToString()))
-                    Next
-                Else
-                    Throw New Exception(ag.ec(1335827583))
-                End If
-                If rdr.HasRows Then
-                    Do While rdr.Read
-                        Dim mRow As DataRow = mTable.NewRow
-                        ' The array is sized to the column count, so GetValues fills exactly one
-                        ' slot per column in reader order.
-                        Dim x(mTable.Columns.Count - 1) As Object
-                        rdr.GetValues(x) : mRow.ItemArray = x
-                        mTable.Rows.Add(mRow)
-                        ' The cap holds ProgressValue at ProgressMaximum when more rows arrive
-                        ' than were counted.
-                        If ProgressValue < ProgressMaximum Then ProgressValue += 1
-                    Loop
-                End If
-                rdr.Close()
+                    mSchemaTable = rdr.GetSchemaTable
+                    If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
+                        mTable = New DataTable()
+                        ' Each column's name and type come from a field of the reader's schema row.
+                        ' The type is resolved from its name by Type.GetType.
+                        For Each row As DataRow In mSchemaTable.Rows
+                            mTable.Columns.Add(row.Item(ag.ec(1335827487)).ToString, _
+                                               Type.GetType(row.Item(ag.ec(1335827470)).ToString()))
+                        Next
+                    Else
+                        Throw New Exception(ag.ec(1335827583))
+                    End If
+                    If rdr.HasRows Then
+                        Do While rdr.Read
+                            Dim mRow As DataRow = mTable.NewRow
+                            ' The array is sized to the column count, so GetValues fills exactly one
+                            ' slot per column in reader order.
+                            Dim x(mTable.Columns.Count - 1) As Object
+                            rdr.GetValues(x) : mRow.ItemArray = x
+                            mTable.Rows.Add(mRow)
+                            ' The cap holds ProgressValue at ProgressMaximum when more rows arrive
+                            ' than were counted.
+                            If ProgressValue < ProgressMaximum Then ProgressValue += 1
+                        Loop
+                    End If
+                    rdr.Close()
                 End Using
             End Using
         Catch ex As Exception

@@ -146,27 +146,27 @@ Public Class MSAccess
             Catch : End Try
             Using cmd As New OleDbCommand(Query, Connection)
                 Using rdr As OleDbDataReader = cmd.ExecuteReader
-                mSchemaTable = rdr.GetSchemaTable
-                If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
-                    mTable = New DataTable()
-                    For Each row As DataRow In mSchemaTable.Rows
-                        mTable.Columns.Add(row.Item(ag.ec(1335827487)).ToString, _
-                                           Type.GetType(row.Item(ag.ec(1335827470)).ToString()))
-                    Next
-                Else
-                    Throw New Exception(ag.ec(1335827583))
-                End If
-                If rdr.HasRows Then
-                    Do While rdr.Read
-                        Dim mRow As DataRow = mTable.NewRow
-                        ' One slot per column, filled by GetValues in reader order.
-                        Dim x(mTable.Columns.Count - 1) As Object
-                        rdr.GetValues(x) : mRow.ItemArray = x
-                        mTable.Rows.Add(mRow)
-                        If ProgressValue < ProgressMaximum Then ProgressValue += 1
-                    Loop
-                End If
-                rdr.Close()
+                    mSchemaTable = rdr.GetSchemaTable
+                    If Not mSchemaTable Is Nothing AndAlso mSchemaTable.Rows.Count > 0 Then
+                        mTable = New DataTable()
+                        For Each row As DataRow In mSchemaTable.Rows
+                            mTable.Columns.Add(row.Item(ag.ec(1335827487)).ToString, _
+                                               Type.GetType(row.Item(ag.ec(1335827470)).ToString()))
+                        Next
+                    Else
+                        Throw New Exception(ag.ec(1335827583))
+                    End If
+                    If rdr.HasRows Then
+                        Do While rdr.Read
+                            Dim mRow As DataRow = mTable.NewRow
+                            ' One slot per column, filled by GetValues in reader order.
+                            Dim x(mTable.Columns.Count - 1) As Object
+                            rdr.GetValues(x) : mRow.ItemArray = x
+                            mTable.Rows.Add(mRow)
+                            If ProgressValue < ProgressMaximum Then ProgressValue += 1
+                        Loop
+                    End If
+                    rdr.Close()
                 End Using
             End Using
         Catch ex As Exception

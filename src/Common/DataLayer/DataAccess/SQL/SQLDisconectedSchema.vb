@@ -15,46 +15,46 @@ Public Class SQLDisconectedSchema
 
                 Using objConn As New SqlConnection(ConnectionString)
 
-                objConn.Open()
+                    objConn.Open()
 
-                Dim objCommand As New SqlCommand(SelectStatement, objConn)
-                Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
+                    Dim objCommand As New SqlCommand(SelectStatement, objConn)
+                    Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
 
-                Dim dtSchema As DataTable = DataReader.GetSchemaTable()
-                Dim objTable As DataTable
-                Dim objNewRow As DataRow
+                    Dim dtSchema As DataTable = DataReader.GetSchemaTable()
+                    Dim objTable As DataTable
+                    Dim objNewRow As DataRow
 
-                If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
+                    If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
 
-                    objTable = New DataTable()
+                        objTable = New DataTable()
 
-                    For Each drow As DataRow In dtSchema.Rows
-                        objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
+                        For Each drow As DataRow In dtSchema.Rows
+                            objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
 
-                    Next
+                        Next
 
-                Else
-                    Throw New Exception("Problema al obtener el esquema de la tabla")
+                    Else
+                        Throw New Exception("Problema al obtener el esquema de la tabla")
 
-                End If
+                    End If
 
-                Do While DataReader.Read()
-                    objNewRow = objTable.NewRow
+                    Do While DataReader.Read()
+                        objNewRow = objTable.NewRow
 
-                    Dim FieldValues(objTable.Columns.Count - 1) As Object
+                        Dim FieldValues(objTable.Columns.Count - 1) As Object
 
-                    DataReader.GetValues(FieldValues)
+                        DataReader.GetValues(FieldValues)
 
-                    objNewRow.ItemArray = FieldValues
+                        objNewRow.ItemArray = FieldValues
 
-                    objTable.Rows.Add(objNewRow)
-                Loop
+                        objTable.Rows.Add(objNewRow)
+                    Loop
 
-                DataReader.Close()
-                objConn.Close()
-                objConn.Dispose()
+                    DataReader.Close()
+                    objConn.Close()
+                    objConn.Dispose()
 
-                Return objTable
+                    Return objTable
                 End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
@@ -77,58 +77,58 @@ Public Class SQLDisconectedSchema
 
                 Using objConn As New SqlConnection(ConnectionString)
 
-                objConn.Open()
-                Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SelectStatement.Trim, InStr(SelectStatement.Trim.ToUpper(), "FROM")), objConn)
-                Try
-                    ProgressMaximum = CInt(objCommand.ExecuteScalar())
-                Catch exCount As SqlException
-                    ProgressMaximum = 0
-                End Try
-                ProgressValue = 0
+                    objConn.Open()
+                    Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SelectStatement.Trim, InStr(SelectStatement.Trim.ToUpper(), "FROM")), objConn)
+                    Try
+                        ProgressMaximum = CInt(objCommand.ExecuteScalar())
+                    Catch exCount As SqlException
+                        ProgressMaximum = 0
+                    End Try
+                    ProgressValue = 0
 
-                objCommand = New SqlCommand(SelectStatement, objConn)
-                Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
+                    objCommand = New SqlCommand(SelectStatement, objConn)
+                    Dim DataReader As SqlDataReader = objCommand.ExecuteReader()
 
-                Dim dtSchema As DataTable = DataReader.GetSchemaTable()
-                Dim objTable As DataTable
-                Dim objNewRow As DataRow
+                    Dim dtSchema As DataTable = DataReader.GetSchemaTable()
+                    Dim objTable As DataTable
+                    Dim objNewRow As DataRow
 
-                If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
+                    If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
 
-                    objTable = New DataTable()
+                        objTable = New DataTable()
 
-                    For Each drow As DataRow In dtSchema.Rows
-                        objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
+                        For Each drow As DataRow In dtSchema.Rows
+                            objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
 
-                    Next
+                        Next
 
-                Else
-                    Throw New Exception("Problema al obtener el esquema de la tabla")
+                    Else
+                        Throw New Exception("Problema al obtener el esquema de la tabla")
 
-                End If
-
-
-                Do While DataReader.Read()
-
-                    objNewRow = objTable.NewRow
-                    Dim FieldValues(objTable.Columns.Count - 1) As Object
-
-                    DataReader.GetValues(FieldValues)
-
-                    objNewRow.ItemArray = FieldValues
-
-                    objTable.Rows.Add(objNewRow)
-
-                    If ProgressValue < ProgressMaximum Then
-                        ProgressValue += 1
                     End If
-                Loop
 
-                DataReader.Close()
-                objConn.Close()
-                objConn.Dispose()
 
-                Return objTable
+                    Do While DataReader.Read()
+
+                        objNewRow = objTable.NewRow
+                        Dim FieldValues(objTable.Columns.Count - 1) As Object
+
+                        DataReader.GetValues(FieldValues)
+
+                        objNewRow.ItemArray = FieldValues
+
+                        objTable.Rows.Add(objNewRow)
+
+                        If ProgressValue < ProgressMaximum Then
+                            ProgressValue += 1
+                        End If
+                    Loop
+
+                    DataReader.Close()
+                    objConn.Close()
+                    objConn.Dispose()
+
+                    Return objTable
                 End Using
             Else
                 Throw New Exception(SQLErrorMessages.InvalidQuery)
@@ -274,60 +274,60 @@ Public Class SQLDisconectedSchema
             If (Not String.IsNullOrEmpty(SPName)) AndAlso (Not String.IsNullOrEmpty(ConnectionString)) Then
 
                 Using dbConnection As New SqlConnection(ConnectionString)
-                dbConnection.Open()
+                    dbConnection.Open()
 
-                Dim objCommand As New SqlCommand(SPName, dbConnection)
-                objCommand.CommandType = CommandType.StoredProcedure
-                objCommand.CommandTimeout = 120
+                    Dim objCommand As New SqlCommand(SPName, dbConnection)
+                    objCommand.CommandType = CommandType.StoredProcedure
+                    objCommand.CommandTimeout = 120
 
-                Dim objTable As DataTable
-                Dim objNewRow As DataRow
-                Dim Param As Object
-                Dim FieldValues() As Object
+                    Dim objTable As DataTable
+                    Dim objNewRow As DataRow
+                    Dim Param As Object
+                    Dim FieldValues() As Object
 
-                If ParameterValues IsNot Nothing AndAlso ParameterValues.Count > 0 Then
+                    If ParameterValues IsNot Nothing AndAlso ParameterValues.Count > 0 Then
 
-                    For Each Param In ParameterValues.Keys
-                        objCommand.Parameters.AddWithValue(Param.ToString(), ParameterValues(Param))
-                    Next
+                        For Each Param In ParameterValues.Keys
+                            objCommand.Parameters.AddWithValue(Param.ToString(), ParameterValues(Param))
+                        Next
 
-                End If
+                    End If
 
-                Dim dataReader As SqlDataReader = objCommand.ExecuteReader()
-                Dim dtSchema As DataTable = dataReader.GetSchemaTable
+                    Dim dataReader As SqlDataReader = objCommand.ExecuteReader()
+                    Dim dtSchema As DataTable = dataReader.GetSchemaTable
 
-                If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
+                    If dtSchema IsNot Nothing AndAlso dtSchema.Rows.Count > 0 Then
 
-                    objTable = New DataTable()
+                        objTable = New DataTable()
 
-                    For Each drow As DataRow In dtSchema.Rows
-                        objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
+                        For Each drow As DataRow In dtSchema.Rows
+                            objTable.Columns.Add(drow.Item("ColumnName").ToString(), System.Type.GetType(drow.Item("DataType").ToString()))
 
-                    Next
+                        Next
 
-                Else
-                    Throw New Exception("Problema al obtener el esquema de la tabla")
+                    Else
+                        Throw New Exception("Problema al obtener el esquema de la tabla")
 
-                End If
+                    End If
 
-                Do While dataReader.Read()
+                    Do While dataReader.Read()
 
-                    objNewRow = objTable.NewRow
+                        objNewRow = objTable.NewRow
 
-                    ReDim FieldValues(objTable.Columns.Count - 1)
+                        ReDim FieldValues(objTable.Columns.Count - 1)
 
-                    dataReader.GetValues(FieldValues)
+                        dataReader.GetValues(FieldValues)
 
-                    objNewRow.ItemArray = FieldValues
+                        objNewRow.ItemArray = FieldValues
 
-                    objTable.Rows.Add(objNewRow)
-                Loop
+                        objTable.Rows.Add(objNewRow)
+                    Loop
 
-                dataReader.Close()
-                dbConnection.Close()
-                dbConnection.Dispose()
+                    dataReader.Close()
+                    dbConnection.Close()
+                    dbConnection.Dispose()
 
-                Return objTable
+                    Return objTable
                 End Using
 
             Else
@@ -361,32 +361,32 @@ Public Class SQLDisconectedSchema
                 Connection = New SqlConnection(ConnectionString)
                 Using Connection
 
-                Connection.Open()
+                    Connection.Open()
 
-                Command = New SqlCommand(SPName, Connection)
+                    Command = New SqlCommand(SPName, Connection)
 
-                Dim Value As Object
+                    Dim Value As Object
 
-                Using Command
-                    Command.CommandType = CommandType.StoredProcedure
-                    Command.CommandTimeout = 90
+                    Using Command
+                        Command.CommandType = CommandType.StoredProcedure
+                        Command.CommandTimeout = 90
 
-                    If ParameterValues IsNot Nothing AndAlso ParameterValues.Count > 0 Then
+                        If ParameterValues IsNot Nothing AndAlso ParameterValues.Count > 0 Then
 
-                        For Each Param In ParameterValues.Keys
-                            Command.Parameters.AddWithValue(Param.ToString(), ParameterValues(Param))
-                        Next
+                            For Each Param In ParameterValues.Keys
+                                Command.Parameters.AddWithValue(Param.ToString(), ParameterValues(Param))
+                            Next
 
-                    End If
+                        End If
 
-                    Value = Command.ExecuteScalar
+                        Value = Command.ExecuteScalar
 
-                End Using
+                    End Using
 
-                Connection.Close()
-                Connection.Dispose()
+                    Connection.Close()
+                    Connection.Dispose()
 
-                Return Value
+                    Return Value
                 End Using
 
             Else
