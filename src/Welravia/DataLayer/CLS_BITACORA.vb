@@ -59,7 +59,7 @@ Namespace Welravia.DataLayer
                     query.AppendFormat("VALUES ( {0}, '{1}' ,{2}, '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}', '{10}')",
                                        User.ID, Date.Now.ToString("s"), CInt(LogType), sqlEscape(LogMessage),
                                        sqlEscape(StationName), sqlEscape(If(SateliteProductName, String.Empty)), sqlEscape(If(formName, String.Empty)), sqlEscape(If(User.Iniciales, String.Empty)),
-                                       Integer.Parse(CStr(CInt(element))), sqlEscape(If(Version, String.Empty)), sqlEscape(If(User.Nombre, String.Empty)))
+                                       CInt(element), sqlEscape(If(Version, String.Empty)), sqlEscape(If(User.Nombre, String.Empty)))
 
                     query.AppendLine()
                     query.AppendLine("SELECT SCOPE_IDENTITY()")
