@@ -6,18 +6,18 @@ Namespace Welravia.DataLayer
 Public Class CLS_EXEC02
 
 #Region "Declarations"
-    Private fs As String
+    Private _ConnectionString As String
 #End Region
 
 #Region "Constructors"
     Sub New()
         If Not (PROCNASA.GLOBAL.CONFIG Is Nothing) Then
-            fs = PROCNASA.GLOBAL.CONFIG.WelraviaConnectionString
+            _ConnectionString = PROCNASA.GLOBAL.CONFIG.WelraviaConnectionString
         End If
     End Sub
 
     Sub New(ByVal ConnectionString As String)
-        fs = ConnectionString
+        _ConnectionString = ConnectionString
     End Sub
 
 #End Region
@@ -28,10 +28,10 @@ Public Class CLS_EXEC02
     ''' </summary>
     Public Property ConnectionString As String
         Get
-            Return fs
+            Return _ConnectionString
         End Get
         Set(ByVal value As String)
-            fs = value
+            _ConnectionString = value
         End Set
     End Property
 
@@ -54,7 +54,7 @@ Public Class CLS_EXEC02
                    "'  ,'" + PROCNASA.Funciones.sqlEscape(.Icon) + "')" + _
                      "  SELECT @@IDENTITY "
 
-                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, fs)
+                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, _ConnectionString)
                 End With
             Else
                 Throw New Exception("Se requiere una instancia válida para el ejecutable.")
@@ -83,7 +83,7 @@ Public Class CLS_EXEC02
                            PROCNASA.Funciones.sqlEscape(.Path), _
                            PROCNASA.Funciones.sqlEscape(.Icon), _
                            .Id)
-                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, fs)
+                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, _ConnectionString)
                 End With
             Else
                 Throw New Exception("Se requiere una instancia válida para el ejecutable.")
@@ -103,7 +103,7 @@ Public Class CLS_EXEC02
             If Not (ExeConfig Is Nothing) Then
                 With ExeConfig
                     Dim f As String = String.Format("   DELETE [PROC].OPTIONTYPE WHERE OPTIONTYPEID = {0}", .Id)
-                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, fs)
+                    Return SQL.SQLDisconectedSchema.ExecuteScalar(f, _ConnectionString)
                 End With
             Else
                 Throw New Exception("Se requiere una instancia válida para el ejecutable.")
@@ -126,7 +126,7 @@ Public Class CLS_EXEC02
 
             Dim DT As DataTable
             Dim Query As String = String.Format("  EXEC [PROC].[BD_OPTIONTYPE] @FILTER = 'ID',  @ID = {0}", Id)
-            DT = SQL.SQLDisconectedSchema.ExecuteDatatable(Query, fs)
+            DT = SQL.SQLDisconectedSchema.ExecuteDatatable(Query, _ConnectionString)
             If Not (DT Is Nothing) AndAlso DT.Rows.Count > 0 Then
                 Result = GetEntityObject(DT.Rows(0))
             Else
@@ -151,7 +151,7 @@ Public Class CLS_EXEC02
 
             Dim DT As DataTable
             Dim Query As String = String.Format("  EXEC [PROC].[BD_OPTIONTYPE] @FILTER = 'OP',  @OP = '{0}'", PROCNASA.Funciones.sqlEscape(OptionType))
-            DT = SQL.SQLDisconectedSchema.ExecuteDatatable(Query, fs)
+            DT = SQL.SQLDisconectedSchema.ExecuteDatatable(Query, _ConnectionString)
             If Not (DT Is Nothing) AndAlso DT.Rows.Count > 0 Then
                 Result = GetEntityObject(DT.Rows(0))
             Else
@@ -209,7 +209,7 @@ Public Class CLS_EXEC02
     ''' </summary>
     Public Function GetOptionTypeTable() As DataTable
 
-        Dim O As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("[PROC].BD_OPTIONTYPE", fs)
+        Dim O As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("[PROC].BD_OPTIONTYPE", _ConnectionString)
         Return O
     End Function
     ''' <summary>
@@ -221,26 +221,26 @@ Public Class CLS_EXEC02
         Dim Result As List(Of CLS_OptionTypeInfo) = Nothing
         Try
             If Not (Executable Is Nothing) Then
-                Dim Ex As New CLS_OptionTypeInfo 'Se utiliza para obtener los valores 
+                Dim Defaults As New CLS_OptionTypeInfo 'Se utiliza para obtener los valores 
                 'por defecto de la clase, se utilizan estos valores para determinar qué campos deben 
                 'ser tenidos en cuenta para componer la cláusula WHERE en la consulta
                 Dim Sql As New StringBuilder
                 With Executable
 
-                    If (.Icon.Trim.ToUpper <> Ex.Icon.Trim.ToUpper) Then
-                        Sql.Append(ft(Sql.ToString, "ICON", .Icon.ToString))
+                    If (.Icon.Trim.ToUpper <> Defaults.Icon.Trim.ToUpper) Then
+                        Sql.Append(FieldFilter(Sql.ToString, "ICON", .Icon.ToString))
                     End If
 
-                    If (.Id <> Ex.Id) Then
-                        Sql.Append(ft(Sql.ToString, "ID", .Id))
+                    If (.Id <> Defaults.Id) Then
+                        Sql.Append(FieldFilter(Sql.ToString, "ID", .Id))
                     End If
 
-                    If (.Path.Trim.ToUpper <> Ex.Path.Trim.ToUpper) Then
-                        Sql.Append(ft(Sql.ToString, "PATH", .Path.ToString))
+                    If (.Path.Trim.ToUpper <> Defaults.Path.Trim.ToUpper) Then
+                        Sql.Append(FieldFilter(Sql.ToString, "PATH", .Path.ToString))
                     End If
 
-                    If (.OptionType.Trim.ToUpper <> Ex.OptionType.Trim.ToUpper) Then
-                        Sql.Append(ft(Sql.ToString, "OPTIONTYPE", .OptionType.ToString))
+                    If (.OptionType.Trim.ToUpper <> Defaults.OptionType.Trim.ToUpper) Then
+                        Sql.Append(FieldFilter(Sql.ToString, "OPTIONTYPE", .OptionType.ToString))
                     End If
                 End With
 
@@ -249,7 +249,7 @@ Public Class CLS_EXEC02
                 End If
 
                 Dim f As String = String.Format(" SELECT * FROM (SELECT OPTIONTYPEID ID, OPTIONTYPE, PATH, ICON FROM [PROC].OPTIONTYPE) o {0}", Sql)
-                Dim Dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(f, fs)
+                Dim Dt As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(f, _ConnectionString)
                 If Not (Dt Is Nothing) AndAlso Dt.Rows.Count > 0 Then
                     Dim R As New List(Of CLS_OptionTypeInfo)
                     For Each Row As DataRow In Dt.Rows
@@ -268,7 +268,7 @@ Public Class CLS_EXEC02
         Return Result
     End Function
 
-    Private Function ft(ByVal s As String, ByVal f As String, ByVal v As String) As String
+    Private Function FieldFilter(ByVal s As String, ByVal f As String, ByVal v As String) As String
         Dim R As New StringBuilder
         If Not String.IsNullOrEmpty(s) Then
             R.Append(" AND ")

@@ -28,7 +28,7 @@ Public Class CLS_FILE01
         End With
     End Function
     Public Function SaveFileAndIconData(OptionId As Integer, Icon As Byte(), FileData As Byte()) As Boolean
-        Dim d1 As Boolean = False
+        Dim Saved As Boolean = False
         If (OptionId > 0) Then
             If (Icon IsNot Nothing AndAlso Icon.Length > 0) OrElse (FileData IsNot Nothing AndAlso FileData.Length > 0) Then
                 Dim Data As New DataAccess.CLS_DATA(Me.ConnectionString)
@@ -41,11 +41,11 @@ Public Class CLS_FILE01
                         If FileData IsNot Nothing AndAlso FileData.Length > 0 Then d("FileData") = FileData
                     Next
                     Data.DataAdapter.Update(dt)
-                    d1 = True
+                    Saved = True
                 End If
             End If
         End If
-        Return d1
+        Return Saved
     End Function
     Public Function Update(MenuOption As CLS_MenuOptionInfo) As Integer
         Try
