@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Public Class CLS_BaseDataObject
     Public Sub New()
         If LORVAVEX.PROCNASA.GLOBAL.CONFIG IsNot Nothing AndAlso Not String.IsNullOrEmpty(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString) Then
-            ConnectionString = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString.ToString
+            ConnectionString = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
         End If
     End Sub
     Public Property ConnectionString As String

@@ -228,7 +228,7 @@ Public Class CLS_EXEC02
                 With Executable
 
                     If (.Icon.Trim.ToUpper <> Defaults.Icon.Trim.ToUpper) Then
-                        Sql.Append(FieldFilter(Sql.ToString, "ICON", .Icon.ToString))
+                        Sql.Append(FieldFilter(Sql.ToString, "ICON", .Icon))
                     End If
 
                     If (.Id <> Defaults.Id) Then
@@ -236,11 +236,11 @@ Public Class CLS_EXEC02
                     End If
 
                     If (.Path.Trim.ToUpper <> Defaults.Path.Trim.ToUpper) Then
-                        Sql.Append(FieldFilter(Sql.ToString, "PATH", .Path.ToString))
+                        Sql.Append(FieldFilter(Sql.ToString, "PATH", .Path))
                     End If
 
                     If (.OptionType.Trim.ToUpper <> Defaults.OptionType.Trim.ToUpper) Then
-                        Sql.Append(FieldFilter(Sql.ToString, "OPTIONTYPE", .OptionType.ToString))
+                        Sql.Append(FieldFilter(Sql.ToString, "OPTIONTYPE", .OptionType))
                     End If
                 End With
 
