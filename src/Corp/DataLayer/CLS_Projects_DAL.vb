@@ -71,7 +71,7 @@ Namespace Corp.DataLayer
 		Public Shared Function GetProjectByClave(Clave As String) As DataTable
 			Try
 				If ([GLOBAL].ConnectionExistsDbMinetra = CLS_ENUMERATORS.eBoolean.TRUE) AndAlso Not String.IsNullOrWhiteSpace(Clave) Then
-					Dim dtProjects As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT *	FROM PROYECTOS WHERE PROYECTO = '{0}'", Replace(Clave, "'", "''")).ToString, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+					Dim dtProjects As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT *	FROM PROYECTOS WHERE PROYECTO = '{0}'", Replace(Clave, "'", "''")), [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
 					Return dtProjects
 				End If
 				Return Nothing

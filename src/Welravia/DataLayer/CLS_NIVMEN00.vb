@@ -896,7 +896,7 @@ Public Class CLS_NIVMEN00
 
         Return _
         PROCNASA.DataAccess.SqlHelper.ExecuteScalar( _
-        String.Format("SELECT CODIGONIVMEN  FROM SECMEN01 WHERE ACCESINIC={0}", OptionTypeId).ToString,
+        String.Format("SELECT CODIGONIVMEN  FROM SECMEN01 WHERE ACCESINIC={0}", OptionTypeId),
                        _ConnectionString)
 
     End Function
