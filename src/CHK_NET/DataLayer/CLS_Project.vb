@@ -361,8 +361,8 @@ Namespace CHK_NET.DataLayer
                 stbQuery.AppendFormat("Set Version = '{0}' ", Replace(Version, "'", "''"))
                 ' ProjectId is an Integer, so it is formatted without quotes or escaping.
                 stbQuery.AppendFormat("where Id = {0}; Select @@ROWCOUNT", ProjectId)
-                Dim Id = SqlHelper.ExecuteScalar(stbQuery.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
-                Return CInt(Id)
+                Dim RowsUpdated = SqlHelper.ExecuteScalar(stbQuery.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
+                Return CInt(RowsUpdated)
             Catch ex As Exception
                 Throw New Exception(String.Format("No se pudo actualizar la versión revise: {0}", ex.Message))
             End Try
