@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The start of the library: points GLOBAL.CONFIG at the server named in App.config, makes the databases
-''' with the library's own scripts where they are missing, and calls a few jobs.
+''' with the library's own scripts where they are missing, and saves and reads back a semaphore configuration.
 ''' </summary>
 Module Program
     Sub Main()

@@ -1,4 +1,4 @@
-''' <summary>The book master (EB-4, EB-15 … EB-17) and an internal book saved through the book layer (IB-60).</summary>
+''' <summary>The book master and an internal book saved through the book layer.</summary>
 <Collection("server")>
 Public Class BookTests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString

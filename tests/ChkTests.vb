@@ -1,4 +1,4 @@
-''' <summary>CHK-4 … CHK-6: project databases brought up to date, and the corporate Projects table.</summary>
+''' <summary>Project databases brought up to date, and the corporate Projects table.</summary>
 <Collection("server")>
 Public Class ChkTests
     Private ReadOnly Fixture As ServerFixture

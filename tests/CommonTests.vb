@@ -1,4 +1,4 @@
-''' <summary>ROOT-1 and the Common jobs (COM-3 … COM-7) against the SQL Server stand-in.</summary>
+''' <summary>The base data object and the common SQL helpers (SQL text, stored procedures, metadata, backup and restore, tables with progress) against the SQL Server stand-in.</summary>
 <Collection("server")>
 Public Class CommonTests
     Private ReadOnly Fixture As ServerFixture

@@ -1,4 +1,4 @@
-''' <summary>CORP-1 … CORP-5: usage statistics, groups, projects and users of the Minetra database.</summary>
+''' <summary>Usage statistics, groups, projects and users of the Minetra database.</summary>
 <Collection("server")>
 Public Class CorpTests
     Private ReadOnly Minetra As String = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString

@@ -1,4 +1,4 @@
-''' <summary>The default books of the eBook database (DB-*), Facturak (FK-*) and the book datasets (DS-*).</summary>
+''' <summary>The default books of the eBook database, the Facturak books and the book datasets.</summary>
 <Collection("server")>
 Public Class DefaultBookTests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString

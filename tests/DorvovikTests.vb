@@ -1,4 +1,4 @@
-''' <summary>DOR-1 … DOR-11: the Pass database's data layer, and its records in the Minetra database.</summary>
+''' <summary>The Pass database's data layer, and its records in the Minetra database.</summary>
 <Collection("server")>
 Public Class DorvovikTests
     Private ReadOnly Pass As String = [GLOBAL].CONFIG.PassConnectionString

@@ -1,4 +1,4 @@
-''' <summary>FRO-1, CRM-4 and CRM-5: the Front general configuration and the CRM hotel books.</summary>
+''' <summary>The Front general configuration and the CRM hotel books.</summary>
 <Collection("server")>
 Public Class FrontCrmTests
     Public Sub New(fixture As ServerFixture)

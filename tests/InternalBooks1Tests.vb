@@ -1,4 +1,4 @@
-''' <summary>Internal books, part 1 (IB-1 … IB-27): each book's records through its DAL, against the eBook and Minetra databases.</summary>
+''' <summary>Internal books, from accounting systems to notification recipients: each book's records through its DAL, against the eBook and Minetra databases.</summary>
 <Collection("server")>
 Public Class InternalBooks1Tests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString

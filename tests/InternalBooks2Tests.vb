@@ -1,4 +1,4 @@
-''' <summary>Internal books, part 2 (IB-28 … IB-54): each book through its DAL, against the schema of the library's scripts.</summary>
+''' <summary>Internal books, from the forum and month pickers to signing permissions: each book through its DAL, against the schema of the library's scripts.</summary>
 <Collection("server")>
 Public Class InternalBooks2Tests
     Private ReadOnly Fixture As ServerFixture

@@ -1,4 +1,4 @@
-''' <summary>Internal books part 3 (IB-55 … IB-59, IB-61, IB-62, IB-65 … IB-76) on the eBook and Minetra databases.</summary>
+''' <summary>Internal books, from the agenda to complementary template controls, on the eBook and Minetra databases.</summary>
 <Collection("server")>
 Public Class InternalBooks3Tests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString

@@ -1,4 +1,4 @@
-''' <summary>CHK-3 and CHK-8: a project database made and upgraded with the library's own scripts.</summary>
+''' <summary>A project database made and upgraded with the library's own scripts.</summary>
 <Collection("server")>
 Public Class ProjectTests
     Private ReadOnly Fixture As ServerFixture

@@ -1,4 +1,4 @@
-''' <summary>eBOOK reports (EB-2, EB-14, EB-18 … EB-20, EB-45), subsets (EB-48), workspaces (EB-49, EB-56 … EB-58), virtual books (EB-7, EB-9) and their settings (EB-21, EB-27, EB-30), files (EB-25, EB-26) and imports (EB-31, EB-32).</summary>
+''' <summary>eBOOK reports, subsets, workspaces, virtual books and their settings, files and imports.</summary>
 <Collection("server")>
 Public Class ReportTests
     Private ReadOnly Cnn As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString

@@ -1,4 +1,4 @@
-''' <summary>eBOOK books, templates and documents (EB-11 … EB-55): attachments, templates and their fields, helps, notes, session variables.</summary>
+''' <summary>eBOOK books, templates and documents: attachments, templates and their fields, helps, notes, session variables.</summary>
 <Collection("server")>
 Public Class TemplateTests
     Private ReadOnly Cnn As String = [GLOBAL].CONFIG.SystemConnectionString

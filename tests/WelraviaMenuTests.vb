@@ -1,4 +1,4 @@
-''' <summary>The Welravia menu jobs (WEL-14 … WEL-17).</summary>
+''' <summary>The Welravia menu: its tree, items, listings, satellite menus and permissions.</summary>
 <Collection("server")>
 Public Class WelraviaMenuTests
     Private ReadOnly Wel As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.WelraviaConnectionString

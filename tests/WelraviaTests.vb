@@ -1,4 +1,4 @@
-''' <summary>The Welravia jobs (WEL-*) against the SQL Server stand-in, on the Welravia, Pass and Minetra databases of the fixture.</summary>
+''' <summary>The Welravia data layer (configuration, audit log, option types and files, ribbon, session variables, task list) against the SQL Server stand-in, on the Welravia, Pass and Minetra databases of the fixture.</summary>
 <Collection("server")>
 Public Class WelraviaTests
     Private ReadOnly Wel As String = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.WelraviaConnectionString
