@@ -27,7 +27,7 @@ Public Class DorvovikTests
         Dim Text = New String("a"c, 80) & New String("b"c, 80) & "c'd"
         Dim Id = Messages.Insert(NewMessage(10, 11, Text))
         Dim Saved = Messages.GetMessage(Id)
-        Assert.Equal({Text, "Subject", "Room 1", "O'Brien"}, {Saved.Message, Saved.Asunto, CStr(Saved.Ubicacion), Saved.SenderName})
+        Assert.Equal({Text, "Subject", "Room 1", "O'Brien"}, {Saved.Message, Saved.Asunto, Saved.Ubicacion, Saved.SenderName})
         Assert.Equal(CLS_MessageInfo.eStatus.NoLeido, Saved.Status)
         Assert.True(Saved.NeedReadConfirmation)
 
@@ -185,13 +185,13 @@ Public Class DorvovikTests
         Dim Id = Users.Insert(New CLS_UserInfo With {.Login = "jdoe", .Initials = "JD", .Name = "O'Doe", .Password = "pw", .Level = 2, .UseMail = True,
                                                      .FinalHour = New Date(1900, 1, 1, 18, 0, 0)})
         Dim Saved = Users.GetEntityObject(Id)
-        Assert.Equal({"jdoe", "O'Doe", "pw", "18:00"}, {Saved.Login, Saved.Name, Saved.Password, CDate(Saved.FinalHour).ToString("HH:mm")})
+        Assert.Equal({"jdoe", "O'Doe", "pw", "18:00"}, {Saved.Login, Saved.Name, Saved.Password, Saved.FinalHour.ToString("HH:mm")})
         Assert.True(Saved.UseMail)
         Saved.Email = "jd@example.com"
         Users.Update(Saved)
         Assert.Equal("jd@example.com", Users.GetEntityObject("jdoe").Email)
-        Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id))
-        Assert.Equal(Id, CInt(Users.FindBy(New CLS_UserInfo With {.Login = "jdoe", .Password = "pw"}).Single().Id))
+        Assert.Equal(Id, Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id)
+        Assert.Equal(Id, Users.FindBy(New CLS_UserInfo With {.Login = "jdoe", .Password = "pw"}).Single().Id)
         Assert.Contains(Users.FindBy(New CLS_UserInfo), Function(u) u.Id = Id)
         Assert.Contains(Users.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) "jdoe".Equals(r("USUARIO")))
         Assert.Null(Users.GetEntityObject(-1))

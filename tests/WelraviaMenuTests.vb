@@ -41,8 +41,8 @@ Public Class WelraviaMenuTests
         Call New CLS_User().Insert(New CLS_UserInfo With {.Login = "ar", .Initials = "AR", .Level = CLS_UserInfo.enumLevel.User})
         Dim Menus As New CLS_NIVMEN00()
         Dim Root = NewMenu(Menus, 0, "Sales")
-        Dim Id = CInt(Menus.CreateMenuItem(New CLS_MenuInfo With {.ParentId = Root.Id, .OptionName = "Orders", .IsActive = True, .UniqueName = "UOrders"},
-                                           New CLS_MenuOptionInfo With {.FileFullPath = "o.exe", .CreationDate = Today, .ModificationDate = Today, .FileDate = Today, .Icon = {1}}))
+        Dim Id = Menus.CreateMenuItem(New CLS_MenuInfo With {.ParentId = Root.Id, .OptionName = "Orders", .IsActive = True, .UniqueName = "UOrders"},
+                                      New CLS_MenuOptionInfo With {.FileFullPath = "o.exe", .CreationDate = Today, .ModificationDate = Today, .FileDate = Today, .Icon = {1}})
         Assert.Equal("100000", Menus.GetEntityObject(Id).Code)
         Assert.Equal(CObj(1), SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM NIVMEN00 WHERE NOMBRE = 'Orders'", Wel))
         Assert.Equal(CObj("AR"), SqlHelper.ExecuteScalar("SELECT INITSEC FROM SECMEN00 WHERE CODNIVMENN = " & Id, Wel))

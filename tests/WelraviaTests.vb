@@ -64,8 +64,8 @@ Public Class WelraviaTests
     <Fact>
     Public Sub OptionTypesThroughTheirProcedure()
         Dim Types As New CLS_EXEC02()
-        Dim Id = CInt(Types.Insert(New CLS_OptionTypeInfo With {.OptionType = "Report's", .Path = "c:\r.exe", .Icon = "r.ico"}))
-        Assert.Equal(Id, CInt(Types.GetId("Report's")))
+        Dim Id = Types.Insert(New CLS_OptionTypeInfo With {.OptionType = "Report's", .Path = "c:\r.exe", .Icon = "r.ico"})
+        Assert.Equal(Id, Types.GetId("Report's"))
         Assert.Equal("c:\r.exe", Types.GetEntityObject(Id).Path)
         Types.Update(New CLS_OptionTypeInfo With {.Id = Id, .OptionType = "Report's", .Path = "d:\r.exe", .Icon = "r.ico"})
         Assert.Equal("d:\r.exe", Types.GetEntityObject("Report's").Path)
