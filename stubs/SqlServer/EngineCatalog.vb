@@ -284,7 +284,7 @@ Namespace SqlServerStandIn
                     RefreshDatabasesView()
                 Case TypeOf st Is BackupDatabaseStatement
                     Dim b = CType(st, BackupDatabaseStatement)
-                    Backup(CStr(DbName(b.DatabaseName)), DeviceFile(b.Devices))
+                    Backup(DbName(b.DatabaseName), DeviceFile(b.Devices))
                 Case TypeOf st Is RestoreStatement : Restore(CType(st, RestoreStatement))
                 Case Else : Throw Translator.Unsupported(st)
             End Select
