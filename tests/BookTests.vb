@@ -30,7 +30,7 @@ Public Class BookTests
 
         Book.Description = "Sales invoices"
         Book.CloseDate = New Date(2026, 12, 31)
-        Books.Update(Book)
+        Assert.Equal(1, Books.Update(Book))
         Book = Books.GetBook("Invoices nick")
         Assert.Equal("Sales invoices", Book.Description)
         Assert.Equal(New Date(2026, 12, 31), Book.CloseDate)

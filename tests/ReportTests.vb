@@ -22,7 +22,7 @@ Public Class ReportTests
         Assert.Equal(CLS_ReportInfo.eReportType.Jasper, Report.ReportType)
 
         Report.Description = "Monthly sales"
-        Reports.Update(Report)
+        Assert.Equal(Id, Reports.Update(Report))
         Assert.Equal("Monthly sales", Reports.GetReport("Sales").Description)
         Assert.Equal(Id, Reports.FindBy(New CLS_ReportInfo With {.Name = "Sal", .BookWorkSpaceId = 3}).Single().Id)
         Assert.Equal("Sales", Reports.SimpleHelpFindBy(New CLS_ReportInfo With {.Id = Id}).Single().Name)

@@ -60,7 +60,7 @@ Public Class CLS_BaseConf_ReportesDAL
         & "XML = " & IIf(ReportInfo.GenerateXml, 1, 0) & "," _
         & "MAIL_HELP_ID = " & ReportInfo.IdMailHelp & "," _
         & "ACTUALIZAR_PORCHK = " & IIf(ReportInfo.ActualizarPorChk, 1, 0) _
-        & " WHERE ID = " & ReportInfo.Id & "" _
+        & " WHERE ID = " & ReportInfo.Id & "; SELECT " & ReportInfo.Id & " WHERE @@ROWCOUNT > 0" _
         , Me.ConnectionString))
 
     End Function
@@ -70,7 +70,7 @@ Public Class CLS_BaseConf_ReportesDAL
     ''' Elimina físicamente un reporte de la BD
     ''' </summary>
     Public Function Delete(ByVal Id As Integer) As Integer
-        Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("DELETE FROM REPORTES WHERE ID = " & CStr(Id) & "", Me.ConnectionString))
+        Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("DELETE FROM REPORTES WHERE ID = " & CStr(Id) & "; SELECT @@ROWCOUNT", Me.ConnectionString))
     End Function
 
 
@@ -78,7 +78,7 @@ Public Class CLS_BaseConf_ReportesDAL
     ''' Elimina lógicamente un reporte
     ''' </summary>
     Public Function DeleteLogic(ByVal Id As Integer) As Integer
-        Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("UPDATE REPORTES SET ACTIVO = 0 WHERE ID = " & CStr(Id) & "", Me.ConnectionString))
+        Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("UPDATE REPORTES SET ACTIVO = 0 WHERE ID = " & CStr(Id) & "; SELECT @@ROWCOUNT", Me.ConnectionString))
     End Function
 
     Protected Function GetReport(ByVal Row As DataRow) As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo

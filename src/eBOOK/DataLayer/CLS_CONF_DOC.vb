@@ -157,7 +157,7 @@ Public Class CLS_CONF_DOC
                       ",COMMON_TEMPLATE = " & Me.Common_Template & _
                       ",VERSION = '" & ModFunciones.sqlEscape(Me.Version) & "'" & _
                 " WHERE " & _
-                      "CVE_DOC = " & Me.m_cve_doc & "", ConnString)
+                      "CVE_DOC = " & Me.m_cve_doc & "; SELECT @@ROWCOUNT", ConnString)
     End Function
 
     'Elimina el registro de CLS_CONF_DOC 

@@ -232,7 +232,7 @@ Public Class CLS_CONF_REPORTES
             & "Rept_Common_template = " & IIf(Me._Common_Template, 1, 0) & "," _
             & "Rept_GenerateXLS = " & IIf(Me._GenerateXLS, 1, 0) & "," _
             & "Rept_GenerateXML = " & IIf(Me._GenerateXML, 1, 0) & " " _
-            & "WHERE Rept_Id = " & Me._Id, EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
+            & "WHERE Rept_Id = " & Me._Id & "; SELECT @@ROWCOUNT", EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error en Update: " & ex.TargetSite.Name & "-" & ex.Message)
             Throw ex
@@ -242,7 +242,7 @@ Public Class CLS_CONF_REPORTES
     Public Function Delete() As Int32
         Try
             Return CInt(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("DELETE FROM REPT_REPORTES " _
-            & "WHERE Rept_Id = " & Me._Id, EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
+            & "WHERE Rept_Id = " & Me._Id & "; SELECT @@ROWCOUNT", EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error en Delete: " & ex.TargetSite.Name & "-" & ex.Message)
             Throw ex
@@ -257,7 +257,7 @@ Public Class CLS_CONF_REPORTES
         Try
             Return CInt(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("UPDATE REPT_REPORTES SET " _
             & "Rept_Estatus='INACTIVO'" _
-            & " WHERE Rept_Id = " & Me._Id, EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
+            & " WHERE Rept_Id = " & Me._Id & "; SELECT @@ROWCOUNT", EVRERA.[GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error en Delete: " & ex.TargetSite.Name & "-" & ex.Message)
             Throw ex

@@ -162,7 +162,7 @@ Public Class CLS_Conf_Bloq
                                                                 ("'," & vbCrLf & "MODULE_NAME = '") & sqlEscape(.ModuleName) & _
                                                                 ("'," & vbCrLf & "ID_OBJETO_OBLIG = ") & .IdObjetoObligatorio & _
                                                                 ("," & vbCrLf & "project_id = ") & .projectId & _
-                                                            (vbCrLf & "WHERE BLOQID = ") & .Id & vbCrLf _
+                                                            (vbCrLf & "WHERE BLOQID = ") & .Id & "; SELECT @@ROWCOUNT" & vbCrLf _
                                                         , ConnectionString)
                 End With
             End If
@@ -178,7 +178,7 @@ Public Class CLS_Conf_Bloq
 
     Public Function Delete(ByVal BookId As Integer) As Integer
         Try
-            Return SqlHelper.ExecuteScalar("DELETE FROM CONF_CTL_BLOQUE WHERE BLOQID = " & BookId & " ; ", ConnectionString)
+            Return SqlHelper.ExecuteScalar("DELETE FROM CONF_CTL_BLOQUE WHERE BLOQID = " & BookId & " ; SELECT @@ROWCOUNT", ConnectionString)
         Catch ex As Exception
             Dim ErrText = MSG_ERRORDELETE + ex.Message
             Console.WriteLine(ErrText)

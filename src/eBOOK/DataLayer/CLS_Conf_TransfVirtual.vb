@@ -407,7 +407,7 @@ Public Class CLS_Conf_TransfVirtual
 
             Dim Query As String = GetUpdateScript()
 
-            IdNew = SqlHelper.ExecuteScalar(Query, CONFIG.SystemConnectionString)
+            IdNew = SqlHelper.ExecuteScalar(Query & " SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
 
         Catch ex As Exception
             Console.WriteLine("Error en " + ex.TargetSite.Name + ": " + ex.Message)
@@ -672,7 +672,7 @@ Public Class CLS_Conf_TransfVirtual
         Dim IdNew As Integer
         Try
 
-            Dim Query As String = "DELETE FROM Conf_TransfVirtual WHERE Id_ = " + CStr(ID)
+            Dim Query As String = "DELETE FROM Conf_TransfVirtual WHERE Id_ = " + CStr(ID) + "; SELECT @@ROWCOUNT"
 
             IdNew = SqlHelper.ExecuteScalar(Query, CONFIG.SystemConnectionString)
 

@@ -78,7 +78,7 @@ Public Class CLS_Conf_Variablesx
 
     Public Function Update() As Integer
         Try
-            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("update Conf_Variables set Variable = '" & Funciones.sqlEscape(Variable) & "', Descripcion = '" & Funciones.sqlEscape(Descripcion) & "', Tipo_Dato = '" & Funciones.sqlEscape(Tipo_Dato) & "', TablaDato = '" & Funciones.sqlEscape(TablaDato) & "', Campo = '" & Funciones.sqlEscape(Campo) & "', Comparativo = '" & Funciones.sqlEscape(Comparativo) & "', DefValue = '" & Funciones.sqlEscape(DefValue) & "', Id_Conf = " & Id_Conf & ", HelpId = " & HelpId & ", Tag = " & EnvironmentVariable & " where Id = " & Id, CONFIG.SystemConnectionString), Integer)
+            Return CType(Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("update Conf_Variables set Variable = '" & Funciones.sqlEscape(Variable) & "', Descripcion = '" & Funciones.sqlEscape(Descripcion) & "', Tipo_Dato = '" & Funciones.sqlEscape(Tipo_Dato) & "', TablaDato = '" & Funciones.sqlEscape(TablaDato) & "', Campo = '" & Funciones.sqlEscape(Campo) & "', Comparativo = '" & Funciones.sqlEscape(Comparativo) & "', DefValue = '" & Funciones.sqlEscape(DefValue) & "', Id_Conf = " & Id_Conf & ", HelpId = " & HelpId & ", Tag = " & EnvironmentVariable & " where Id = " & Id & "; select @@rowcount", CONFIG.SystemConnectionString), Integer)
         Catch ex As Exception
             Console.WriteLine("Error en Update class CLS_Conf_Variables: " & ex.Message)
             Throw ex

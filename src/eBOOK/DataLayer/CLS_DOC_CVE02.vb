@@ -270,7 +270,7 @@ Namespace eBOOK.DataLayer
 #Region "Métodos de eliminación"
         Public Function Delete(Id As Integer) As Integer
             Try
-                Return SqlHelper.ExecuteScalar(String.Format("delete from cve02 where id = {0}", Id), Me.ConnectionString)
+                Return SqlHelper.ExecuteScalar(String.Format("delete from cve02 where id = {0}; SELECT @@ROWCOUNT", Id), Me.ConnectionString)
             Catch ex As Exception
                 Dim sMsg = String.Format("[Delete] Imposible eliminar el elemento. {0}", ex.Message)
                 Console.WriteLine(sMsg)

@@ -76,7 +76,7 @@ Namespace eBOOK.DataLayer
 
         Public Function Update(ByVal FileAttachInfo As CLS_FileAttachInfo) As Integer
             Dim CMD As SqlClient.SqlCommand = Nothing
-            Dim strQuery As String = "UPDATE FileAttach SET FileName=@FileName,FileSize=@FileSize,FileData=@FileData,ContentType=@ContentType,ProgramSec=@ProgramSec,IdSec=@IdSec WHERE Id={0}"
+            Dim strQuery As String = "UPDATE FileAttach SET FileName=@FileName,FileSize=@FileSize,FileData=@FileData,ContentType=@ContentType,ProgramSec=@ProgramSec,IdSec=@IdSec WHERE Id={0}; SELECT @@ROWCOUNT"
             Try
                 CMD = New SqlClient.SqlCommand
                 CMD.CommandType = CommandType.Text

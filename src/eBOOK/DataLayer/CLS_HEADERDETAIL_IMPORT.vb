@@ -205,7 +205,7 @@ Namespace eBOOK.DataLayer
                                 & "DbeInsertador = '" & LORVAVEX.PROCNASA.sqlEscape(User) & "', DbeFecha = GETDATE()" _
                                 & ", DbeHdrBook = " & Me.HeaderBook & ", DbeHdrDetail = " & Me.DetailBook & ", DbeImportTemplateBook = " & Me.ImportBook _
                                 & " where DbeSetfBook = " & Math.Abs(Me.Id) _
-                                & "; "
+                                & "; SELECT @@ROWCOUNT; "
 
                         ' Detail rows of this record are replaced as a whole. All of them are
                         ' deleted, then one row is inserted for each non-null FieldConfig entry,
@@ -270,7 +270,7 @@ Namespace eBOOK.DataLayer
                     ' Soft delete: the rows stay in both tables and DbeImportDelete gets the
                     ' negated key, so record 7 is marked -7. GetSimpleReportTable hides rows whose
                     ' mark is below zero.
-                    DeleteLogic = SqlHelper.ExecuteScalar("update " & HdrT & " set DbeImportDelete = DbeSetfBook * -1 where DbeSetfBook = " & Math.Abs(Me.Id) & "; " _
+                    DeleteLogic = SqlHelper.ExecuteScalar("update " & HdrT & " set DbeImportDelete = DbeSetfBook * -1 where DbeSetfBook = " & Math.Abs(Me.Id) & "; SELECT @@ROWCOUNT; " _
                                 + "update " & DetT & " set DbeImportDelete = DbeSetfBook * -1 where DbeSetfBook = " & Math.Abs(Me.Id) & "; ", CONFIG.SystemConnectionString)
                 Else
                     Throw New Exception("No hay tabla para el libro seleccionado")

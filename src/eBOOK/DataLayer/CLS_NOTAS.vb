@@ -36,7 +36,7 @@ Public Class CLS_NOTAS
 
     Public Function Update() As Integer
         Try
-            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS SET Nota = '" & sqlEscape(_Nota) & "' WHERE TabName ='" & Replace(_TabName, "'", "''") & "' and Num_doc=" & Num_doc, CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS SET Nota = '" & sqlEscape(_Nota) & "' WHERE TabName ='" & Replace(_TabName, "'", "''") & "' and Num_doc=" & Num_doc & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al actualizar el documento: " + ex.TargetSite.Name + CHR(13) + ex.Message)
             Return -1

@@ -41,7 +41,7 @@ Public Class CLS_NOTAS_CAMPO
         Try
             ' Only Renglon and Nota are written, matched by Id. The other columns keep their
             ' inserted values.
-            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS_CAMPO SET Renglon = " & _Renglon & ", Nota = '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & "' WHERE Id =" & _Id, CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("UPDATE CON_NOTAS_CAMPO SET Renglon = " & _Renglon & ", Nota = '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(_Nota) & "' WHERE Id =" & _Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al actualizar el documento: " + ex.TargetSite.Name & CHR(13) + ex.Message)
             Return -1
@@ -50,7 +50,7 @@ Public Class CLS_NOTAS_CAMPO
 
     Public Function Delete() As Integer
         Try
-            Return (SqlHelper.ExecuteScalar("DELETE FROM CON_NOTAS_CAMPO WHERE Id=" & _Id, CONFIG.SystemConnectionString))
+            Return (SqlHelper.ExecuteScalar("DELETE FROM CON_NOTAS_CAMPO WHERE Id=" & _Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("Error al borrar la nota: " + ex.TargetSite.Name & CHR(13) + ex.Message)
             Return -1

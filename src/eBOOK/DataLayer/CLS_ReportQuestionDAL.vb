@@ -101,14 +101,14 @@ Public Class CLS_ReportQuestionDAL
                                                     FILTRO_PADRE = '" & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "', 
                                                     MULTIPLE = " & IIf(ReportQuestionInfo.AyudaMultiple, "1", "0") & ", 
                                                     LISTCOLUMN = null 
-                                                Where PROMPT_INDEX = " & ReportQuestionInfo.Id & " ", Me.ConnectionString))
+                                                Where PROMPT_INDEX = " & ReportQuestionInfo.Id & "; SELECT @@ROWCOUNT", Me.ConnectionString))
     End Function
     Public Function GetSimpleHelpQuestionTable() As DataTable
         Return SqlHelper.ExecuteDatatable("SELECT * FROM TRP_REPORTS_QUESTIONS WHERE MULTIPLE = 0", Me.ConnectionString)
 
     End Function
     Public Function Delete(ByVal Id As Integer) As Integer
-        Return CInt(SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE FROM TRP_REPORTS_QUESTIONS Where PROMPT_INDEX = {0}", Id), Me.ConnectionString))
+        Return CInt(SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE FROM TRP_REPORTS_QUESTIONS Where PROMPT_INDEX = {0}; SELECT @@ROWCOUNT", Id), Me.ConnectionString))
     End Function
 
     Public Function FindBy(ByVal Variable As CLS_ReportQuestionInfo) As List(Of CLS_ReportQuestionInfo)

@@ -35,7 +35,7 @@ Public Class CLS_SESSVARS_DET
             result = CInt(SqlHelper.ExecuteScalar("UPDATE SESSVARS_DET 
                                                 SET 
                                                 VAR_VALUE = '" & ModFunciones.sqlEscape(Var_Value) & "'
-                                                    Where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString))
+                                                    Where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'; SELECT @@ROWCOUNT", [GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("CLS_SESSVARS_DET." & ex.TargetSite.Name & " " & ex.Message)
             result = -1
@@ -45,7 +45,7 @@ Public Class CLS_SESSVARS_DET
     Public Function Delete() As Integer
         Dim result As Integer = -1
         Try
-            result = CInt(SqlHelper.ExecuteScalar("DELETE FROM SESSVARS_DET Where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString))
+            result = CInt(SqlHelper.ExecuteScalar("DELETE FROM SESSVARS_DET Where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'; SELECT @@ROWCOUNT", [GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("CLS_SESSVARS_DET." & ex.TargetSite.Name & " " & ex.Message)
             result = -1
@@ -126,7 +126,7 @@ Public Class CLS_SESSVARS_DET
     Public Shared Function ClearVariables(SessionId As Integer) As Integer
         Dim result As Integer = -1
         Try
-            result = CInt(SqlHelper.ExecuteScalar("DELETE FROM SESSVARS_DET Where SESSION_ID = " & SessionId & "", [GLOBAL].CONFIG.SystemConnectionString))
+            result = CInt(SqlHelper.ExecuteScalar("DELETE FROM SESSVARS_DET Where SESSION_ID = " & SessionId & "; SELECT @@ROWCOUNT", [GLOBAL].CONFIG.SystemConnectionString))
         Catch ex As Exception
             Console.WriteLine("CLS_SESSVARS_DET." & ex.TargetSite.Name & " " & ex.Message)
             result = -1

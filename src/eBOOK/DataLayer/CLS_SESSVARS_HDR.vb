@@ -61,7 +61,7 @@ Namespace eBOOK.DataLayer
             Try
                 ' Create_Date is concatenated as a Date, so its text follows the current culture's
                 ' date format.
-                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & Me.Create_Date & "', Session_Status = " & Me.Session_Status & ",Create_User='" & sqlEscape(Me.Create_User) & "' where Session_Id = " & Me.Session_Id & " ", CONFIG.SystemConnectionString)
+                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & Me.Create_Date & "', Session_Status = " & Me.Session_Status & ",Create_User='" & sqlEscape(Me.Create_User) & "' where Session_Id = " & Me.Session_Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("CLS_SESSVARS_HDR.Update(): " & ex.TargetSite.Name & " - " & ex.Message)
                 rows = -1
@@ -73,7 +73,7 @@ Namespace eBOOK.DataLayer
             Dim rows As Integer
             Try
                 ' Returns -1 only when the call threw.
-                rows = SqlHelper.ExecuteScalar("Delete  SESSVARS_HDR  where Session_Id = " & Me.Session_Id & " ", CONFIG.SystemConnectionString)
+                rows = SqlHelper.ExecuteScalar("Delete  SESSVARS_HDR  where Session_Id = " & Me.Session_Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("CLS_SESSVARS_HDR.Delete(): " & ex.TargetSite.Name & " - " & ex.Message)
                 rows = -1

@@ -596,7 +596,7 @@ Namespace eBook.DataLayer
                 ' This is a soft delete: the row stays in the header table and only the erased
                 ' column is set to 1. The detail rows are not touched.
                 Result = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(
-                 String.Format("UPDATE [{0}] SET {1} = 1 WHERE Id_Subset = {2}", TableName, Common.ERASED, ConfigurationID), ConnectionString)
+                 String.Format("UPDATE [{0}] SET {1} = 1 WHERE Id_Subset = {2}; SELECT @@ROWCOUNT", TableName, Common.ERASED, ConfigurationID), ConnectionString)
                  )
             End If
 
@@ -766,7 +766,7 @@ Namespace eBook.DataLayer
 
             If Not String.IsNullOrEmpty(TableName) Then
                 Result = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(
-                 String.Format("DELETE FROM [{0}]  WHERE Id_Subset_Proceso = {1}", TableName, ProcessId), ConnectionString)
+                 String.Format("DELETE FROM [{0}]  WHERE Id_Subset_Proceso = {1}; SELECT @@ROWCOUNT", TableName, ProcessId), ConnectionString)
                  )
             End If
 
