@@ -30,7 +30,13 @@ Public Class BookTests
 
         Book.Description = "Sales invoices"
         Book.CloseDate = New Date(2026, 12, 31)
-        Assert.Equal(1, Books.Update(Book))
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Try
+            Assert.Equal(1, Books.Update(Book))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
         Book = Books.GetBook("Invoices nick")
         Assert.Equal("Sales invoices", Book.Description)
         Assert.Equal(New Date(2026, 12, 31), Book.CloseDate)

@@ -143,7 +143,14 @@ Public Class TemplateTests
             Assert.Equal(CShort(1), Session.Session_Status)
             Assert.Equal(Today, Session.Create_Date.Date)
             Session.Session_Status = 2
-            Session.Update()
+            Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+            Try
+                Assert.Equal(1, Session.Update())
+                Assert.Equal(Session.Session_Id, CLS_SESSVARS_HDR.findBy(New CLS_SESSVARS_HDR With {.Create_Date = Session.Create_Date}).Single().Session_Id)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = Culture
+            End Try
             Assert.Equal(CShort(2), New CLS_SESSVARS_HDR(Session.Session_Id).Session_Status)
             Session.Delete()
             Assert.Null(CLS_SESSVARS_HDR.findBy(New CLS_SESSVARS_HDR With {.Create_User = "O'K"}))

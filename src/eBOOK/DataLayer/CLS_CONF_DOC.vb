@@ -323,9 +323,9 @@ Public Class CLS_CONF_DOC
                 ' Ult_Acc was left untouched adds no filter when it is built on the same day.
                 If Template.Ult_Acc <> TB.Ult_Acc Then
                     If strWhere.Trim() = String.Empty Then
-                        strWhere &= " ULT_ACC = '" & Template.Ult_Acc & "'"
+                        strWhere &= " ULT_ACC = '" & Template.Ult_Acc.ToString("s") & "'"
                     Else
-                        strWhere &= " AND ULT_ACC = '" & Template.Ult_Acc & "'"
+                        strWhere &= " AND ULT_ACC = '" & Template.Ult_Acc.ToString("s") & "'"
                     End If
 
                 End If
@@ -466,9 +466,9 @@ Public Class CLS_CONF_DOC
                 End If
                 If Template.Ult_Acc <> TB.Ult_Acc Then
                     If strWhere.Trim() = String.Empty Then
-                        strWhere &= " ULT_ACC = '" & Template.Ult_Acc & "'"
+                        strWhere &= " ULT_ACC = '" & Template.Ult_Acc.ToString("s") & "'"
                     Else
-                        strWhere &= String.Format(" AND ULT_ACC = '{0}'", Template.Ult_Acc)
+                        strWhere &= String.Format(" AND ULT_ACC = '{0}'", Template.Ult_Acc.ToString("s"))
                     End If
                 End If
                 If Template.Ult_Pasw.Trim().ToUpper() <> TB.Ult_Pasw.Trim().ToUpper() Then

@@ -134,10 +134,10 @@ Public Class CLS_Conf_Bloq
                                                                 "BLOQDSC = '" & sqlEscape(.sobrenombre) & "'," & vbCrLf & _
                                                                 "BLOQTEXT = '" & sqlEscape(.Description) & "'," & vbCrLf & _
                                                                 "NUMPLANT = " & .TemplateId & "," & vbCrLf & _
-                                                                "BLOQFBTC = CAST( '" & Format(.CloseDate, "dd/MMM/yyyy") & "' AS DATETIME )," & vbCrLf & _
+                                                                "BLOQFBTC = CAST( '" & Format(.CloseDate, "yyyyMMdd") & "' AS DATETIME )," & vbCrLf & _
                                                                 "BLOQSTATUS = " & IIf(.Status = CLS_BookInfo.eStatus.Active, FLGOK, FLGCANCEL) & _
                                                                 ("," & vbCrLf & "BLOQLOGIN = '") & sqlEscape(.LastUser) & _
-                                                                ("'," & vbCrLf & "BLOQFLM = CAST( '") & Format(.LastModification, "dd/MMM/yyyy") & _
+                                                                ("'," & vbCrLf & "BLOQFLM = CAST( '") & Format(.LastModification, "yyyyMMdd") & _
                                                                 ("' AS DATETIME )," & vbCrLf & "BLOQREP = '") & sqlEscape(.Report1) & _
                                                                 ("'," & vbCrLf & "BLOQPOS = ") & .Position & _
                                                                 ("," & vbCrLf & "BLOQEST = '") & IIf(.isMonthlyBook, FLGMONTHLYBOOK, FLGDAILYBOOK) & _

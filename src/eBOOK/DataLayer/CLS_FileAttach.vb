@@ -31,6 +31,10 @@ Namespace eBOOK.DataLayer
             Return Value.Replace("'", "''")
         End Function
 
+        Private Shared Function SqlDate(ByVal Value As Date) As String
+            Return Value.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
+        End Function
+
 #Region "MaintWF-MainTasks"
 
         Public Function Insert(ByVal FileAttachInfo As CLS_FileAttachInfo) As Integer
@@ -345,11 +349,9 @@ Namespace eBOOK.DataLayer
                     ' compare AttachDate
                     If Not AttachFile.AttachDate = tmpFileAttachInfo.AttachDate Then
                         If criteria.Trim = String.Empty Then
-                            ' The date is written with the current culture's default DateTime
-                            ' text. SQL Server has to be able to parse that text.
-                            criteria &= String.Format(" (AttachDate = '{0}')", AttachFile.AttachDate)
+                            criteria &= String.Format(" (AttachDate = '{0}')", SqlDate(AttachFile.AttachDate))
                         Else
-                            criteria &= String.Format(" AND (AttachDate = '{0}')", AttachFile.AttachDate)
+                            criteria &= String.Format(" AND (AttachDate = '{0}')", SqlDate(AttachFile.AttachDate))
                         End If
                     End If
                     ' compare ContentType
@@ -434,9 +436,9 @@ Namespace eBOOK.DataLayer
                     ' compare AttachDate
                     If Not AttachFile.AttachDate = tmpFileAttachInfo.AttachDate Then
                         If criteria.Trim = String.Empty Then
-                            criteria &= String.Format(" (AttachDate = '{0}')", AttachFile.AttachDate)
+                            criteria &= String.Format(" (AttachDate = '{0}')", SqlDate(AttachFile.AttachDate))
                         Else
-                            criteria &= String.Format(" AND (AttachDate = '{0}')", AttachFile.AttachDate)
+                            criteria &= String.Format(" AND (AttachDate = '{0}')", SqlDate(AttachFile.AttachDate))
                         End If
                     End If
                     ' compare ContentType

@@ -59,9 +59,7 @@ Namespace eBOOK.DataLayer
         Public Function Update() As Integer
             Dim rows As Integer
             Try
-                ' Create_Date is concatenated as a Date, so its text follows the current culture's
-                ' date format.
-                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & Me.Create_Date & "', Session_Status = " & Me.Session_Status & ",Create_User='" & sqlEscape(Me.Create_User) & "' where Session_Id = " & Me.Session_Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
+                rows = SqlHelper.ExecuteScalar("Update  SESSVARS_HDR set  Create_Date = '" & sqlDate(Me.Create_Date) & "', Session_Status = " & Me.Session_Status & ",Create_User='" & sqlEscape(Me.Create_User) & "' where Session_Id = " & Me.Session_Id & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("CLS_SESSVARS_HDR.Update(): " & ex.TargetSite.Name & " - " & ex.Message)
                 rows = -1
@@ -102,6 +100,9 @@ Namespace eBOOK.DataLayer
                 Console.WriteLine("CLS_SESSVARS_HDR.Insert(): " & ex.TargetSite.Name & " - " & ex.Message)
             End Try
         End Sub
+        Private Shared Function sqlDate(d As Date) As String
+            Return d.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
+        End Function
         ''' <summary>
         ''' Each property that differs from a fresh instance's default adds an AND condition.
         ''' Returns Nothing on a null argument, on no match and on error, never an empty array.
@@ -114,9 +115,9 @@ Namespace eBOOK.DataLayer
                     Dim sqlbase = New CLS_SESSVARS_HDR()
                     If Not Session.Create_Date = sqlbase.Create_Date Then
                         If sqlwhere.Trim = String.Empty Then
-                            sqlwhere &= "  Create_Date = '" & Session.Create_Date & "' "
+                            sqlwhere &= "  Create_Date = '" & sqlDate(Session.Create_Date) & "' "
                         Else
-                            sqlwhere &= " and Create_Date = '" & Session.Create_Date & "' "
+                            sqlwhere &= " and Create_Date = '" & sqlDate(Session.Create_Date) & "' "
                         End If
                     End If
                     If Not Session.Create_User.Trim.ToUpper = sqlbase.Create_User.Trim.ToUpper Then

@@ -259,9 +259,9 @@ Namespace eBook.DataLayer
                     End If
                     If Template.Ult_Acc <> DTO.Ult_Acc Then
                         If sql.Trim = String.Empty Then
-                            sql += " WHERE ult_acc = '" & Template.Ult_Acc & "'"
+                            sql += " WHERE ult_acc = '" & Template.Ult_Acc.ToString("s") & "'"
                         Else
-                            sql += " AND ult_acc = '" & Template.Ult_Acc & "'"
+                            sql += " AND ult_acc = '" & Template.Ult_Acc.ToString("s") & "'"
                         End If
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> DTO.Ult_Pasw.Trim.ToUpper Then
@@ -379,9 +379,9 @@ BAD_RETURN:
                     End If
                     If Template.Ult_Acc <> DTO.Ult_Acc Then
                         If sql.Trim = String.Empty Then
-                            sql += String.Format(" WHERE ult_acc = '{0}'", Template.Ult_Acc)
+                            sql += String.Format(" WHERE ult_acc = '{0}'", Template.Ult_Acc.ToString("s"))
                         Else
-                            sql += String.Format(" AND ult_acc = '{0}'", Template.Ult_Acc)
+                            sql += String.Format(" AND ult_acc = '{0}'", Template.Ult_Acc.ToString("s"))
                         End If
                     End If
                     If String.Compare(Template.Version, DTO.Version, True) <> 0 Then

@@ -119,9 +119,9 @@ Namespace eBOOK.DataLayer
 
                     If View.Ult_Acc <> NewView.Ult_Acc Then
                         If sb_Condiciones.Trim = String.Empty Then
-                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc & "'"
+                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc.ToString("s") & "'"
                         Else
-                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc & "'"
+                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc.ToString("s") & "'"
                         End If
                     End If
 
@@ -263,9 +263,9 @@ Namespace eBOOK.DataLayer
 
                     If View.Ult_Acc <> NewView.Ult_Acc Then
                         If sb_Condiciones.Trim = String.Empty Then
-                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc & "'"
+                            sb_Condiciones &= "  WHERE Ult_Acc = '" & View.Ult_Acc.ToString("s") & "'"
                         Else
-                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc & "'"
+                            sb_Condiciones &= " AND Ult_Acc = '" & View.Ult_Acc.ToString("s") & "'"
                         End If
                     End If
 
