@@ -160,6 +160,7 @@ Public Class ReportTests
         Loaded.Aditional_Info1 = "kept"
         Assert.Equal(1, Loaded.Update())
         Assert.Equal(Id, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "ADM", .Aditional_Info1 = "kept"}).Single().Id)
+        Assert.Contains(CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace), Function(w) w.Id = Id)
         Dim Spaced As New CLS_SessWorkSpace With {.SqlStatement = New String("x"c, 2000) & " FROM T"}
         Assert.Equal(Spaced.SqlStatement, New CLS_SessWorkSpace(Spaced.Insert()).SqlStatement)
         Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(-1))

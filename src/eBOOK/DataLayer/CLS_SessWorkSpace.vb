@@ -159,9 +159,9 @@ Namespace eBOOK.DataLayer
         End Function
 
         ''' <summary>
-        ''' Only fields that differ from their defaults (empty strings, 0) become conditions, so at
-        ''' least one must be set or the Where clause is left empty. Chain and SqlStatement cannot
-        ''' be searched. Returns Nothing when nothing matches. A null argument throws.
+        ''' Only fields that differ from their defaults (empty strings, 0) become conditions; with
+        ''' none set, every workspace is returned. Chain and SqlStatement cannot be searched. Returns
+        ''' Nothing when nothing matches. A null argument throws.
         ''' </summary>
         Public Shared Function FindBy(Session As CLS_SessWorkSpace) As List(Of CLS_SessWorkSpace)
             Try
@@ -204,7 +204,7 @@ Namespace eBOOK.DataLayer
                             sqlwhere.AppendFormat(" WsReport_Id = {0} ", .WsReport_Id)
                         End If
                     End With
-                    Dim dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select Id from WS_Repository  Where   {0}", sqlwhere.ToString().Trim()), CONFIG.SystemConnectionString)
+                    Dim dt As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select Id from WS_Repository  Where   {0}", If(sqlwhere.ToString().Trim() <> String.Empty, sqlwhere.ToString().Trim(), "1=1")), CONFIG.SystemConnectionString)
 
                     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         Dim list As New List(Of CLS_SessWorkSpace)
