@@ -123,15 +123,18 @@ Namespace eBOOK.DataLayer
 
                                         xCommand = New OracleConnection(ConnectionString)
                                         xCommand.Open()
+                                        Try
 
-                                        Dim xAdapter As New OracleDataAdapter(String.Format(
-                                            "SELECT * FROM {0}.{1}", cConfig_Item.UUsuario, cConfig_Item.UTable), xCommand)
-                                        Dim xDataSet As New DataSet
-                                        xAdapter.Fill(xDataSet, "tPagoPost")
-                                        ddtOra = xDataSet.Tables(0)
-                                        TipoConexion = "DATA SOURCE"
+                                            Dim xAdapter As New OracleDataAdapter(String.Format(
+                                                "SELECT * FROM {0}.{1}", cConfig_Item.UUsuario, cConfig_Item.UTable), xCommand)
+                                            Dim xDataSet As New DataSet
+                                            xAdapter.Fill(xDataSet, "tPagoPost")
+                                            ddtOra = xDataSet.Tables(0)
+                                            TipoConexion = "DATA SOURCE"
 
-                                        xCommand.Close()
+                                        Finally
+                                            xCommand.Close()
+                                        End Try
 
                                     End If
 
