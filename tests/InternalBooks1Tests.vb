@@ -54,7 +54,7 @@ Public Class InternalBooks1Tests
         Assert.Equal(1, Alerts.Update(Saved))
         Assert.Equal("4", Alerts.GetEntityObject("Late").Valor)
         Assert.Equal(CObj(Id), Alerts.GetSimpleHelpTable().Rows(0)("Id"))
-        Alerts.Delete(Id)
+        Assert.Equal(1, Alerts.Delete(Id))
         Assert.Null(Alerts.GetEntityObject(Id))
         Assert.Throws(Of Exception)(Function() Alerts.Insert(Nothing))
     End Sub

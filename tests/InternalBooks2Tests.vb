@@ -334,7 +334,7 @@ Public Class InternalBooks2Tests
             Info.ExpirationDate = New Date(2027, 3, 1, 15, 30, 0)
             Assert.Equal(1, Products.InsertInDbMinetra(Info, "P7", "LIC-1"))
             Assert.Equal(2, Products.InsertInDbMinetra(Info, "P7", "LIC-1"))
-            Products.DeleteInDbMinetra(2)
+            Assert.Equal(1, Products.DeleteInDbMinetra(2))
             Dim Corporate = Products.GetEntityObjectRow(1)
             Assert.Equal({"P7", "LIC-1", "Scanner"}, {CStr(Corporate("ProyectoID")), CStr(Corporate("Licencia")), CStr(Corporate("Nombre"))})
             Assert.Equal(New Date(2027, 3, 1, 15, 30, 0), CDate(Corporate("FechaExpiracion")))

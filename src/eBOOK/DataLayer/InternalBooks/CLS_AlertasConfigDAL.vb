@@ -244,7 +244,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
             Dim TableName As String = dal.GetHeaderTableName(AlertasConfig.BookName)
             If Not (String.IsNullOrEmpty(TableName)) Then
-                Dim sql = String.Format("DELETE FROM {0} WHERE {1}={2}", TableName, AlertasConfig.pId, AvisoId)
+                Dim sql = String.Format("DELETE FROM {0} WHERE {1}={2}; SELECT @@ROWCOUNT", TableName, AlertasConfig.pId, AvisoId)
                 Affected = SqlHelper.ExecuteScalar(sql, Me.ConnectionString)
             End If
 

@@ -194,7 +194,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
         Public Function Delete(ByVal Id As Integer) As Integer
             Try
-                Dim Query As String = String.Format("Delete From {0} Where ID = {1}", Me.Table, Id)
+                Dim Query As String = String.Format("Delete From {0} Where ID = {1}; SELECT @@ROWCOUNT", Me.Table, Id)
                 Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query, Me.ConnectionString)
             Catch ex As Exception
                 Throw New Exception(String.Format("Error al eliminar el producto satelite: {0}", ex.Message))
@@ -327,7 +327,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' Only a row with this ID under both the given licence and the given project is
                 ' changed. Its Licencia column is then set from SateliteInfo.License, which can
                 ' differ from the License used to match it.
-                strBuilder.AppendFormat(" where ID = {0} AND Licencia = '{1}' AND ProyectoID = '{2}' ", SateliteInfo.Id, SqlText(License), SqlText(ProjectId))
+                strBuilder.AppendFormat(" where ID = {0} AND Licencia = '{1}' AND ProyectoID = '{2}' ; SELECT @@ROWCOUNT", SateliteInfo.Id, SqlText(License), SqlText(ProjectId))
                 Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(strBuilder.ToString, PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
             Catch ex As Exception
                 Throw New Exception(String.Format("Error al actualizar el producto satelite a Corp: {0}", ex.Message))
@@ -339,7 +339,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim Query As New System.Text.StringBuilder
                 ' Matches on ID alone, with no licence or project filter, so every corporate row
                 ' carrying this ID is removed.
-                Query.AppendFormat("Delete From {0} Where ID = {1}", "ProductoSatelite", Id)
+                Query.AppendFormat("Delete From {0} Where ID = {1}; SELECT @@ROWCOUNT", "ProductoSatelite", Id)
                 Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(Query.ToString, PROCNASA.GLOBAL.CONFIG_CORP.DbMinetraConnectionString)
             Catch ex As Exception
                 Throw New Exception(String.Format("Error al eliminar el producto satelite Corp: {0}", ex.Message))

@@ -484,7 +484,7 @@ Public Class CLS_TriggersSQL_DAL
     Public Shared Function UpdateFieldTriggerScript() As Integer
 
         Try
-            Return SqlHelper.ExecuteScalar("UPDATE [dbo].[tTriggersSQL] SET [TriggerScript] = dbo.GetStringToTableDef(Name), [IsTriggerDeleted] = 1, [IsTriggerInserted] = 1, [IsTriggerUpdated] = 1 WHERE CHARINDEX('Delete',[Name])>0", CONFIG.CONN_STRING_BOOK)
+            Return SqlHelper.ExecuteScalar("UPDATE [dbo].[tTriggersSQL] SET [TriggerScript] = dbo.GetStringToTableDef(Name), [IsTriggerDeleted] = 1, [IsTriggerInserted] = 1, [IsTriggerUpdated] = 1 WHERE CHARINDEX('Delete',[Name])>0; SELECT @@ROWCOUNT", CONFIG.CONN_STRING_BOOK)
 
         Catch ex As Exception
             Return 0
