@@ -51,6 +51,13 @@ Public Class InternalBooks3Tests
         Assert.Equal(Activity.Id, Found.Single().Id)
         Assert.Equal(New Date(2026, 3, 9), Found.Single().ReprogDate)
         Assert.Null(Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "nobody"}))
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Try
+            Assert.Equal(Activity.Id, Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "ana", .ReprogDate = New Date(2026, 3, 9)}).Single().Id)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
         Assert.Equal(1, Agenda.GetExpiredActivitiesNumber(Nothing, "ana", New Date(2026, 3, 3)))
         Assert.Throws(Of Exception)(Function() Agenda.FindBy(Nothing))
         Assert.Equal(1, Agenda.DeleteAppointment(Meeting.Id))

@@ -188,7 +188,7 @@ Public Class CLS_ControlProceso_DAL
                 _sqlQuery.AppendLine()
                 _sqlQuery.AppendLine(") VALUES (")
 
-                _sqlQuery.AppendFormat("'{1}','{2}'", SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.ExecutionKey), Format(EntityObject.StartDate, "yyyy/MM/dd HH:mm:ss"))
+                _sqlQuery.AppendFormat("'{1}','{2}'", SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Iniciales), SqlText(EntityObject.ExecutionKey), EntityObject.StartDate.ToString("s"))
                 _sqlQuery.AppendLine()
                 ' @@identity is the last identity value generated on this connection. It is
                 ' returned as the new record's Id.

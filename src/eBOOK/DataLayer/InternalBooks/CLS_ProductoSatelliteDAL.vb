@@ -283,10 +283,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 sql2.AppendFormat("'{0}',", SqlText(SateliteInfo.ExeFile))
                 sql2.AppendFormat("'{0}',", SqlText(SateliteInfo.Icon))
                 If Not SateliteInfo.ExpirationDate = Nothing Then
-                    sql2.AppendFormat("'{0}',", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss"))
+                    sql2.AppendFormat("'{0}',", SateliteInfo.ExpirationDate.ToString("s"))
                 End If
                 If Not SateliteInfo.InstallationDate = Nothing Then
-                    sql2.AppendFormat("'{0}',", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss"))
+                    sql2.AppendFormat("'{0}',", SateliteInfo.InstallationDate.ToString("s"))
                 End If
                 sql2.AppendFormat("'{0}',", SqlText(ProjectId))
                 sql2.AppendFormat("'{0}',", SqlText(License))
@@ -317,10 +317,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ' Dates equal to Nothing are left out of the SET list, so the stored value is kept
                 ' rather than overwritten with Date.MinValue.
                 If Not SateliteInfo.ExpirationDate = Nothing Then
-                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaExpiracion", SateliteInfo.ExpirationDate.ToString("yyyy-MM-dd HH:mm:ss"))
+                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaExpiracion", SateliteInfo.ExpirationDate.ToString("s"))
                 End If
                 If Not SateliteInfo.InstallationDate = Nothing Then
-                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaInstalacion", SateliteInfo.InstallationDate.ToString("yyyy-MM-dd HH:mm:ss"))
+                    strBuilder.AppendFormat(" {0} = '{1}',", "FechaInstalacion", SateliteInfo.InstallationDate.ToString("s"))
                 End If
                 strBuilder.AppendFormat(" UltimaActualizacion = '{0}',", SqlText(License))
                 strBuilder.AppendFormat(" {0} = '{1}'", "Licencia", SqlText(SateliteInfo.License))
@@ -375,9 +375,9 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Statement.Append(" VALUES (")
                 ' fecha and fecha_hasta both take the current time; fecha_desde is the
                 ' installation date of Status.
-                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
-                Statement.AppendFormat("'{0}',", CDate(Status.FechaInstalacion).ToString("yyyy-MM-dd HH:mm:ss"))
-                Statement.AppendFormat("'{0}',", Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
+                Statement.AppendFormat("'{0}',", Date.Now.ToString("s"))
+                Statement.AppendFormat("'{0}',", CDate(Status.FechaInstalacion).ToString("s"))
+                Statement.AppendFormat("'{0}',", Date.Now.ToString("s"))
                 ' With no signed-in user the validator is written as an empty string.
                 Statement.AppendFormat("'{0}',", SqlText(If(PROCNASA.GLOBAL.gUsuario IsNot Nothing, PROCNASA.GLOBAL.gUsuario.Iniciales, String.Empty)))
                 Statement.AppendFormat("'{0}',", SqlText(Status.ProyectoID))

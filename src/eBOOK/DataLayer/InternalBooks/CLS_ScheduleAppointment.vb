@@ -240,6 +240,9 @@ Public Class CLS_ScheduleAppointment
         End Try
     End Function
 
+    Private Shared Function sqlDate(d As Date) As String
+        Return d.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
+    End Function
     Public Function FindBy(ByVal ScheduleAppointment As CLS_ScheduleAppointmentInfo) As List(Of CLS_ScheduleAppointmentInfo)
 
         Dim MiList_CLS_Schedule As List(Of CLS_ScheduleAppointmentInfo) = Nothing
@@ -273,7 +276,7 @@ Public Class CLS_ScheduleAppointment
                             End If
                             If .CancelationDate <> lo_scheduleAppointmentDefault.CancelationDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "CancelationDate", .CancelationDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "CancelationDate", sqlDate(.CancelationDate)))
                             End If
                             If .Comment.Trim.ToUpper <> lo_scheduleAppointmentDefault.Comment.Trim.ToUpper Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
@@ -281,11 +284,11 @@ Public Class CLS_ScheduleAppointment
                             End If
                             If .EndDate <> lo_scheduleAppointmentDefault.EndDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "EndDate", .EndDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "EndDate", sqlDate(.EndDate)))
                             End If
                             If .EstimatedDate <> lo_scheduleAppointmentDefault.EstimatedDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "EstimatedDate", .EstimatedDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "EstimatedDate", sqlDate(.EstimatedDate)))
                             End If
                             If .Help1.Trim.ToUpper <> lo_scheduleAppointmentDefault.Help1.Trim.ToUpper Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
@@ -321,19 +324,19 @@ Public Class CLS_ScheduleAppointment
                             End If
                             If .ModificationDate <> lo_scheduleAppointmentDefault.ModificationDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "ModificationDate", .ModificationDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "ModificationDate", sqlDate(.ModificationDate)))
                             End If
                             If .OriginalDate <> lo_scheduleAppointmentDefault.OriginalDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "OriginalDate", .OriginalDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "OriginalDate", sqlDate(.OriginalDate)))
                             End If
                             If .ReprogDate <> lo_scheduleAppointmentDefault.ReprogDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "ReprogDate", .ReprogDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "ReprogDate", sqlDate(.ReprogDate)))
                             End If
                             If .StartDate <> lo_scheduleAppointmentDefault.StartDate Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "StartDate", .StartDate))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "StartDate", sqlDate(.StartDate)))
                             End If
                             If .StartHour <> lo_scheduleAppointmentDefault.StartHour Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
