@@ -365,7 +365,7 @@ Public Class CLS_ScheduleAppointment
                         End With
                         '--->
                         If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                        ls_sqlComplement.Append(String.Format("{0} = '{1}'", "ScheduleConfigCode", BookCode))
+                        ls_sqlComplement.Append(String.Format("{0} = '{1}'", "ScheduleConfigCode", Funciones.sqlEscape(BookCode)))
                         Dim mi_DataTable As DataTable = SQLDisconectedSchema.ExecuteDatatable(String.Format("Select * from {0} where {1} ", ls_TableName, ls_sqlComplement.ToString), ConnectionString)
                         If (mi_DataTable IsNot Nothing) AndAlso (mi_DataTable.Rows.Count > 0) Then
                             MiList_CLS_Schedule = New List(Of CLS_ScheduleAppointmentInfo)
@@ -412,7 +412,7 @@ Public Class CLS_ScheduleAppointment
             End If
             '--->
             If Not String.IsNullOrEmpty(ls_Filter.ToString.Trim) Then ls_Filter.Append(" AND ")
-            ls_Filter.Append(String.Format("{0} = '{1}'", "ScheduleConfigCode", ls_BookCode))
+            ls_Filter.Append(String.Format("{0} = '{1}'", "ScheduleConfigCode", Funciones.sqlEscape(ls_BookCode)))
             '--
             '-->
             Dim ls_sql As New StringBuilder
@@ -451,13 +451,13 @@ Public Class CLS_ScheduleAppointment
             ls_sql &= String.Format(" Where StartDate < '{0}' and {1} = '{2}' ", _
                                           Format(ReferenceDate, "yyyyMMdd"), _
                                           "ScheduleConfigCode", _
-                                          ls_BookCode)
+                                          Funciones.sqlEscape(ls_BookCode))
         Else
             ls_sql &= String.Format(" Where AssignedUser = '{0}' and StartDate < '{1}' and {2} = '{3}' ", _
                                   Funciones.sqlEscape(UserLogin), _
                                   Format(ReferenceDate, "yyyyMMdd"), _
                                   "ScheduleConfigCode", _
-                                  ls_BookCode)
+                                  Funciones.sqlEscape(ls_BookCode))
         End If
         '--> Extrae el Número
         Dim Mi_Obj As Object = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(ls_sql, ConnectionString)
