@@ -294,10 +294,10 @@ Public Class WelraviaTests
         Dim Item = Items.GetTaskListItem(1, 1)
         Assert.Equal({"Load O'Hara 1", "p", "in", "out"}, {Item.ItemDescription, Item.ItemParam, Item.InputVariables, Item.OutputVariables})
         Item.ItemDescription = "Import"
-        Items.Update(Item)
+        Assert.Equal(1, Items.Update(Item))
         Assert.Equal({"Import", "Load O'Hara 2"}, {Items.GetTaskListItem(1, 1).ItemDescription, Items.GetTaskListItem(1, 2).ItemDescription})
         Assert.Equal(12, Items.FindBy(New CLS_TaskItemInfo With {.ItemDescription = "O'Hara"}).Single().ItemId)
-        Items.Delete(1, 2)
+        Assert.Equal(1, Items.Delete(1, 2))
         Assert.Null(Items.GetTaskListItem(1, 2))
         Assert.True(Items.ClearItems(1))
         Assert.Null(Items.FindBy(New CLS_TaskItemInfo With {.TaskListId = 1}))

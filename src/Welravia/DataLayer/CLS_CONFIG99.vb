@@ -658,7 +658,7 @@ Namespace Welravia.DataLayer
 
         Public Function UpdateOptionTypeId() As Integer
             ' Sets OptionTypeId to 2 on every row of the table.
-            Dim strQuery As String = "UPDATE " & TableName & " SET " & OptionTypeIdColumn & "=2"
+            Dim strQuery As String = "UPDATE " & TableName & " SET " & OptionTypeIdColumn & "=2; SELECT @@ROWCOUNT"
             Try
                 Return CInt(SqlHelper.ExecuteScalar(strQuery, ConnectionString))
             Catch ex As Exception

@@ -78,7 +78,7 @@ Public Class CLS_EXEC02
                            "    SET OPTIONTYPE = '{0}'" & _
                            "   ,  PATH = '{1}'" & _
                            "   ,  ICON = '{2}'" & _
-                           "     WHERE OPTIONTYPEID ={3}", _
+                           "     WHERE OPTIONTYPEID ={3}; SELECT @@ROWCOUNT", _
                            PROCNASA.Funciones.sqlEscape(.OptionType), _
                            PROCNASA.Funciones.sqlEscape(.Path), _
                            PROCNASA.Funciones.sqlEscape(.Icon), _
@@ -102,7 +102,7 @@ Public Class CLS_EXEC02
         Try
             If Not (ExeConfig Is Nothing) Then
                 With ExeConfig
-                    Dim f As String = String.Format("   DELETE [PROC].OPTIONTYPE WHERE OPTIONTYPEID = {0}", .Id)
+                    Dim f As String = String.Format("   DELETE [PROC].OPTIONTYPE WHERE OPTIONTYPEID = {0}; SELECT @@ROWCOUNT", .Id)
                     Return SQL.SQLDisconectedSchema.ExecuteScalar(f, _ConnectionString)
                 End With
             Else

@@ -106,7 +106,7 @@ Public Class CLS_FILE01
     Public Function Delete(MenuOption As CLS_MenuOptionInfo) As Integer
         Try
             If MenuOption Is Nothing Then Throw New Exception("Objeto no inicializado")
-            Return SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE FROM T_FILE01 WHERE Id={0}", MenuOption.Id), Me.ConnectionString)
+            Return SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE FROM T_FILE01 WHERE Id={0}; SELECT @@ROWCOUNT", MenuOption.Id), Me.ConnectionString)
 
         Catch ex As Exception
             Dim sMsg As String = String.Format("Ocurrio el siguiente error:{0}", ex.Message)

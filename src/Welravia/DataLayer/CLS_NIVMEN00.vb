@@ -119,7 +119,7 @@ Public Class CLS_NIVMEN00
                    & "[ISBOTON]      	 ={7}	," _
                    & "[CODIGOPROG]      ='{8}'	," _
                    & "[UNIQUENAME]      ='{9}'" _
-                   & " WHERE [CODIGONIVMEN]={10}", _
+                   & " WHERE [CODIGONIVMEN]={10}; SELECT @@ROWCOUNT", _
                    .ParentId, _
                    LORVAVEX.PROCNASA.Funciones.sqlEscape(.Code), _
                    LORVAVEX.PROCNASA.Funciones.sqlEscape(.OptionName), _

@@ -76,7 +76,7 @@ Public Class CLS_SESS_VARS_CAT
         Try
             resultado = CInt(sqlHelper.executeScalar("update SESS_VARS_CAT set Module_Name='" + sqlEscape(Module_Name) + "',Var_Name='" + sqlEscape(Var_Name) _
                                                        + "',Var_Desc='" + sqlEscape(Var_Desc) + "', Var_Type='" + sqlEscape(Var_Type) + "', Create_Date='" + Create_Date.ToString("s") + "', Var_Mode='" + sqlEscape(Var_Mode) _
-                                                       + "' Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'", WelraviaConnectionString))
+                                                       + "' Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'; SELECT @@ROWCOUNT", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)
@@ -95,7 +95,7 @@ Public Class CLS_SESS_VARS_CAT
 
         Dim resultado As Integer
         Try
-            resultado = CInt(sqlHelper.executeScalar("Delete from SESS_VARS_CAT Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'", WelraviaConnectionString))
+            resultado = CInt(sqlHelper.executeScalar("Delete from SESS_VARS_CAT Where Module_Name='" + sqlEscape(Module_Name) + "' and Var_Name='" + sqlEscape(Var_Name) + "'; SELECT @@ROWCOUNT", WelraviaConnectionString))
 
         Catch ex As Exception
             Console.WriteLine("Error en: " + ex.TargetSite.Name + " Msg:" + ex.Message)

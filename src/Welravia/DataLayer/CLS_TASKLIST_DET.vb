@@ -43,7 +43,7 @@ Namespace Welravia.DataLayer
             Try
                 If Not TaskItem Is Nothing Then
                     With TaskItem
-                        Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE CNF_TaskList_Det SET TaskList_Id = {0},Item_Id = {1},Item_Description = '{2}',Item_Type_Id = {3},Item_Param = '{4}',Item_Order = {5},Next_Item_Succ = {6},Next_Item_Fail = {7},Enabled_Status = {8},Execution_Status = {9},InputVariables = '{10}',OutputVariables = '{11}' WHERE TaskList_Id = {0} AND Item_Order = {5}",
+                        Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE CNF_TaskList_Det SET TaskList_Id = {0},Item_Id = {1},Item_Description = '{2}',Item_Type_Id = {3},Item_Param = '{4}',Item_Order = {5},Next_Item_Succ = {6},Next_Item_Fail = {7},Enabled_Status = {8},Execution_Status = {9},InputVariables = '{10}',OutputVariables = '{11}' WHERE TaskList_Id = {0} AND Item_Order = {5}; SELECT @@ROWCOUNT",
                                         .TaskListId, .ItemId, PROCNASA.Funciones.sqlEscape(.ItemDescription), .ItemTypeId, PROCNASA.Funciones.sqlEscape(.ItemParam), .ItemOrder, .NextItemSucc, .NextItemFail, .EnabledStatus, .ExecutionStatus, PROCNASA.Funciones.sqlEscape(.InputVariables), PROCNASA.Funciones.sqlEscape(.OutputVariables)), Me.ConnectionString))
                     End With
                 Else
@@ -58,7 +58,7 @@ Namespace Welravia.DataLayer
 
         Public Function Delete(TaskListId As Integer, ItemOrder As Integer) As Integer
             Try
-                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM CNF_TaskList_Det WHERE TaskList_Id = {0} AND Item_Order = {1} ", TaskListId, ItemOrder), Me.ConnectionString))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM CNF_TaskList_Det WHERE TaskList_Id = {0} AND Item_Order = {1}; SELECT @@ROWCOUNT", TaskListId, ItemOrder), Me.ConnectionString))
             Catch ex As Exception
                 Dim msg As String = String.Format("Ha ocurrido un error al intentar eliminar el elemento: {0}", ex.Message)
                 Console.WriteLine(msg)
