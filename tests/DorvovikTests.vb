@@ -188,7 +188,7 @@ Public Class DorvovikTests
         Assert.Equal({"jdoe", "O'Doe", "pw", "18:00"}, {Saved.Login, Saved.Name, Saved.Password, Saved.FinalHour.ToString("HH:mm")})
         Assert.True(Saved.UseMail)
         Saved.Email = "jd@example.com"
-        Users.Update(Saved)
+        Assert.Equal(1, Users.Update(Saved))
         Assert.Equal("jd@example.com", Users.GetEntityObject("jdoe").Email)
         Assert.Equal(Id, Users.FindBy(New CLS_UserInfo With {.Initials = "JD", .Level = 2}).Single().Id)
         Assert.Equal(Id, Users.FindBy(New CLS_UserInfo With {.Login = "jdoe", .Password = "pw"}).Single().Id)

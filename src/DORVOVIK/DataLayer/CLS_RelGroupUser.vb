@@ -207,7 +207,7 @@ Namespace DORVOVIK.DataLayer
         Public Function Update(RelGroupUser As CLS_RelGroupUserInfo) As Integer
             Try
                 If RelGroupUser IsNot Nothing Then
-                    Dim id As Integer = CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}", GetUpdateScript(RelGroupUser)), _connString))
+                    Dim id As Integer = CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}; SELECT @@ROWCOUNT", GetUpdateScript(RelGroupUser)), _connString))
                     Return id
                 Else
                     Throw New Exception("No puede ser NULL")

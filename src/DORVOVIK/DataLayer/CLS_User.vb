@@ -183,7 +183,7 @@ Namespace DORVOVIK.DataLayer
             Try
 
                 If User IsNot Nothing Then
-                    Return DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}", GetUpdateScript(User)), _ConnectionString)
+                    Return DataAccess.SqlHelper.ExecuteScalar(String.Format("{0}; SELECT @@ROWCOUNT", GetUpdateScript(User)), _ConnectionString)
                 Else
                     Throw New Exception("No se ha especificado un objeto de la clase usuario.")
                 End If
