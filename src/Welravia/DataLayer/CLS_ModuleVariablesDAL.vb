@@ -234,9 +234,9 @@ Public Class CLS_ModuleVariablesDAL
 
                 If Not Var.CreateDate = tmp.CreateDate Then
                     If (sqlCriteria.Trim = String.Empty) Then
-                        sqlCriteria += "Where CreateDate='" + Var.CreateDate + "'"
+                        sqlCriteria += "Where CreateDate='" + SqlText(Var.CreateDate) + "'"
                     Else
-                        sqlCriteria += " and CreateDate='" + Var.CreateDate + "'"
+                        sqlCriteria += " and CreateDate='" + SqlText(Var.CreateDate) + "'"
                     End If
 
                 End If
