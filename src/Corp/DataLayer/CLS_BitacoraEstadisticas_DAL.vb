@@ -24,7 +24,7 @@ Namespace Corp.DataLayer
 					sqlquery.AppendLine()
 					sqlquery.AppendFormat("VALUES ({0},'{1}',{2},'{3}','{4}','{5}','{6}','{7}',{8},{9}, '{10}', '{11}',0,'{12}')",
 										  User.ID, Now.ToString("s"), CInt(LogType), Funciones.sqlEscape(LogMessage),
-										  Funciones.sqlEscape(StationName), Replace(SateliteProductName, "'", "''"), Replace(formName, "'", "''"), Replace(User.Iniciales, "'", "''"), CInt(element), ProjectId, Replace(Version, "'", "''"), Replace(User.Nombre, "'", "''"), License)
+										  Funciones.sqlEscape(StationName), Replace(SateliteProductName, "'", "''"), Replace(formName, "'", "''"), Replace(User.Iniciales, "'", "''"), CInt(element), ProjectId, Replace(Version, "'", "''"), Replace(User.Nombre, "'", "''"), Replace(License, "'", "''"))
 					sqlquery.AppendLine()
 					sqlquery.AppendLine("SELECT CONVERT(INT, SCOPE_IDENTITY()) AS Id;")
 					Return DataAccess.SqlHelper.ExecuteNonQuery(sqlquery.ToString, Me.ConnectionString)
