@@ -17,6 +17,14 @@ Namespace eBook
             Return If(Text, String.Empty).Replace("'", "''")
         End Function
 
+        ''' <summary>
+        ''' A date as SQL text that SQL Server reads the same in every language, with its milliseconds, for
+        ''' comparing with stored values.
+        ''' </summary>
+        Friend Function sqlDate(ByVal Value As Date) As String
+            Return Value.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
+        End Function
+
     End Module
 
 End Namespace

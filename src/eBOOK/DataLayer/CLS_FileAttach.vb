@@ -31,10 +31,6 @@ Namespace eBOOK.DataLayer
             Return Value.Replace("'", "''")
         End Function
 
-        Private Shared Function SqlDate(ByVal Value As Date) As String
-            Return Value.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
-        End Function
-
 #Region "MaintWF-MainTasks"
 
         Public Function Insert(ByVal FileAttachInfo As CLS_FileAttachInfo) As Integer

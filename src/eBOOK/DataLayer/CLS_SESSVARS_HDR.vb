@@ -100,9 +100,6 @@ Namespace eBOOK.DataLayer
                 Console.WriteLine("CLS_SESSVARS_HDR.Insert(): " & ex.TargetSite.Name & " - " & ex.Message)
             End Try
         End Sub
-        Private Shared Function sqlDate(d As Date) As String
-            Return d.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
-        End Function
         ''' <summary>
         ''' Each property that differs from a fresh instance's default adds an AND condition.
         ''' Returns Nothing on a null argument, on no match and on error, never an empty array.

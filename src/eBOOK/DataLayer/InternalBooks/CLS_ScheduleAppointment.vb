@@ -240,9 +240,6 @@ Public Class CLS_ScheduleAppointment
         End Try
     End Function
 
-    Private Shared Function sqlDate(d As Date) As String
-        Return d.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture)
-    End Function
     Public Function FindBy(ByVal ScheduleAppointment As CLS_ScheduleAppointmentInfo) As List(Of CLS_ScheduleAppointmentInfo)
 
         Dim MiList_CLS_Schedule As List(Of CLS_ScheduleAppointmentInfo) = Nothing
