@@ -186,6 +186,9 @@ Public Class InternalBooks3Tests
                           Dim Rows = Senders.GetSenders(Minetra).Rows.Cast(Of DataRow)
                           Assert.Equal({"ANA", "ANA"}, Rows.Select(Function(r) CStr(r("Creado_Nombre"))))
                           Assert.Contains(Rows, Function(r) CStr(r("Email")) = "c@example.com" AndAlso CStr(r("Modificado_Nombre")) = "ANA")
+                          Dim Third As New CLS_Sender_Info With {.Code = "M3", .Email = "d@example.com"}
+                          Third.Id = Senders.Insert(Third, Minetra)
+                          Assert.Equal(Third.Id, Senders.GetId("M3", Minetra))
                           Assert.Throws(Of Exception)(Function() Senders.Insert(Nothing, Minetra))
                       End Sub, True)
     End Sub
