@@ -316,6 +316,12 @@ Public Class DefaultBookTests
         Assert.Equal(1, Accounts.DeleteCuentaCatalogo("7000-01", False))
         Assert.Equal(1, Accounts.DeleteCuenta("7000"))
         Assert.Null(Accounts.GetCuentaInfo("7000"))
+        Dim Catalog = NewAccount(Accounts, "7200", 1)
+        NewAccount(Accounts, "7200-01", 2)
+        SQLDisconectedSchema.ExecuteNonQuery("UPDATE eCuentaContable SET TipoCuenta = 8 WHERE Id = " & Catalog & "; UPDATE eCuentaContable SET Nivel1 = '7200' WHERE CveCtaContable = '7200-01'; " &
+            "CREATE TABLE TiposCtaCampo (NombreCampo VARCHAR(50)); INSERT INTO TiposCtaCampo VALUES ('Nivel1'); CREATE TABLE TiposCtaSinCampo (NombreCampo VARCHAR(50)); " &
+            "INSERT INTO eTiposCtaPrim (AltTableName, FkTableName) VALUES ('TiposCtaCampo', 'TiposCtaSinCampo')", Cnn)
+        Assert.Contains("7200-01 - Descripcion Cuenta 7200-01", Assert.Throws(Of Exception)(Function() Accounts.DeleteCuentaCatalogo("7200", True)).Message)
         Assert.Throws(Of Exception)(Function() Accounts.Insert(Nothing))
     End Sub
 

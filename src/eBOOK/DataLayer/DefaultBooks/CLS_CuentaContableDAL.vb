@@ -343,7 +343,7 @@ Namespace eBook.DataLayer.DefaultBooks
                                 drTiposCtaAnteriores = SqlHelper.ExecuteDatatable("SELECT * FROM " & TiposCtaTable.Rows(i_tcp_validandoCuentaContable)("AltTableName").ToString, [GLOBAL].CONFIG.SystemConnectionString)
 
                                 If drTiposCtaAnteriores.Rows.Count > 0 Then
-                                    SentenceSELECT += String.Format("SELECT CveCtaContable FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaAnteriores.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
+                                    SentenceSELECT += String.Format("SELECT CveCtaContable, Descripcion FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaAnteriores.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
                                     If i_tcp_validandoCuentaContable < TiposCtaTable.Rows.Count - 1 Then
                                         SentenceSELECT += " UNION "
                                     End If
