@@ -199,6 +199,11 @@ Public Class DefaultBookTests
 
         Assert.True(Entries.RegistrosTienenFolioPoliza(Sale))
         Assert.False(Entries.PolizaEsValida(New List(Of CLS_PolizaInfo) From {Line("1105", 100, 0, "F-2")}))
+        Dim NoDepartment = {Line("1112", 100, 0, "F-2"), Line("1105", 0, 100, "F-2")}
+        NoDepartment(0).CveDepartamento = Nothing
+        Assert.True(Entries.PolizaEsValida(NoDepartment.ToList()))
+        NoDepartment(1).CveDepartamento = Nothing
+        Assert.False(Entries.PolizaEsValida(NoDepartment.ToList()))
         Assert.Throws(Of Exception)(Function() Entries.PolizaEsValida(New List(Of CLS_PolizaInfo) From {Line("1105", -1, 0, "F-2")}))
         Assert.Throws(Of Exception)(Function() Entries.Save(New List(Of CLS_PolizaInfo) From {Line("1105", 100, 0, "F-2")}))
     End Sub

@@ -342,7 +342,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 
                     'Validar que la Poliza tenga cuenta contable que necesita departamento y no traiga departamento
                     If vTmp.CveDepartamento Is Nothing Then
-                        If Not vTmp.CveDepartamento = "1112" OrElse Not vTmp.CveDepartamento = "1113" Then
+                        If Not vTmp.CveCtaContable = "1112" AndAlso Not vTmp.CveCtaContable = "1113" Then
                             vCntCtasContablesSinDepartamento += 1
                         End If
                     End If
