@@ -168,6 +168,11 @@ Public Class DefaultBookTests
         Assert.Equal(1, Categories.Update(Saved))
         Assert.Equal(1, Categories.Update(BookId, Saved))
         Assert.Equal(Child, Categories.FindBy(New CLS_ProductCategoryInfo With {.ParentId = Id}).Single().Id)
+        Dim Server = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.Server
+        Assert.True(New CLS_Project().CreateProjectDatabase(Server, "OtherCategories", ServerFixture.Login, ServerFixture.Password, ModGlobal.eBookCreateDatabaseScript))
+        Dim Other As New CLS_ProductCategoryDAO() With {.ConnectionString = SqlHelper.BuildSQLConnectionString(Server, ServerFixture.Login, ServerFixture.Password, "OtherCategories")}
+        Other.Insert(New CLS_ProductCategoryInfo With {.Code = "PAN", .Name = "Panaderia"})
+        Assert.Equal("PAN", Other.FindBy(New CLS_ProductCategoryInfo With {.Name = "Panaderia"}).Single().Code)
         Assert.Equal({"Bebidas", "Refrescos"}, Categories.GetSimpleHelpTable().Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
         Assert.Equal(1, Categories.Delete(BookId, Child))
         Assert.Null(Categories.GetEntityObject(Child))

@@ -254,10 +254,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             SelectStm.Append("1=1 AND " & FO.BOOL_DELETE & "=0")
                         End If
 
-                        ' This query runs on the global system connection string, not on this
-                        ' instance's ConnectionString. A connection string set on the object does
-                        ' not affect FindBy.
-                        Dim Table As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1} ORDER BY {2}", VTableName, SelectStm.ToString, FI.ProductCategoryName), [GLOBAL].CONFIG.SystemConnectionString)
+                        Dim Table As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1} ORDER BY {2}", VTableName, SelectStm.ToString, FI.ProductCategoryName), Me.ConnectionString)
 
                         ' When the category is null or no row matches, the function ends without a
                         ' Return and gives Nothing, not an empty list.
