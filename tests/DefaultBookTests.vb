@@ -580,6 +580,7 @@ Public Class DefaultBookTests
         Dim Tree = Workers.GetTrabajadorTreeProduction(8, New Date(2026, 4, 1), New Date(2026, 4, 30))
         Assert.Equal({Parent.ToString & ":-1", Child.ToString & ":" & Parent, Other.ToString & ":" & Parent},
                      Tree.Rows.Cast(Of DataRow).Where(Function(r) CInt(r(0)) >= Parent).Select(Function(r) r(0).ToString & ":" & r(1).ToString).Distinct())
+        Assert.Equal({"W-P Matriz"}, Tree.Select("EmpresaPadre = -1 AND IdTrab = " & Parent).Select(Function(r) r(2).ToString & " " & r(3).ToString))
         Dim Stats = Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "VENTAS", "")
         Assert.Equal({"40", "60"}, Stats.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Importe")).ToString("0")))
         Assert.Equal(100D, CDec(Stats.Rows(0)("ImporteDia")))

@@ -801,21 +801,21 @@ Public Class CLS_TrabajadorDAL
 			' The EXISTS subquery is not tied to T1. It admits every joined row when the executive
 			' table holds at least one row with Tipo 'T', and admits no rows at all otherwise.
 			sbSQLQuery.AppendLine(String.Format("AND EXISTS (SELECT 1 FROM {0} WHERE {0}.Tipo = '{1}') ", strExecutiveTableName, "T"))
-			' UNION drops exact duplicate rows. A parent reached through children with the same
-			' Clave and name therefore appears once.
+			' UNION drops exact duplicate rows, so a parent reached through several children
+			' appears once.
 			sbSQLQuery.AppendLine("UNION")
 			' The second half of the UNION turns each parent into a root row. Its Id is the
-			' child's EmpresaPadre, its parent is -1, and it carries the child's own Clave and
+			' child's EmpresaPadre, its parent is -1, and it carries the parent's own Clave and
 			' NombreComercial. The halves are matched by position, so both must keep the order Id,
 			' parent, Clave, value. The result column names come from the first half.
-			sbSQLQuery.AppendLine(String.Format("SELECT T3.{0}, -1, T3.{1}, T3.{2} [value] ", CLS_ClientInfo.ColumnNames.EmpresaPadre, CLS_ClientInfo.ColumnNames.Clave, CLS_ClientInfo.ColumnNames.NombreComercial))
+			sbSQLQuery.AppendLine(String.Format("SELECT T3.{0}, -1, T4.{1}, T4.{2} [value] ", CLS_ClientInfo.ColumnNames.EmpresaPadre, CLS_ClientInfo.ColumnNames.Clave, CLS_ClientInfo.ColumnNames.NombreComercial))
 			sbSQLQuery.AppendLine("FROM (")
 			sbSQLQuery.AppendLine("SELECT DISTINCT ")
 			sbSQLQuery.AppendLine("T1.* ")
 			sbSQLQuery.AppendLine(String.Format("FROM {0} T2 ", strFR240010BookId))
 			sbSQLQuery.AppendLine(String.Format("INNER JOIN {0} T1 ON T1.{1} = T2.{1} ", strClientTableName, CLS_ClientInfo.ColumnNames.Clave))
 			sbSQLQuery.AppendLine(String.Format("WHERE 1 = 1{0} ", sbParams.ToString()))
-			sbSQLQuery.AppendLine(") T3 ")
+			sbSQLQuery.AppendLine(String.Format(") T3 LEFT JOIN {0} T4 ON T4.{1} = T3.{2} ", strClientTableName, CLS_ClientInfo.ColumnNames.ClientId, CLS_ClientInfo.ColumnNames.EmpresaPadre))
 			' ORDER BY 1 sorts by the first column of the first half, the worker Id.
 			sbSQLQuery.AppendLine(") Result ORDER BY 1 ")
 
