@@ -265,6 +265,11 @@ Public Class WelraviaTests
         Assert.Equal(CObj(2), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
         Ribbon.RibbonRemoveItems(New List(Of Integer) From {Ids(1)})
         Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
+        Ids = NewPage(Ribbon)
+        Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.Descripcion = "Blank", .Order = 2, .ItemType = 1, .ProgramCode = "10"})
+        Ribbon.RibbonRemoveEmtyPagesAndGroups()
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Blank'"))
+        Assert.Equal(CObj(3), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM"))
     End Sub
 
     <Fact>

@@ -318,9 +318,9 @@ Namespace Welravia.DataLayer
                 LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM F_CFG_RIBBON_ITEM where Id not in( " +
                                                 " SELECT distinct rp.Id" +
                                                 " FROM F_CFG_RIBBON_ITEM rp" +
-                                                " LEFT JOIN (Select Id from F_CFG_RIBBON_ITEM where itemType = 2 and ProgramCode = '10') as rg ON rp.Id = rg.Id" +
+                                                " LEFT JOIN (Select ParentId from F_CFG_RIBBON_ITEM where itemType = 2 and ProgramCode = '10') as rg ON rp.Id = rg.ParentId" +
                                                 " WHERE rp.ItemType = '1' " +
-                                                " and rp.ProgramCode ='10')", Me.ConnectionString)
+                                                " and rp.ProgramCode ='10' And rg.ParentId Is Not Null) and ItemType=1", Me.ConnectionString)
 
             Catch Ex As Exception
                 Throw New Exception(String.Format("ERROR DELETING EMPTY RIBBON PAGES: {0}", Ex.Message))
