@@ -246,6 +246,9 @@ Public Class WelraviaTests
         Assert.Null(Ribbon.RibbonGetElementById(-1))
         Assert.True(Ribbon.PageAlreadyExists("Home"))
         Assert.False(Ribbon.PageAlreadyExists("Tools'"))
+        Dim Copy = Ribbon.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(1), .Descripcion = "Copy", .MenuOptionId = 2, .Order = 2, .ItemType = 3, .ProgramCode = "10"})
+        Dim Second = Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.Descripcion = "Second", .Order = 2, .ItemType = 1, .ProgramCode = "10"})
+        Assert.Equal({"Copy", "Second"}, {Ribbon.RibbonGetElementById(Copy).Descripcion, Ribbon.RibbonGetElementById(Second).Descripcion})
     End Sub
 
     <Fact>

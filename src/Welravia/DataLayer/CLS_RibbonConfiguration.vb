@@ -89,7 +89,7 @@ Namespace Welravia.DataLayer
                 Dim Params = RibbonConfigurationInfo
                 ' Positional insert in the order ParentId, Descripcion, MenuOptionId, Order,
                 ' ItemType, ProgramCode. Returns 0 when the argument is Nothing.
-                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',{2}, {3},{4}, '{5}')", Params.ParentId, SqlText(Params.Descripcion), Params.MenuOptionId, Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
+                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',{2}, {3},{4}, '{5}'); SELECT SCOPE_IDENTITY()", Params.ParentId, SqlText(Params.Descripcion), Params.MenuOptionId, Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
             End If
             Return Id
         End Function
@@ -119,7 +119,7 @@ Namespace Welravia.DataLayer
             If RibbonConfigurationInfo Is Nothing = False Then
                 Dim Params = RibbonConfigurationInfo
                 ' Same positional insert as InsertChild, with a NULL MenuOptionId.
-                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',NULL,{2},{3}, '{4}')", Params.ParentId, SqlText(Params.Descripcion), Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
+                Id = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO F_CFG_RIBBON_ITEM " & String.Format("VALUES({0}, '{1}',NULL,{2},{3}, '{4}'); SELECT SCOPE_IDENTITY()", Params.ParentId, SqlText(Params.Descripcion), Params.Order, Params.ItemType, SqlText(Params.ProgramCode)), Me.ConnectionString)
             End If
             Return Id
         End Function
