@@ -262,6 +262,9 @@ Public Class ReportTests
         Dim ByBook As New CLS_FILE_VIRTUAL_CNF_DATA(52)
         Assert.Equal(52, ByBook.bookCode)
         Assert.Equal({0}, ByBook.ColumnCode)
+        Assert.Equal(8, ByBook.templateCode)
+        ByBook.saveConf()
+        Assert.Equal({"Code", "Name"}, New CLS_FILE_VIRTUAL_CNF_DATA(52).ColumnName)
         Assert.Equal(CObj("Code"), CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(8).Rows.Cast(Of DataRow).Single()("COLUMN_NAME"))
 
         Dim Columns = CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(8).Clone()

@@ -145,7 +145,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
                 Me.WorkSheetName = dataSet.Tables("Table").Rows(0)("WORKSHEET_NAME").ToString().Trim()
                 Me.BookName = dataSet.Tables("Table").Rows(0)("BOOK_NAME").ToString().Trim()
                 Me.bookCode = BookId
-                Me.templateCode = templateCode
+                Me.templateCode = dataSet.Tables("Table").Rows(0)("TEMPLATE_CODE")
 
                 Me.lastImportDate = CDate(dataSet.Tables("Table").Rows(0)("LAST_IMPORT_DATE"))
                 Me.lastFileImported = dataSet.Tables("Table").Rows(0)("LAST_FILE_IMPORTED") 'GUARDO LA INFORMACION DEL ULTIMO ARCHIVO IMPORTADO
