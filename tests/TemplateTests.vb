@@ -132,6 +132,10 @@ Public Class TemplateTests
         Assert.Equal("YEAR", CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = 12}).Single().Var_Name)
         CLS_SESSVARS_DET.ClearVariables(12)
         Assert.Null(CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = 12}))
+        Call New CLS_SESSVARS_DET With {.Session_Id = 13, .Var_Name = "CLIENTS", .Var_Value = "All"}.Insert()
+        Call New CLS_SESSVARS_DET With {.Session_Id = 13, .Var_Name = "CLIENT", .Var_Value = "Smith"}.Insert()
+        Assert.Equal("Smith", New CLS_SESSVARS_DET(13, "CLIENT").Var_Value)
+        CLS_SESSVARS_DET.ClearVariables(13)
     End Sub
 
     <Fact>

@@ -56,7 +56,7 @@ Public Class CLS_SESSVARS_DET
     Private Sub loadObject(Session_Id As Integer, Var_Name As String)
         Dim t As DataTable
         Try
-            t = SqlHelper.ExecuteDatatable("SELECT * FROM SESSVARS_DET where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "%'", [GLOBAL].CONFIG.SystemConnectionString)
+            t = SqlHelper.ExecuteDatatable("SELECT * FROM SESSVARS_DET where SESSION_ID = " & Session_Id & " and VAR_NAME like '" & Replace(Var_Name, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
             If Not t Is Nothing Then
                 If t.Rows.Count > 0 Then
                     If Not IsDBNull(t.Rows(0)("SESSION_ID")) Then Me.Session_Id = CInt(t.Rows(0)("SESSION_ID"))
