@@ -103,11 +103,11 @@ Public Class ReportTests
     <Fact>
     Public Sub ReportQuestionsAreSavedFoundAndDeleted()
         Dim Questions As New CLS_ReportQuestionDAL()
-        Questions.Insert(New CLS_ReportQuestionInfo With {.ReportId = 41, .FilterName = "Store", .FieldName = "Store's label", .FieldType = "DROPLIST",
-                                                          .FieldTable = "Stores", .DefaultValue = "North", .HelpId = 2, .Obligatorio = True})
+        Dim Id = Questions.Insert(New CLS_ReportQuestionInfo With {.ReportId = 41, .FilterName = "Store", .FieldName = "Store's label", .FieldType = "DROPLIST",
+                                                                   .FieldTable = "Stores", .DefaultValue = "North", .HelpId = 2, .Obligatorio = True})
         Dim Question = Questions.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 41}).Single()
         Assert.Equal({"Store", "Store's label", "DROPLIST", "Stores", "North"}, {Question.FilterName, Question.FieldName, Question.FieldType, Question.FieldTable, Question.DefaultValue})
-        Assert.Equal({41, 2}, {Question.ReportId, Question.HelpId})
+        Assert.Equal({41, 2, Id}, {Question.ReportId, Question.HelpId, Question.Id})
         Assert.True(Question.Obligatorio)
 
         Question.DefaultValue = "South"

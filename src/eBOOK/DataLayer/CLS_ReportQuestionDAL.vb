@@ -81,7 +81,7 @@ Public Class CLS_ReportQuestionDAL
                        IIf(ReportQuestionInfo.SoloLectura, 1, 0) & ", " &
                        "'" & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "', " &
                        IIf(ReportQuestionInfo.AyudaMultiple, 1, 0) & ", " &
-                       "null )", Me.ConnectionString))
+                       "null ); SELECT SCOPE_IDENTITY()", Me.ConnectionString))
     End Function
     Public Function Update(ByVal ReportQuestionInfo As CLS_ReportQuestionInfo) As Integer
         Return CInt(SQL.SQLDisconectedSchema.ExecuteScalar("Update TRP_REPORTS_QUESTIONS 
