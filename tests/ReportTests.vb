@@ -109,6 +109,8 @@ Public Class ReportTests
         Assert.Equal({"Store", "Store's label", "DROPLIST", "Stores", "North"}, {Question.FilterName, Question.FieldName, Question.FieldType, Question.FieldTable, Question.DefaultValue})
         Assert.Equal({41, 2, Id}, {Question.ReportId, Question.HelpId, Question.Id})
         Assert.True(Question.Obligatorio)
+        Assert.Equal(Id, Questions.FindBy(New CLS_ReportQuestionInfo With {.FieldName = "Store's", .FilterName = "Sto", .DefaultValue = "Nor"}).Single().Id)
+        Assert.Empty(Questions.FindBy(New CLS_ReportQuestionInfo With {.FilterName = "Warehouse"}))
 
         Question.DefaultValue = "South"
         Question.AyudaMultiple = True

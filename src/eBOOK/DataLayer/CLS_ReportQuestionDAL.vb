@@ -122,9 +122,9 @@ Public Class CLS_ReportQuestionDAL
                 With Variable
                     If String.Compare(.FieldName, newobj.FieldName, True) <> 0 Then
                         If str = String.Empty Then
-                            str += " where FIELD_NAME like '" & Replace(.FieldName, "'", "''") & "%'"
+                            str += " where LABEL like '" & Replace(.FieldName, "'", "''") & "%'"
                         Else
-                            str += " and FIELD_NAME like '" & Replace(.FieldName, "'", "''") & "%'"
+                            str += " and LABEL like '" & Replace(.FieldName, "'", "''") & "%'"
                         End If
                     End If
                     If String.Compare(.CompareOperator, newobj.CompareOperator, True) <> 0 Then
@@ -136,9 +136,9 @@ Public Class CLS_ReportQuestionDAL
                     End If
                     If String.Compare(.DefaultValue, newobj.DefaultValue, True) <> 0 Then
                         If str = String.Empty Then
-                            str += " where FILTRO_PADRE like '" & Replace(.DefaultValue, "'", "''") & "%'"
+                            str += " where DEFAULT_VALUE like '" & Replace(.DefaultValue, "'", "''") & "%'"
                         Else
-                            str += " and FILTRO_PADRE like '" & Replace(.DefaultValue, "'", "''") & "%'"
+                            str += " and DEFAULT_VALUE like '" & Replace(.DefaultValue, "'", "''") & "%'"
                         End If
                     End If
                     If String.Compare(.FilterPrompt, newobj.FilterPrompt, True) <> 0 Then
@@ -185,9 +185,9 @@ Public Class CLS_ReportQuestionDAL
                     End If
                     If String.Compare(.FilterName, newobj.FieldName, True) <> 0 Then
                         If str.Trim = String.Empty Then
-                            str += " where FIELD_NAME like '" & Replace(.FieldName, "'", "''") & "%'"
+                            str += " where FIELD_NAME like '" & Replace(.FilterName, "'", "''") & "%'"
                         Else
-                            str += " and FIELD_NAME like '" & Replace(.FieldName, "'", "''") & "%'"
+                            str += " and FIELD_NAME like '" & Replace(.FilterName, "'", "''") & "%'"
                         End If
                     End If
                     If str.Trim <> String.Empty Then
