@@ -253,6 +253,18 @@ Public Class DefaultBookTests
             Assert.Contains("[Id] = @Original_Id", CLS_BookDataAdapter.GetBookUpdateCommand(Builder.GetUpdateCommand(True)).CommandText)
             Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
             Assert.Same(Tx.Transaction, CLS_BookDataAdapter.GetBookUpdateCommand(Builder.GetUpdateCommand(True), Tx).Transaction)
+            Using TxAdapter As New SqlDataAdapter(New SqlCommand("SELECT * FROM QuotesHdr", Tx.Connection, Tx.Transaction))
+                TxAdapter.InsertCommand = CLS_BookDataAdapter.GetBookInsertCommand(Builder.GetInsertCommand(True), Tx)
+                TxAdapter.DeleteCommand = CLS_BookDataAdapter.GetBookDeleteCommand("QuotesHdr", Builder.GetDeleteCommand(True), Tx)
+                Dim Rows As New DataTable
+                TxAdapter.Fill(Rows)
+                Rows.Rows.Add()("Cliente") = "In Tx"
+                TxAdapter.Update(Rows)
+                Assert.Equal(Tx.ExecuteScalar("SELECT Id FROM QuotesHdr WHERE Cliente = 'In Tx'"), Rows.Rows(0)("Id"))
+                Rows.Rows(0).Delete()
+                TxAdapter.Update(Rows)
+                Assert.Equal(CObj(0), Tx.ExecuteScalar("SELECT BookState FROM QuotesHdr WHERE Cliente = 'In Tx'"))
+            End Using
             Tx.RollBackTransaction()
         End Using
         Using Adapter As New SqlDataAdapter("SELECT * FROM QuotesDet WHERE Id = -1", Cnn), Builder As New SqlCommandBuilder(Adapter)

@@ -61,7 +61,7 @@ Public Class CLS_BookDataAdapter
 
     ''' <summary>
     ''' Same command as the overload above, but it is enlisted in the transaction held by the
-    ''' wrapper.
+    ''' wrapper, on that transaction's connection.
     ''' </summary>
     Public Shared Function GetBookInsertCommand(ByVal BaseInsertCommand As SqlCommand, ByVal Transaction As PROCNASA.DataAccess.CLS_SqlCommandWithTransaction) As SqlCommand
         Try
@@ -76,6 +76,7 @@ Public Class CLS_BookDataAdapter
                     .CommandText = sb.ToString()
                     .CommandTimeout = BaseInsertCommand.CommandTimeout
                     .CommandType = BaseInsertCommand.CommandType
+                    .Connection = Transaction.Transaction.Connection
                     .Transaction = Transaction.Transaction
                     .UpdatedRowSource = UpdateRowSource.Both
                     If (BaseInsertCommand.Parameters.Count > 0) Then
@@ -125,6 +126,7 @@ Public Class CLS_BookDataAdapter
         Try
             Dim resCmd As New SqlCommand With {
                 .CommandText = String.Format("Update {0} set BookState = 0 WHERE  Id = @Id ", TableName),
+                .Connection = Transaction.Transaction.Connection,
                 .Transaction = Transaction.Transaction
             }
             resCmd.Parameters.Add(New SqlParameter("@Id", SqlDbType.BigInt, 0, "Id"))
