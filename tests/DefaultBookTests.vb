@@ -440,6 +440,7 @@ Public Class DefaultBookTests
         Assert.Equal("CL-3", Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "ñandú"}).Single().Clave)
         Dim Tx As New CLS_SqlCommandWithTransaction(Cnn)
         Assert.Equal(CObj(Id), Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "O'Brien", .CodigoPostal = 64000}, Tx).Single().Id)
+        Assert.Equal(CObj(Id), Clients.FindBy(New CLS_ClientInfo With {.RazonSocial = "O'Brien SA", .CveEjecutivo = Nothing, .RegimenFiscalReceptor = Nothing}, Tx).Single().Id)
         Tx.RollBackTransaction()
         Assert.Contains(Clients.GetSimpleHelpTable().Rows.Cast(Of DataRow), Function(r) r("RFC").ToString = "OBR010101AB2")
         Assert.Throws(Of Exception)(Function() Clients.GetClient(-1L))

@@ -735,12 +735,12 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                 sbConditions.AppendFormat("({0} LIKE '%{1}%')", ModEnums.eCliente.CuentaContable, ModFunciones.sqlEscape(.CveCtaContable))
                             End If
 
-                            If Not .CveEjecutivo.Trim.ToUpper = oInfo.CveEjecutivo.Trim.ToUpper Then
+                            If Not .CveEjecutivo Is Nothing AndAlso Not .CveEjecutivo.Trim.ToUpper = oInfo.CveEjecutivo.Trim.ToUpper Then
                                 If Not sbConditions.ToString.Trim = String.Empty Then sbConditions.Append(" AND ")
                                 sbConditions.AppendFormat("({0} LIKE '%{1}%')", ModEnums.eCliente.CveEjecutivo, ModFunciones.sqlEscape(.CveEjecutivo))
                             End If
 
-                            If Not .RegimenFiscalReceptor.Trim.ToUpper = oInfo.RegimenFiscalReceptor.Trim.ToUpper Then
+                            If Not .RegimenFiscalReceptor Is Nothing AndAlso Not .RegimenFiscalReceptor.Trim.ToUpper = oInfo.RegimenFiscalReceptor.Trim.ToUpper Then
                                 If Not sbConditions.ToString.Trim = String.Empty Then sbConditions.Append(" AND ")
                                 sbConditions.AppendFormat("({0} LIKE '%{1}%')", ModEnums.eCliente.RegimenFiscalReceptor, ModFunciones.sqlEscape(.RegimenFiscalReceptor))
                             End If
