@@ -138,6 +138,7 @@ Public Class DefaultBookTests
         Saved = Users.GetContactInfo(Id, New CLS_Conf_Bloq().GetBookId(CLS_EndUserEmployeeDAL.BookName))
         Assert.Equal({"Gerente", "06600"}, {Saved.Position, Saved.PostCode})
         Assert.Equal(Id, Users.GetContactInfo("ACME.JDOE").Id)
+        Assert.Equal(Id, Users.GetContactInfo(" acme.jdoe ").Id)
         Assert.Equal(Id, Users.GetContactInfoByClaveSupplier(5).Id)
         Assert.Equal(Id, Users.FindBy(New CLS_EmployeeUserInfo With {.City = "Monterrey", .Name = "John O'Doe"}).Single().Id)
         Assert.Equal(2, Users.GetContactsList().Count)

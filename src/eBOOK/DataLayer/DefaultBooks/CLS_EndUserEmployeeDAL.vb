@@ -203,7 +203,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Dim Contact As CLS_EmployeeUserInfo = Nothing
             Try
                 Dim TableName As String = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE UPPER(TRIM({1}))='{2}'", TableName, "UserName", Replace(UserName, "'", "''")), ConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE UPPER(TRIM({1}))='{2}'", TableName, "UserName", Replace(UCase(Trim(UserName)), "'", "''")), ConnectionString)
                 If (dt IsNot Nothing) Then
                     If (dt.Rows.Count > 0) Then
                         Contact = GetContactInfo(dt.Rows(0))
