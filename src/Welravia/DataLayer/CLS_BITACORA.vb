@@ -205,7 +205,7 @@ Namespace Welravia.DataLayer
         Public Function CleanBitacora(ByVal Dias As Integer) As Boolean
             Dim query As New StringBuilder("BEGIN TRANSACTION;")
             query.AppendLine()
-            query.Append("DECLARE @CleaningResults tinyint; ")
+            query.Append("DECLARE @CleaningResults int; ")
             query.Append("DELETE FROM bitacora where CreationDate < GETDATE()-")
             query.AppendFormat("{0}", Dias)
             query.AppendLine(" and LogType NOT IN (Select c.LogType from CatBita c where C.LogType = LogType) and Enviado = 1; SET @CleaningResults = @@ROWCOUNT; SELECT @CleaningResults; IF @CleaningResults = 0")
@@ -216,7 +216,7 @@ Namespace Welravia.DataLayer
             query.AppendLine("BEGIN")
             query.AppendLine("COMMIT TRANSACTION")
             query.AppendLine("END")
-            Return Convert.ToInt32(SqlHelper.ExecuteScalar(query.ToString(), ConnectionString, 900)) = 1
+            Return Convert.ToInt32(SqlHelper.ExecuteScalar(query.ToString(), ConnectionString, 900)) > 0
         End Function
 
         'Marcar todos los eventos entrantes como enviados o pendientes de envio.
