@@ -104,12 +104,12 @@ Public Class WelraviaTests
     <Fact>
     Public Sub AuditLogSpaceAndPurge()
         SqlHelper.ExecuteNonQuery("DELETE FROM bitacora; DELETE FROM CatBita; INSERT INTO CatBita (LogType) VALUES (9)", Wel)
-        SqlHelper.ExecuteNonQuery("INSERT INTO bitacora (CreationDate, LogType, LogMessage, Enviado) VALUES (GETDATE() - 40, 1, 'old sent', 1), (GETDATE() - 40, 1, 'old unsent', 0), (GETDATE() - 40, 9, 'kept type', 1), (GETDATE(), 1, 'new', 1)", Wel)
+        SqlHelper.ExecuteNonQuery("INSERT INTO bitacora (CreationDate, LogType, LogMessage, Enviado) VALUES (GETDATE() - 40, 1, 'old sent', 1), (GETDATE() - 40, 2, 'old sent too', 1), (GETDATE() - 40, 1, 'old unsent', 0), (GETDATE() - 40, 9, 'kept type', 1), (GETDATE(), 1, 'new', 1)", Wel)
         Dim Log As New Welravia.DataLayer.CLS_Bitacora()
         Assert.True(Log.SpaceUsed(30) >= 0)
         Assert.True(Log.CleanBitacora(30))
         Assert.Equal(CObj(3), Scalar("SELECT COUNT(*) FROM bitacora"))
-        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM bitacora WHERE LogMessage = 'old sent'"))
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM bitacora WHERE LogMessage LIKE 'old sent%'"))
         Assert.False(Log.CleanBitacora(30))
     End Sub
 
@@ -255,6 +255,11 @@ Public Class WelraviaTests
     Public Sub RibbonIsPruned()
         Dim Ribbon As New CLS_RibbonConfiguration()
         Dim Ids = NewPage(Ribbon)
+        Ribbon.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(1), .Descripcion = "Copy", .MenuOptionId = 2, .Order = 2, .ItemType = 3, .ProgramCode = "10"})
+        SqlHelper.ExecuteNonQuery("DELETE FROM f_cfg_menu_prog; INSERT INTO f_cfg_menu_prog (menu_id, program_code, Opcion) VALUES (1, '10', 'Print'), (2, '10', 'Copy')", Wel)
+        Ribbon.RibbonRemoveMissingItems(Ids(1), New List(Of String) From {"Print"})
+        Assert.Equal(CObj(0), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Copy'"))
+        Assert.Equal(CObj(1), Scalar("SELECT COUNT(*) FROM F_CFG_RIBBON_ITEM WHERE Descripcion = 'Print'"))
         Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(0), .Descripcion = "Empty", .Order = 2, .ItemType = 2, .ProgramCode = "10"})
         Ribbon.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = Ids(0), .Descripcion = "Other", .Order = 3, .ItemType = 2, .ProgramCode = "20"})
         Ribbon.RibbonFixGroupProgramCode(Ids(0), "10")

@@ -230,13 +230,13 @@ Namespace Welravia.DataLayer
                 Next
             End If
             If String.IsNullOrWhiteSpace(Values) Then
-                ' A null or empty list becomes '' so the NOT IN clause stays valid SQL.
+                ' A null or empty list becomes '' so the IN clause stays valid SQL.
                 Values = "''"
             End If
 
             Dim Sentence As String = String.Format("delete  from {1} where " & FieldNames.ParentId & "='{0}'", GroupId, TABLE_NAME) +
-                                     String.Format(" and " & FieldNames.MenuOptionId & " not in (SELECT " & FieldNames.MenuOptionId & " FROM {0} WHERE " & FieldNames.ItemType & "='3')", TABLE_NAME)
-            Sentence += String.Format(" and  Opcion not in ({0}) And itemType=3", Values, TABLE_NAME)
+                                     String.Format(" and " & FieldNames.MenuOptionId & " not in (SELECT menu_id FROM f_cfg_menu_prog WHERE", TABLE_NAME)
+            Sentence += String.Format(" Opcion in ({0})) And itemType=3", Values, TABLE_NAME)
             Sentence += vbCrLf
 
             LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(Sentence, Me.ConnectionString)
