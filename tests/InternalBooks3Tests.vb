@@ -51,6 +51,7 @@ Public Class InternalBooks3Tests
         Assert.Equal(Activity.Id, Found.Single().Id)
         Assert.Equal(New Date(2026, 3, 9), Found.Single().ReprogDate)
         Assert.Null(Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "nobody"}))
+        Assert.Equal(Activity.Id, Agenda.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "ana", .StatusId = CLS_ScheduleAppointmentInfo.eStatus.InProcess}).Single().Id)
         Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
         Try

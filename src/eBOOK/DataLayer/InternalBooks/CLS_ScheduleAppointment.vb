@@ -345,7 +345,7 @@ Public Class CLS_ScheduleAppointment
                             End If
                             If .StatusId <> lo_scheduleAppointmentDefault.StatusId Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
-                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "StatusId", .StatusId))
+                                ls_sqlComplement.Append(String.Format(" {0} = '{1}' ", "StatusId", CInt(.StatusId)))
                             End If
                             If .SubActivityTypeName.Trim.ToUpper <> lo_scheduleAppointmentDefault.SubActivityTypeName.Trim.ToUpper Then
                                 If ls_sqlComplement.ToString.Trim <> String.Empty Then ls_sqlComplement.Append(" AND ")
