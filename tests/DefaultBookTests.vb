@@ -343,7 +343,7 @@ Public Class DefaultBookTests
         NewAccount(Accounts, "7200-01", 2)
         SQLDisconectedSchema.ExecuteNonQuery("UPDATE eCuentaContable SET TipoCuenta = 8 WHERE Id = " & Catalog & "; UPDATE eCuentaContable SET Nivel1 = '7200' WHERE CveCtaContable = '7200-01'; " &
             "CREATE TABLE TiposCtaCampo (NombreCampo VARCHAR(50)); INSERT INTO TiposCtaCampo VALUES ('Nivel1'); CREATE TABLE TiposCtaSinCampo (NombreCampo VARCHAR(50)); " &
-            "INSERT INTO eTiposCtaPrim (AltTableName, FkTableName) VALUES ('TiposCtaCampo', 'TiposCtaSinCampo')", Cnn)
+            "INSERT INTO eTiposCtaPrim (AltTableName, FkTableName) VALUES ('TiposCtaCampo', 'TiposCtaSinCampo'), ('TiposCtaSinCampo', 'TiposCtaSinCampo')", Cnn)
         Assert.Contains("7200-01 - Descripcion Cuenta 7200-01", Assert.Throws(Of Exception)(Function() Accounts.DeleteCuentaCatalogo("7200", True)).Message)
         Assert.Throws(Of Exception)(Function() Accounts.Insert(Nothing))
     End Sub

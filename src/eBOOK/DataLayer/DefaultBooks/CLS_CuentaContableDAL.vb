@@ -343,19 +343,19 @@ Namespace eBook.DataLayer.DefaultBooks
                                 drTiposCtaAnteriores = SqlHelper.ExecuteDatatable("SELECT * FROM " & TiposCtaTable.Rows(i_tcp_validandoCuentaContable)("AltTableName").ToString, [GLOBAL].CONFIG.SystemConnectionString)
 
                                 If drTiposCtaAnteriores.Rows.Count > 0 Then
-                                    SentenceSELECT += String.Format("SELECT CveCtaContable, Descripcion FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaAnteriores.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
-                                    If i_tcp_validandoCuentaContable < TiposCtaTable.Rows.Count - 1 Then
+                                    If SentenceSELECT <> String.Empty Then
                                         SentenceSELECT += " UNION "
                                     End If
+                                    SentenceSELECT += String.Format("SELECT CveCtaContable, Descripcion FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaAnteriores.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
                                 End If
 
                                 drTiposCtaSiguientes = SqlHelper.ExecuteDatatable("SELECT * FROM " & TiposCtaTable.Rows(i_tcp_validandoCuentaContable)("FkTableName").ToString, [GLOBAL].CONFIG.SystemConnectionString)
 
                                 If drTiposCtaSiguientes.Rows.Count > 0 Then
-                                    SentenceSELECT_fk_tcp += String.Format("SELECT CveCtaContable FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaSiguientes.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
-                                    If i_tcp_validandoCuentaContable < TiposCtaTable.Rows.Count - 1 Then
+                                    If SentenceSELECT_fk_tcp <> String.Empty Then
                                         SentenceSELECT_fk_tcp += " UNION "
                                     End If
+                                    SentenceSELECT_fk_tcp += String.Format("SELECT CveCtaContable FROM eCuentaContable WHERE {0} = '{1}'", drTiposCtaSiguientes.Rows(0)("NombreCampo").ToString, EscapeSql(CveCtaContable))
                                 End If
 
                             Next
