@@ -501,6 +501,9 @@ Public Class DefaultBookTests
         Assert.Equal({"AG-1:50:150:1000", "AG-2:70:70:1000"}, Stats.Rows.Cast(Of DataRow).OrderBy(Function(r) r("Estadistica").ToString).
                          Select(Function(r) String.Join(":", r("Estadistica"), CDec(r("Dia")).ToString("0"), CDec(r("Mes")).ToString("0"), CDec(r("Presupuesto")).ToString("0"))))
         Assert.Throws(Of Exception)(Function() Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "NINGUNA", ""))
+        SQLDisconectedSchema.ExecuteNonQuery("INSERT INTO StatConf (StatCountOrder, DESCRIPTION, BOARD_INNS) VALUES (2, 'GRUPOS', 7), (2, 'GRUPOS', 7); " &
+            "INSERT INTO Liquidacion (ComercialId, BOARD_INNS, CloseDate, Clave, NombreComercial, RFCType, CountOrder, Importe, RoomTax, Rooms, Pax, Path_ENTIDADESADMON) VALUES (7, 7, '20260311', 'H-2', 'Hotel Dos', 2, 2, 5, 5, 1, 1, 'P1')", Cnn)
+        Assert.Equal(75D, CDec(Clients.GetStatisticReport(New Date(2026, 3, 11), 7, "AGENCIAS", "GRUPOS").Select("Estadistica = 'AG-2'").Single()("Dia")))
     End Sub
     <Fact>
     Public Sub ProductsAreSavedFoundAndListed()

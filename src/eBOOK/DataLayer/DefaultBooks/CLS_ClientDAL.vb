@@ -1276,9 +1276,9 @@ Namespace eBOOK.DataLayer.DefaultBooks
                                 sb.AppendLine(String.Format("MAX({0}.CloseDate) AS UltimoCierre", LiquidationTableName))
                                 sb.AppendLine(String.Format("FROM {0}", LiquidationTableName))
                                 sb.AppendLine(String.Format("LEFT JOIN {0}", OriginTableName))
-                                ' The origin row of a liquidation row is the one with its Clave, for the first statistic
+                                ' The origin row of a liquidation row is the one with its Clave, for either statistic
                                 ' and the hotel; every other liquidation row keeps NULL origin columns.
-                                sb.AppendLine(String.Format("ON ({1}) AND ({0}.BOARD_INNS = {2}) AND ({0}.Clave = {3}.Clave)", OriginTableName, StatInitialCondition, HotelId, LiquidationTableName))
+                                sb.AppendLine(String.Format("ON ({1}) AND ({0}.BOARD_INNS = {2}) AND ({0}.Clave = {3}.Clave)", OriginTableName, sbUnion, HotelId, LiquidationTableName))
                                 sb.AppendLine(String.Format("LEFT JOIN {0}", Path))
                                 sb.AppendLine(String.Format("ON {1}.Path_ENTIDADESADMON = {0}.Path_ENTIDADESADMON", LiquidationTableName, Path))
                                 ' This join is INNER on the origin table's Clave, and a NULL Clave
