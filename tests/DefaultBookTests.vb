@@ -589,10 +589,12 @@ Public Class DefaultBookTests
         SQLDisconectedSchema.ExecuteNonQuery(String.Format("INSERT INTO eEjecutivo (Nombre, Tipo) VALUES ('Ana', 'T'); " &
             "UPDATE MT005030 SET IdEjecutivo = (SELECT MAX(Id) FROM eEjecutivo) WHERE IdTrab IN ({0}, {1}); " &
             "INSERT INTO eEstadoCuenta (Descripcion) VALUES ('Cuenta'); " &
-            "INSERT INTO StatConf (Codigo, IdHotel) VALUES ('VENTAS', 8); " &
+            "INSERT INTO StatConf (Codigo, IdHotel) VALUES ('VENTAS', 8), ('EXTRAS', 8); " &
             "INSERT INTO Origen (CorteFechasHotel, IdTrab) VALUES (8, {0}), (8, {1}); " &
             "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-1', 8, '20260420', Id, 40, 2, (SELECT MAX(Id) FROM eEstadoCuenta), {0} FROM StatConf WHERE Codigo = 'VENTAS'; " &
-            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-2', 8, '20260420', Id, 60, 3, (SELECT MAX(Id) FROM eEstadoCuenta), {1} FROM StatConf WHERE Codigo = 'VENTAS'",
+            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-2', 8, '20260420', Id, 60, 3, (SELECT MAX(Id) FROM eEstadoCuenta), {1} FROM StatConf WHERE Codigo = 'VENTAS'; " &
+            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-1', 8, '20260420', Id, 5, 1, (SELECT MAX(Id) FROM eEstadoCuenta), {0} FROM StatConf WHERE Codigo = 'EXTRAS'; " &
+            "INSERT INTO Liquidacion (Clave, CorteFechasHotel, FechaCorte, DetailStatisticId, Importe, Cantidad, ParentId, IdTrab) SELECT 'W-1', 9, '20260420', Id, 7, 1, (SELECT MAX(Id) FROM eEstadoCuenta), {0} FROM StatConf WHERE Codigo = 'VENTAS'",
             Child, Other), Cnn)
         Dim Tree = Workers.GetTrabajadorTreeProduction(8, New Date(2026, 4, 1), New Date(2026, 4, 30))
         Assert.Equal({Parent.ToString & ":-1", Child.ToString & ":" & Parent, Other.ToString & ":" & Parent},
@@ -601,6 +603,8 @@ Public Class DefaultBookTests
         Dim Stats = Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "VENTAS", "")
         Assert.Equal({"40", "60"}, Stats.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Importe")).ToString("0")))
         Assert.Equal(100D, CDec(Stats.Rows(0)("ImporteDia")))
+        Stats = Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "VENTAS", "EXTRAS")
+        Assert.Equal({3, 105}, {Stats.Rows.Count, CInt(Stats.Rows(0)("ImporteDia"))})
         Assert.Throws(Of Exception)(Function() Workers.GetStatisticReport(New Date(2026, 4, 20), 8, "NINGUNA", ""))
     End Sub
 End Class

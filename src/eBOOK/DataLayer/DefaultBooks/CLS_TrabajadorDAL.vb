@@ -934,28 +934,28 @@ Public Class CLS_TrabajadorDAL
 							Dim strDetailStatisticIdJoin2 As String = String.Empty
 
 							Dim objDetailStatisticIdsSelect As New StringBuilder(String.Format(" ({0})", strDetailStatisticIdJoin1))
-							Dim objDetailStatisticIdsInnerSelect As New StringBuilder(String.Format("{0}.DetailStatisticId = {1}", strFR240010BookId, strValueStatCode1))
+							Dim objDetailStatisticIdsInnerSelect As New StringBuilder(String.Format("{0}.DetailStatisticId = {1}", "F", strValueStatCode1))
 
 							If Not String.IsNullOrEmpty(strValueStatCode2) Then
 
 								strDetailStatisticIdJoin2 = String.Format("{0}.DetailStatisticId = {1}", strFR240010BookId, strValueStatCode2)
 								objDetailStatisticIdsSelect.Append(String.Format(" OR ({0})", strDetailStatisticIdJoin2))
-								objDetailStatisticIdsInnerSelect.Append(String.Format(" OR {0}.DetailStatisticId = {1}", strFR240010BookId, strValueStatCode2))
+								objDetailStatisticIdsInnerSelect.Append(String.Format(" OR {0}.DetailStatisticId = {1}", "F", strValueStatCode2))
 
 							End If
 
 							Dim sbSQLQuery As New StringBuilder
 							sbSQLQuery.AppendLine(String.Format(" SELECT {0}.*, {1}.*, ", strEstadoCuenta, strIdEstadoCuenta))
 							sbSQLQuery.AppendLine(String.Format(" {0}.*, ", strExecutiveTableName))
-							' These five totals ignore the hotel and statistic filters and read
-							' every row of the FR240010 table. For a CloseDate of 15 March,
+							' These five totals read the FR240010 rows of the hotel and the
+							' statistic codes. For a CloseDate of 15 March,
 							' ImporteMes sums all of March of that year, including days after the
 							' 15th. ImporteAnio sums the whole calendar year.
-							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE F.FechaCorte = '{1}') [ImporteDia], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT)))
-							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE MONTH(F.FechaCorte) = MONTH('{1}') AND YEAR(F.FechaCorte) = YEAR('{1}')) [ImporteMes], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT)))
-							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE YEAR(F.FechaCorte) = YEAR('{1}')) [ImporteAnio], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT)))
-							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Cantidad) FROM {0} F WHERE F.FechaCorte = '{1}') [CantidadDia], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT)))
-							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Cantidad) FROM {0} F WHERE YEAR(F.FechaCorte) = YEAR('{1}')) [CantidadAnio], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT)))
+							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE F.FechaCorte = '{1}' AND F.CorteFechasHotel = {2} AND ({3})) [ImporteDia], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT), HotelId, objDetailStatisticIdsInnerSelect))
+							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE MONTH(F.FechaCorte) = MONTH('{1}') AND YEAR(F.FechaCorte) = YEAR('{1}') AND F.CorteFechasHotel = {2} AND ({3})) [ImporteMes], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT), HotelId, objDetailStatisticIdsInnerSelect))
+							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Importe) FROM {0} F WHERE YEAR(F.FechaCorte) = YEAR('{1}') AND F.CorteFechasHotel = {2} AND ({3})) [ImporteAnio], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT), HotelId, objDetailStatisticIdsInnerSelect))
+							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Cantidad) FROM {0} F WHERE F.FechaCorte = '{1}' AND F.CorteFechasHotel = {2} AND ({3})) [CantidadDia], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT), HotelId, objDetailStatisticIdsInnerSelect))
+							sbSQLQuery.AppendLine(String.Format(" (SELECT SUM(F.Cantidad) FROM {0} F WHERE YEAR(F.FechaCorte) = YEAR('{1}') AND F.CorteFechasHotel = {2} AND ({3})) [CantidadAnio], ", strFR240010BookId, Format(CloseDate, FRONT.DATE_FORMAT), HotelId, objDetailStatisticIdsInnerSelect))
 							sbSQLQuery.AppendLine(String.Format(" {0}.CorteFechasHotel, ", strFR240010BookId))
 							sbSQLQuery.AppendLine(String.Format(" {0}.FechaCorte, ", strFR240010BookId))
 							sbSQLQuery.AppendLine(String.Format(" {0}.DetailStatisticId, ", strFR240010BookId))
@@ -964,8 +964,8 @@ Public Class CLS_TrabajadorDAL
 							sbSQLQuery.AppendLine(String.Format(" {0}.ParentId FROM {0} ", strFR240010BookId))
 							sbSQLQuery.AppendLine(String.Format(" INNER JOIN {0} ", strEstadoCuenta))
 							' The statistic filter sits in this ON clause, so only rows of the
-							' first statistic code are returned.
-							sbSQLQuery.AppendLine(String.Format(" ON {0}.CorteFechasHotel = {2} AND {0}.IdTrab = {3}.IdTrab AND {1} ", strEstadoCuenta, strDetailStatisticIdJoin1, HotelId, strFR240010BookId))
+							' given statistic codes are returned.
+							sbSQLQuery.AppendLine(String.Format(" ON {0}.CorteFechasHotel = {2} AND {0}.IdTrab = {3}.IdTrab AND ({1}) ", strEstadoCuenta, objDetailStatisticIdsSelect, HotelId, strFR240010BookId))
 							sbSQLQuery.AppendLine(String.Format(" INNER JOIN {0} ", strIdEstadoCuenta))
 							sbSQLQuery.AppendLine(String.Format(" ON {1}.Id = {0}.ParentId ", strFR240010BookId, strIdEstadoCuenta))
 							sbSQLQuery.AppendLine(String.Format(" LEFT OUTER JOIN {0} T ", strCorteFechasHotel))
