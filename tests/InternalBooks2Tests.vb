@@ -49,6 +49,9 @@ Public Class InternalBooks2Tests
         Assert.True(New CLS_ProceduresDbDAL().UpdateBaseStoredProcedure(New CLS_ProceduresDbInfo With {.Id = 50, .Name = "usp_Accounts", .StoredProcedure = "CREATE PROCEDURE usp_Accounts AS SELECT 1"}))
         Dim Active = "SELECT COUNT(*) FROM sys.columns WHERE name = 'ACTIVE' AND object_id IN (OBJECT_ID('DICCIONARIODETALLE'), OBJECT_ID('Cuentas'))"
         Assert.Equal(CObj(2), SQLDisconectedSchema.ExecuteScalar(Active, Cnn))
+        Run("CREATE TABLE Cuentas2 (Id INT); INSERT INTO DICCIONARIODETALLE (PK_DICCIONARIO_MAESTRA, CODIGO_00_2, DICCIONARIO_TIPO, CODIGO_02_5, NAME) VALUES (7001, 51, 'COLUMNAS', 'U', 'Cuentas2'), (7001, 51, 'COLUMNAS', 'U', 'NoSuchTable')")
+        Assert.ThrowsAny(Of Exception)(Function() New CLS_ProceduresDbDAL().UpdateBaseStoredProcedure(New CLS_ProceduresDbInfo With {.Id = 51, .Name = "usp_Accounts2", .StoredProcedure = "SELECT 1"}))
+        Assert.Equal(CObj(0), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM sys.columns WHERE name = 'ACTIVE' AND object_id = OBJECT_ID('Cuentas2')", Cnn))
         Assert.True(New CLS_Project().FinaleBookVerificationStruct(Cnn))
         Assert.Equal(CObj(1), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM sys.columns WHERE object_id = OBJECT_ID('ProceduresDb') AND name = 'PK_PROCEDURES_DB'", Cnn))
     End Sub

@@ -326,6 +326,9 @@ Public Class CLS_ProceduresDbDAL
                     End Using
 
 
+                Catch
+                    res = -1
+                    Throw
                 Finally
                     If res >= 0 Then
                         tran.Commit()
