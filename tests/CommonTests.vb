@@ -45,6 +45,7 @@ Public Class CommonTests
         Dim Pool = Cnn & ";Max Pool Size=1;Connect Timeout=2"
         Assert.Throws(Of Exception)(Function() SQLDisconectedSchema.ExecuteDatatable("SELECT Id FROM NoSuchTable", Pool))
         Assert.Equal(3, SQLDisconectedSchema.ExecuteDatatable("SELECT Name FROM Items ORDER BY Name", Pool, Maximum, Value).Rows.Count)
+        Assert.Equal(1, SQLDisconectedSchema.ExecuteDatatable("SELECT 1 AS One", Pool, Maximum, Value).Rows.Count)
         Assert.Equal(CObj(3), SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM Items", Cnn))
         Assert.Equal(0, SQLDisconectedSchema.ExecuteNonQuery("DELETE FROM Items WHERE Kind = 9", Cnn, 30))
         Assert.True(SQLDisconectedSchema.TableExists("Items", Cnn))
@@ -104,6 +105,7 @@ Public Class CommonTests
         Assert.Throws(Of Exception)(Function() LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("", Cnn))
         Dim Pool = Cnn & ";Max Pool Size=1;Connect Timeout=2"
         Assert.Throws(Of SqlException)(Function() LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Id FROM NoSuchTable", Pool))
+        Assert.Equal(1, LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT 1 AS One", Pool, Value, Maximum).Rows.Count)
         Table = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetDataTable("SELECT Name FROM Items ORDER BY Name", Pool, Value, Maximum)
         Assert.Equal({"ink", "pad", "pen"}, Table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
     End Sub

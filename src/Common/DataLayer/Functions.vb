@@ -70,10 +70,13 @@ Public Module Functions
 
                     objConn.Open()
 
-                    Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SQLStatement.Trim, InStr(SQLStatement.Trim.ToUpper(), "FROM")), objConn)
+                    Dim objCommand As SqlCommand
                     Try
+                        objCommand = New SqlCommand("Select COUNT(*) " & Mid(SQLStatement.Trim, InStr(SQLStatement.Trim.ToUpper(), "FROM")), objConn)
                         ProgressMaximum = CInt(objCommand.ExecuteScalar())
                     Catch exCount As SqlException
+                        ProgressMaximum = 0
+                    Catch exCount As ArgumentException
                         ProgressMaximum = 0
                     End Try
                     ProgressValue = 0

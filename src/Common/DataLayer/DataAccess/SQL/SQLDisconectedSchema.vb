@@ -78,10 +78,13 @@ Public Class SQLDisconectedSchema
                 Using objConn As New SqlConnection(ConnectionString)
 
                     objConn.Open()
-                    Dim objCommand As New SqlCommand("Select COUNT(*) " & Mid(SelectStatement.Trim, InStr(SelectStatement.Trim.ToUpper(), "FROM")), objConn)
+                    Dim objCommand As SqlCommand
                     Try
+                        objCommand = New SqlCommand("Select COUNT(*) " & Mid(SelectStatement.Trim, InStr(SelectStatement.Trim.ToUpper(), "FROM")), objConn)
                         ProgressMaximum = CInt(objCommand.ExecuteScalar())
                     Catch exCount As SqlException
+                        ProgressMaximum = 0
+                    Catch exCount As ArgumentException
                         ProgressMaximum = 0
                     End Try
                     ProgressValue = 0
