@@ -70,8 +70,8 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
                 Me.bookCode = bookCode
                 Me.templateCode = templatecode
 
-                ' CDate fails on a null LAST_IMPORT_DATE. The catch then shows the message and the
-                ' column arrays keep their defaults.
+                ' CDate fails on a null LAST_IMPORT_DATE. The catch then shows the message, and the
+                ' codes and column arrays keep the defaults of a book that was not found.
                 Me.lastImportDate = CDate(dataSet.Tables("Table").Rows(0)("LAST_IMPORT_DATE"))
                 Me.lastFileImported = dataSet.Tables("Table").Rows(0)("LAST_FILE_IMPORTED") 'GUARDO LA INFORMACION DEL ULTIMO ARCHIVO IMPORTADO
 
@@ -102,6 +102,8 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
             End If
 
         Catch e As Exception
+            _BookCode = -1
+            _TemplateCode = -1
             System.Windows.Forms.MessageBox.Show("Error abriendo el reporte y las columnas de la plantilla solicitada. " + e.Message)
         End Try
     End Sub
@@ -178,6 +180,8 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
             End If
 
         Catch e As Exception
+            _BookCode = -1
+            _TemplateCode = -1
             System.Windows.Forms.MessageBox.Show("Error abriendo el reporte y las columnas de la plantilla solicitada. " + e.Message)
         End Try
     End Sub
